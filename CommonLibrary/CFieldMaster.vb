@@ -1,0 +1,5 @@
+''' <summary>
+''' One field of a screen, as FLDMASTER describes it.
+''' </summary>
+Public Class CFieldMaster
+End Class

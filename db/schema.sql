@@ -1,0 +1,32 @@
+-- The tables and columns that the client's SQL reads and writes. Loaded by start.sh / test.sh
+-- into MariaDB started with --sql-mode=ORACLE and --lower-case-table-names=1.
+
+-- TO_DATE('14/12/2026','dd/MM/yyyy'): STR_TO_DATE with the Oracle mask translated.
+SET sql_mode = '';
+DELIMITER //
+CREATE FUNCTION TO_DATE(p_value VARCHAR(64), p_mask VARCHAR(64)) RETURNS DATETIME DETERMINISTIC
+BEGIN
+  RETURN STR_TO_DATE(p_value, REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(REPLACE(UPPER(p_mask),
+         'YYYY', '%Y'), 'MM', '%m'), 'DD', '%d'), 'HH24', '%H'), 'MI', '%i'), 'SS', '%s'));
+END//
+DELIMITER ;
+SET sql_mode = ORACLE;
+
+CREATE TABLE SYSVAR (
+  GRNAME VARCHAR(20) NOT NULL,
+  VARNAME VARCHAR(30) NOT NULL,
+  VARVALUE VARCHAR(250),
+  VARDESC VARCHAR(250),
+  EN_VARDESC VARCHAR(250),
+  PRIMARY KEY (GRNAME, VARNAME)
+);
+
+CREATE TABLE SYNCODE (
+  ODRNUM INT NOT NULL,
+  MODCODE VARCHAR(10) NOT NULL,
+  OBJNAME VARCHAR(50) NOT NULL,
+  DESCOBJ VARCHAR(250),
+  EN_DESCOBJ VARCHAR(250),
+  SYNCMD VARCHAR(1000),
+  PRIMARY KEY (MODCODE, OBJNAME)
+);

@@ -1,0 +1,73 @@
+Imports System.Configuration
+Imports System.Reflection
+Imports MySqlConnector
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests share: the server stand-in in this process, the test database, and the message
+''' boxes a screen shows, answered and recorded so that no test waits on one.
+''' </summary>
+Public Module TestSupport
+    Private mv_blnServerStarted As Boolean
+
+    Public Sub StartServer()
+        If Not mv_blnServerStarted Then
+            AppServer.AppServer.Start()
+            mv_blnServerStarted = True
+        End If
+    End Sub
+
+    Public Function Execute(ByVal pv_strSQL As String) As Object
+        Using v_connection As New MySqlConnection(ConfigurationManager.AppSettings("ConnectionString"))
+            v_connection.Open()
+            Using v_command As New MySqlCommand(pv_strSQL, v_connection)
+                Return v_command.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>Creates a screen as Sub Main does and shows it, which runs its Load.</summary>
+    Public Function OpenScreen(ByVal ParamArray pv_arrArgs() As String) As Form
+        StartServer()
+        Dim v_frm As Form = AppCore.modMain.CreateForm(pv_arrArgs)
+        v_frm.Show()
+        Application.DoEvents()
+        Return v_frm
+    End Function
+
+    Public Function Find(Of T As Control)(ByVal pv_frm As Form, ByVal pv_strName As String) As T
+        Return CType(pv_frm.Controls.Find(pv_strName, True)(0), T)
+    End Function
+
+    ''' <summary>Raises the form's KeyUp as a key released on it.</summary>
+    Public Sub KeyUp(ByVal pv_frm As Form, ByVal pv_key As Keys)
+        GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action; each message box it shows is answered in turn with the given results (OK
+    ''' once they run out). Returns the texts of the boxes, in order.
+    ''' </summary>
+    Public Function Answering(ByVal pv_action As Action, ByVal ParamArray pv_arrAnswers() As DialogResult) As List(Of String)
+        Dim v_lstTexts As New List(Of String)
+        Dim v_timer As New Timer With {.Interval = 20}
+        AddHandler v_timer.Tick, Sub()
+                                     For Each v_frm As Form In Application.OpenForms
+                                         If v_frm.GetType().Name = "MessageBoxForm" AndAlso v_frm.Visible Then
+                                             v_lstTexts.Add(CStr(v_frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(v_frm)))
+                                             v_frm.DialogResult = If(v_lstTexts.Count <= pv_arrAnswers.Length, pv_arrAnswers(v_lstTexts.Count - 1), DialogResult.OK)
+                                             Exit For
+                                         End If
+                                     Next
+                                 End Sub
+        v_timer.Start()
+        Try
+            pv_action()
+        Finally
+            v_timer.Stop()
+            v_timer.Dispose()
+        End Try
+        Return v_lstTexts
+    End Function
+End Module

@@ -227,6 +227,7 @@ Partial Public Class frmTransact
                                 cboData.Name = PREFIXED_MSKDATA & Trim(mv_arrObjFields(i).FieldName)
                                 cboData.DropDownStyle = ComboBoxStyle.DropDown
                                 AddHandler cboData.Validating, AddressOf v_cboData_Validating
+                                AddHandler cboData.SelectedIndexChanged, AddressOf cboData_SelectedIndexChanged
                                 lbl.Top = nTop
                                 lbl.AutoSize = True
                                 iCol = cboData.Left + cboData.Width + 2

@@ -89,9 +89,9 @@ Partial Public Class frmTransact
     ''' </summary>
     Public mv_frmSearchScreen As frmSearch
 
-    Public mv_frmCFMAST As frmMaintenance
-    Public mv_frmCFAUTH As frmMaintenance
-    Public mv_frmCFRELATION As frmMaintenance
+    Public mv_frmCFMAST As frmMaster
+    Public mv_frmCFAUTH As frmMaster
+    Public mv_frmCFRELATION As frmMaster
 
     '-- Using for get the data from search screen --
     Private mv_retREFFIELD As String

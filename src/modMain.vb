@@ -2,7 +2,8 @@ Imports System.Configuration
 
 ''' <summary>
 ''' Starts the screen that the command line names, with the settings of App.config:
-''' "replicate" or "replicate recovery"; "master MOD.OBJ add", or "master MOD.OBJ edit|view|approve KEY".
+''' "replicate" or "replicate recovery"; "master MOD.OBJ add", or "master MOD.OBJ edit|view|approve KEY";
+''' "transact" (an empty code box) or "transact CODE".
 ''' </summary>
 Public Module modMain
     Public Sub Main(ByVal pv_arrArgs() As String)
@@ -41,8 +42,18 @@ Public Module modMain
                 v_frmMaster.KeyFieldName = v_hKey("FIELDCODE")
                 v_frmMaster.KeyFieldType = v_hKey("FIELDTYPE")
                 Return v_frmMaster
+            Case "transact"
+                ' As a teller's menu opens a transaction: a given code is loaded as the screen loads.
+                Dim v_frmTransact As New frmTransact(v_strLanguage)
+                v_frmTransact.BranchId = ConfigurationManager.AppSettings("BranchId")
+                v_frmTransact.TellerId = ConfigurationManager.AppSettings("TellerId")
+                v_frmTransact.LocalObject = "N"
+                v_frmTransact.BusDate = Inquiry("SELECT VARVALUE FROM SYSVAR WHERE VARNAME = 'CURRDATE' AND GRNAME = 'SYSTEM'")("VARVALUE")
+                v_frmTransact.mskTransCode.Text = Arg(pv_arrArgs, 1)
+                v_frmTransact.AutoSubmitWhenExecute = (Arg(pv_arrArgs, 1) <> String.Empty)
+                Return v_frmTransact
         End Select
-        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY")
+        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY | transact [CODE]")
     End Function
 
     ''' <summary>The first row of the query's reply, by column name.</summary>

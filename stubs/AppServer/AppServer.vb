@@ -56,7 +56,7 @@ Public Module AppServer
         v_xmlDocument.LoadXml(pv_strRequest)
         Dim v_xmlRoot As XmlElement = v_xmlDocument.DocumentElement
         Try
-            Dim v_strAction As String = v_xmlRoot.GetAttribute("ACTFLAG") & ":" & v_xmlRoot.GetAttribute("FUNCNAME")
+            Dim v_strAction As String = If(v_xmlRoot.Name = "TransactMessage", "TRANSACT:", v_xmlRoot.GetAttribute("ACTFLAG") & ":" & v_xmlRoot.GetAttribute("FUNCNAME"))
             Select Case v_strAction
                 Case "INQUIRY:"
                     AddRows(v_xmlDocument, InquirySQL(v_xmlRoot))
@@ -75,6 +75,17 @@ Public Module AppServer
                     Next
                 Case "ADHOC:RecoveryBranch"
                     Record("RecoveryBranch " & v_xmlRoot.GetAttribute("BRID"))
+                Case "TRANSACT:"
+                    Transact(v_xmlRoot)
+                Case "INQUIRY:BankHoldDirect"
+                    Record("BankHoldDirect " & v_xmlRoot.GetAttribute("BRID") & " " & v_xmlRoot.GetAttribute("TLID"))
+                Case "INQUIRY:GetBankBalance"
+                    Dim v_strBalance As String = Scalar("SELECT BALANCE FROM CUSTACCTX WHERE ACCTNO = @ACCTNO", New MySqlParameter("@ACCTNO", v_xmlRoot.GetAttribute("CLAUSE")))
+                    If v_strBalance = String.Empty Then Throw New ArgumentException("No account " & v_xmlRoot.GetAttribute("CLAUSE"))
+                    v_xmlRoot.SetAttribute("REFERENCE", v_strBalance & "|0|0")
+                Case "ADHOC:GetAFtypes"
+                    AddRows(v_xmlDocument, "SELECT ACTYPE VALUE, TYPENAME DISPLAY, EN_TYPENAME EN_DISPLAY FROM AFTYPE WHERE NVL(CAREBY, @CAREBY) = @CAREBY ORDER BY ACTYPE", _
+                            {New MySqlParameter("@CAREBY", v_xmlRoot.GetAttribute("CLAUSE"))})
                 Case Else
                     Throw New NotSupportedException("The server does not serve " & v_xmlRoot.GetAttribute("OBJNAME") & " " & v_strAction)
             End Select
@@ -234,4 +245,127 @@ Public Module AppServer
             End Using
         End Using
     End Sub
+
+#Region "Transactions"
+    ''' <summary>
+    ''' A TransactMessage. A transaction whose TLTX.CONFIRM is "Y" is first answered with NOSUBMIT 2
+    ''' and what the teller confirms (printinfo, postmap), and kept nowhere; the message sent back
+    ''' (NOSUBMIT 2), like any other transaction, is committed: it gets TXNUM and is kept in TLLOG,
+    ''' TLLOGFLD, GLTRAN, VATTRAN and MITRAN. TXDATE is the business date (SYSVAR CURRDATE).
+    ''' </summary>
+    Private Sub Transact(ByVal pv_xmlRoot As XmlElement)
+        Dim v_strConfirm As String = Scalar("SELECT NVL(CONFIRM, 'N') FROM TLTX WHERE TLTXCD = @TLTXCD", New MySqlParameter("@TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")))
+        If v_strConfirm = String.Empty Then Throw New ArgumentException("No transaction " & pv_xmlRoot.GetAttribute("TLTXCD"))
+        If pv_xmlRoot.SelectSingleNode("postmap") Is Nothing Then AddPostmap(pv_xmlRoot)
+        pv_xmlRoot.SetAttribute("TXDATE", Scalar("SELECT VARVALUE FROM SYSVAR WHERE GRNAME = 'SYSTEM' AND VARNAME = 'CURRDATE'"))
+        pv_xmlRoot.SetAttribute("LATE", "0")
+        If v_strConfirm = "Y" AndAlso pv_xmlRoot.GetAttribute("NOSUBMIT") <> "2" Then
+            AddPrintInfo(pv_xmlRoot)
+            pv_xmlRoot.SetAttribute("NOSUBMIT", "2")
+        Else
+            Commit(pv_xmlRoot)
+            pv_xmlRoot.SetAttribute("NOSUBMIT", "0")
+        End If
+    End Sub
+
+    ''' <summary>Keeps the transaction, under the next TXNUM of the branch (BRID and six digits).</summary>
+    Private Sub Commit(ByVal pv_xmlRoot As XmlElement)
+        Dim v_datTxDate As Date = Date.ParseExact(pv_xmlRoot.GetAttribute("TXDATE"), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+        Dim v_strTxNum As String = pv_xmlRoot.GetAttribute("BRID") & Right("00000" & Scalar("SELECT NVL(MAX(AUTOID), 0) + 1 FROM TLLOG"), 6)
+        Dim v_strBusDate As String = pv_xmlRoot.GetAttribute("BUSDATE")
+        pv_xmlRoot.SetAttribute("TXNUM", v_strTxNum)
+        Insert("TLLOG", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")}, _
+               {"BRID", pv_xmlRoot.GetAttribute("BRID")}, {"TLID", pv_xmlRoot.GetAttribute("TLID")}, {"TXSTATUS", "1"}, _
+               {"BUSDATE", If(v_strBusDate = String.Empty, v_datTxDate, DateValueOf(v_strBusDate))}, {"TXDESC", FieldValue(pv_xmlRoot, "DESC", "defname")}, _
+               {"TXTIME", Now.ToString("HH:mm:ss")}, {"TXMSG", pv_xmlRoot.OwnerDocument.OuterXml}})
+        For Each v_xmlEntry As XmlElement In pv_xmlRoot.SelectNodes("fields/entry")
+            Insert("TLLOGFLD", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"FLDCD", v_xmlEntry.GetAttribute("fldname")}, _
+                   {If(v_xmlEntry.GetAttribute("fldtype") = "N", "NVALUE", "CVALUE"), ValueOf(v_xmlEntry)}})
+        Next
+        ' Each section's entries go to its table, an attribute a column; a posting's text is its amount.
+        For Each v_arrSection() As String In {New String() {"postmap", "GLTRAN", "AMT"}, New String() {"vatvoucher", "VATTRAN", ""}, New String() {"mitran", "MITRAN", ""}}
+            For Each v_xmlEntry As XmlElement In pv_xmlRoot.SelectNodes(v_arrSection(0) & "/entry")
+                Dim v_dicData As New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}}
+                For Each v_xmlAttribute As XmlAttribute In v_xmlEntry.Attributes
+                    v_dicData(v_xmlAttribute.Name.ToUpperInvariant()) = If(v_xmlAttribute.Value = String.Empty, DBNull.Value, DateValueOf(v_xmlAttribute.Value))
+                Next
+                If v_arrSection(2) <> String.Empty Then v_dicData(v_arrSection(2)) = v_xmlEntry.InnerText
+                Insert(v_arrSection(1), v_dicData)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The postings of the transaction's POSTMAP rows: account, currency and amount each name a
+    ''' field of the message (its 2-character code) or are an @literal.
+    ''' </summary>
+    Private Sub AddPostmap(ByVal pv_xmlRoot As XmlElement)
+        Dim v_xmlPostmap As XmlElement = pv_xmlRoot.OwnerDocument.CreateElement("postmap")
+        For Each v_xmlRow As XmlNode In Rows("SELECT SUBTXNO, DORC, ACCTNO, CCYCD, AMTEXP FROM POSTMAP WHERE TLTXCD = @TLTXCD ORDER BY SUBTXNO, DORC DESC", _
+                                             New MySqlParameter("@TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")))
+            Dim v_xmlEntry As XmlElement = v_xmlPostmap.AppendChild(pv_xmlRoot.OwnerDocument.CreateElement("entry"))
+            v_xmlEntry.SetAttribute("subtxno", Column(v_xmlRow, "SUBTXNO"))
+            v_xmlEntry.SetAttribute("dorc", Column(v_xmlRow, "DORC"))
+            v_xmlEntry.SetAttribute("ccycd", FieldValue(pv_xmlRoot, Column(v_xmlRow, "CCYCD")))
+            v_xmlEntry.SetAttribute("acctno", FieldValue(pv_xmlRoot, Column(v_xmlRow, "ACCTNO")))
+            v_xmlEntry.InnerText = FieldValue(pv_xmlRoot, Column(v_xmlRow, "AMTEXP"))
+        Next
+        If v_xmlPostmap.HasChildNodes Then pv_xmlRoot.AppendChild(v_xmlPostmap)
+    End Sub
+
+    ''' <summary>
+    ''' What the teller confirms about a customer: for each field that FLDMASTER.PRINTINFO names
+    ''' (e.g. "03CUSTNAME"), the row of that field's search (SEARCHCODE) whose key is the field's
+    ''' value, each column an attribute in lower case. A value with no row refuses the transaction.
+    ''' </summary>
+    Private Sub AddPrintInfo(ByVal pv_xmlRoot As XmlElement)
+        Dim v_xmlPrintInfo As XmlElement = pv_xmlRoot.AppendChild(pv_xmlRoot.OwnerDocument.CreateElement("printinfo"))
+        For Each v_xmlField As XmlNode In Rows("SELECT DISTINCT F.FLDNAME, S.SEARCHCMDSQL, K.FIELDCODE FROM FLDMASTER P, FLDMASTER F, SEARCH S, SEARCHFLD K " & _
+                                               "WHERE P.OBJNAME = @TLTXCD AND REPLACE(P.PRINTINFO, '#', '') <> '' AND F.OBJNAME = P.OBJNAME " & _
+                                               "AND F.FLDNAME = SUBSTR(REPLACE(P.PRINTINFO, '#', ''), 1, 2) AND S.SEARCHCODE = F.SEARCHCODE " & _
+                                               "AND K.SEARCHCODE = S.SEARCHCODE AND K.KEY = 'Y'", New MySqlParameter("@TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")))
+            Dim v_strValue As String = FieldValue(pv_xmlRoot, Column(v_xmlField, "FLDNAME"))
+            Dim v_xmlRows As XmlNodeList = Rows("SELECT * FROM (" & Column(v_xmlField, "SEARCHCMDSQL") & ") WHERE " & Identifier(Column(v_xmlField, "FIELDCODE")) & " = @KEY", _
+                                                New MySqlParameter("@KEY", v_strValue))
+            If v_xmlRows.Count = 0 Then Throw New ArgumentException("No record " & v_strValue)
+            Dim v_xmlEntry As XmlElement = v_xmlPrintInfo.AppendChild(pv_xmlRoot.OwnerDocument.CreateElement("entry"))
+            v_xmlEntry.SetAttribute("fldname", Column(v_xmlField, "FLDNAME"))
+            For Each v_xmlColumn As XmlElement In v_xmlRows(0).ChildNodes
+                v_xmlEntry.SetAttribute(v_xmlColumn.GetAttribute("fldname").ToLowerInvariant(), v_xmlColumn.InnerText)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>An @literal, or the value of the message's field whose fldname (or other attribute) is pv_strName.</summary>
+    Private Function FieldValue(ByVal pv_xmlRoot As XmlElement, ByVal pv_strName As String, Optional ByVal pv_strAttribute As String = "fldname") As String
+        If pv_strName.StartsWith("@") Then Return pv_strName.Substring(1)
+        Dim v_xmlEntry As XmlNode = pv_xmlRoot.SelectSingleNode("fields/entry[@" & pv_strAttribute & "='" & pv_strName.Replace("'", "") & "']")
+        Return If(v_xmlEntry Is Nothing, String.Empty, v_xmlEntry.InnerText)
+    End Function
+
+    ''' <summary>A dd/MM/yyyy text as a date; any other text as it is.</summary>
+    Private Function DateValueOf(ByVal pv_strValue As String) As Object
+        Dim v_datValue As Date
+        If Date.TryParseExact(pv_strValue, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, v_datValue) Then Return v_datValue
+        Return pv_strValue
+    End Function
+
+    Private Sub Insert(ByVal pv_strTable As String, ByVal pv_dicData As Dictionary(Of String, Object))
+        Dim v_arrParameters() As MySqlParameter = pv_dicData.Select(Function(d, i) New MySqlParameter("@P" & i, d.Value)).ToArray()
+        Execute("INSERT INTO " & Identifier(pv_strTable) & " (" & String.Join(", ", pv_dicData.Keys.Select(Function(k) Identifier(k))) & ") VALUES (" & _
+                String.Join(", ", v_arrParameters.Select(Function(p) p.ParameterName)) & ")", v_arrParameters)
+    End Sub
+
+    ''' <summary>The rows of the query, as a reply carries them (ObjData, an Entry a column).</summary>
+    Private Function Rows(ByVal pv_strSQL As String, ByVal ParamArray pv_arrParameters() As MySqlParameter) As XmlNodeList
+        Dim v_xmlDocument As New XmlDocument
+        v_xmlDocument.LoadXml("<ObjectMessage/>")
+        AddRows(v_xmlDocument, pv_strSQL, pv_arrParameters)
+        Return v_xmlDocument.DocumentElement.ChildNodes
+    End Function
+
+    Private Function Column(ByVal pv_xmlRow As XmlNode, ByVal pv_strColumn As String) As String
+        Return pv_xmlRow.SelectSingleNode("Entry[@fldname='" & pv_strColumn & "']").InnerText
+    End Function
+#End Region
 End Module

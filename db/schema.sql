@@ -96,8 +96,8 @@ CREATE TABLE FLDMASTER (
   PDEFVAL VARCHAR(250),
   DEFDESC VARCHAR(250),
   DEFPARAM VARCHAR(250),
-  INVNAME VARCHAR(50),                       -- "@" button: the inventory (table.column) ...
-  INVFORMAT VARCHAR(50),                     -- ... and its template, e.g. <$BRID>[000000]
+  INVNAME VARCHAR(50),                       -- "@" button: the counter in INVENTORY ...
+  INVFORMAT VARCHAR(50),                     -- ... and the template, e.g. <$BRID>[000000]
   FLDSOURCE VARCHAR(50),
   FLDDESC VARCHAR(50),
   CHAINNAME VARCHAR(30),
@@ -169,9 +169,7 @@ CREATE TABLE APPRVEXEC (
   TABLE_NAME VARCHAR(50) NOT NULL,
   RECORD_KEY VARCHAR(250) NOT NULL,
   ACTION_FLAG VARCHAR(10) NOT NULL,          -- ADD, EDIT, DELETE
-  STATUS VARCHAR(1) DEFAULT 'N',             -- N pending
-  MAKER_ID VARCHAR(10),
-  MAKER_DT DATE
+  STATUS VARCHAR(1) DEFAULT 'N'              -- N pending
 );
 
 CREATE TABLE GLREF (
@@ -180,6 +178,12 @@ CREATE TABLE GLREF (
   ACCTNO VARCHAR(30) NOT NULL,
   ACNAME VARCHAR(250),
   PRIMARY KEY (APPTYPE, GLGRP, ACCTNO)
+);
+
+-- Counters behind the "@" (next inventory number) buttons: the last number given out.
+CREATE TABLE INVENTORY (
+  INVNAME VARCHAR(100) NOT NULL PRIMARY KEY,
+  LASTNUM INT DEFAULT 0 NOT NULL
 );
 
 CREATE TABLE SBCLDR (
@@ -295,9 +299,7 @@ CREATE TABLE TLLOG (
   BUSDATE DATE,
   TXDESC VARCHAR(500),
   DELTD VARCHAR(1) DEFAULT 'N',
-  TXTIME VARCHAR(10),
   CHKTIME VARCHAR(10),
-  TXMSG TEXT,                                -- the TransactMessage as committed
   UNIQUE (TXNUM, TXDATE)
 );
 

@@ -34,10 +34,6 @@ INSERT INTO SBCLDR (CLDRTYPE, SBDATE, HOLIDAY) VALUES
 
 INSERT INTO TLGRPUSERS (GRPID, BRID, TLID) VALUES ('0001', '0001', '0001');
 
-INSERT INTO GLREF (APPTYPE, GLGRP, ACCTNO, ACNAME) VALUES
-  ('TL', 'CASH', '1011000001', 'Tien mat tai quy'),
-  ('TL', 'FEE', '1131000001', 'Thu phi dich vu');
-
 -- ---------------------------------------------------------------------------------------------
 -- frmMaster: SA.CUSTOMERX (customer) with a detail tab listing its accounts (SA.CUSTACCTX).
 -- ---------------------------------------------------------------------------------------------
@@ -77,7 +73,7 @@ INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, 
   ('SA', 'SA.CUSTOMERX', 'MTHLMT', 'MTHLMT', 'Han muc thang', 'Monthly limit', 10, 'MAIN', 'M', 'M', 'N',
    '#,##0', '#,##0', 20, NULL, 'Y', 'N', 'N', NULL, NULL, NULL, NULL, NULL),
   ('SA', 'SA.CUSTOMERX', 'REFCUSTID', 'REFCUSTID', 'Nguoi gioi thieu', 'Introduced by', 11, 'MAIN', 'T', 'T', 'C',
-   NULL, NULL, 10, NULL, 'N', 'N', 'N', NULL, 'CUSTX', 'SA', NULL, NULL),
+   NULL, NULL, 10, NULL, 'N', 'N', 'N', NULL, 'CUSTOMERX', 'SA', NULL, NULL),
   ('SA', 'SA.CUSTOMERX', 'OPNDATE', 'OPNDATE', 'Ngay mo', 'Opening date', 12, 'MAIN', 'M', 'M', 'D',
    '99/99/9999', 'dd/MM/yyyy', 10, '<$BUSDATE>', 'N', 'Y', 'N', NULL, NULL, NULL, NULL, NULL),
   ('SA', 'SA.CUSTOMERX', 'STATUS', 'STATUS', 'Trang thai', 'Status', 13, 'MAIN', 'C', 'C', 'C',
@@ -115,7 +111,7 @@ INSERT INTO FLDVAL (OBJNAME, FLDNAME, ODRNUM, VALTYPE, OPERATOR, VALEXP, ERRMSG,
    'Ngay mo phai la ngay lam viec', 'The opening date must be a working day', '0');
 
 INSERT INTO SEARCH (SEARCHCODE, OBJNAME, SEARCHTITLE, EN_SEARCHTITLE, SEARCHCMDSQL, ORDERBYCMDSQL) VALUES
-  ('CUSTX', 'SA.CUSTOMERX', 'Khach hang', 'Customers',
+  ('CUSTOMERX', 'SA.CUSTOMERX', 'Khach hang', 'Customers',
    'SELECT CUSTID, FULLNAME, IDCODE, ADDRESS, STATUS FROM CUSTOMERX', 'ORDER BY CUSTID'),
   ('CUSTACCTX', 'SA.CUSTACCTX', 'Tai khoan cua khach hang', 'Accounts of the customer',
    'SELECT ACCTNO, CUSTID, CCYCD, BALANCE, OPNDATE, STATUS FROM CUSTACCTX WHERE CUSTID = ''<$KEYVAL>''', 'ORDER BY ACCTNO'),
@@ -124,11 +120,11 @@ INSERT INTO SEARCH (SEARCHCODE, OBJNAME, SEARCHTITLE, EN_SEARCHTITLE, SEARCHCMDS
    'ORDER BY ACCTNO');
 
 INSERT INTO SEARCHFLD (SEARCHCODE, POSITION, FIELDCODE, FIELDNAME, EN_FIELDNAME, FIELDTYPE, FORMAT, WIDTH, DISPLAY, "KEY", REFVALUE) VALUES
-  ('CUSTX', 1, 'CUSTID', 'Ma khach hang', 'Customer ID', 'C', NULL, 90, 'Y', 'Y', 'N'),
-  ('CUSTX', 2, 'FULLNAME', 'Ho ten', 'Full name', 'C', NULL, 200, 'Y', 'N', 'Y'),
-  ('CUSTX', 3, 'IDCODE', 'So giay to', 'ID number', 'C', NULL, 100, 'Y', 'N', 'N'),
-  ('CUSTX', 4, 'ADDRESS', 'Dia chi', 'Address', 'C', NULL, 200, 'Y', 'N', 'N'),
-  ('CUSTX', 5, 'STATUS', 'Trang thai', 'Status', 'C', NULL, 60, 'Y', 'N', 'N'),
+  ('CUSTOMERX', 1, 'CUSTID', 'Ma khach hang', 'Customer ID', 'C', NULL, 90, 'Y', 'Y', 'N'),
+  ('CUSTOMERX', 2, 'FULLNAME', 'Ho ten', 'Full name', 'C', NULL, 200, 'Y', 'N', 'Y'),
+  ('CUSTOMERX', 3, 'IDCODE', 'So giay to', 'ID number', 'C', NULL, 100, 'Y', 'N', 'N'),
+  ('CUSTOMERX', 4, 'ADDRESS', 'Dia chi', 'Address', 'C', NULL, 200, 'Y', 'N', 'N'),
+  ('CUSTOMERX', 5, 'STATUS', 'Trang thai', 'Status', 'C', NULL, 60, 'Y', 'N', 'N'),
   ('CUSTACCTX', 1, 'ACCTNO', 'So tai khoan', 'Account number', 'C', NULL, 90, 'Y', 'Y', 'N'),
   ('CUSTACCTX', 2, 'CUSTID', 'Ma khach hang', 'Customer ID', 'C', NULL, 90, 'Y', 'N', 'Y'),
   ('CUSTACCTX', 3, 'CCYCD', 'Loai tien', 'Currency', 'C', NULL, 60, 'Y', 'N', 'N'),
@@ -140,11 +136,7 @@ INSERT INTO SEARCHFLD (SEARCHCODE, POSITION, FIELDCODE, FIELDNAME, EN_FIELDNAME,
   ('ACCTX', 3, 'CUSTID', 'Ma khach hang', 'Customer ID', 'C', NULL, 90, 'Y', 'N', 'N'),
   ('ACCTX', 4, 'CCYCD', 'Loai tien', 'Currency', 'C', NULL, 60, 'Y', 'N', 'N'),
   ('ACCTX', 5, 'BALANCE', 'So du', 'Balance', 'N', '#,##0', 120, 'Y', 'N', 'N'),
-  ('ACCTX', 6, 'STATUS', 'Trang thai', 'Status', 'C', NULL, 60, 'Y', 'N', 'N'),
-  ('ACCTX', 7, 'ADDRESS', 'Dia chi', 'Address', 'C', NULL, 200, 'N', 'N', 'N'),
-  ('ACCTX', 8, 'LICENSE', 'So giay to', 'ID number', 'C', NULL, 100, 'N', 'N', 'N'),
-  ('ACCTX', 9, 'IDDATE', 'Ngay cap', 'Issue date', 'D', 'dd/MM/yyyy', 90, 'N', 'N', 'N'),
-  ('ACCTX', 10, 'IDPLACE', 'Noi cap', 'Issue place', 'C', NULL, 100, 'N', 'N', 'N');
+  ('ACCTX', 6, 'STATUS', 'Trang thai', 'Status', 'C', NULL, 60, 'Y', 'N', 'N');
 
 INSERT INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, IDDATE, IDPLACE, ADDRESS, CCYCD, CREDITLMT, MTHLMT, REFCUSTID, OPNDATE, STATUS) VALUES
   ('0001000001', 'Nguyen Van An', 'I', '012345678901', DATE '2015-03-14', 'Ha Noi', '12 Ly Thuong Kiet, Ha Noi', 'VND',
@@ -158,8 +150,11 @@ INSERT INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, IDDATE, IDPLACE, ADDR
 INSERT INTO CUSTOMERXMEMO (CUSTID, FULLNAME, CUSTTYPE, IDCODE, IDDATE, IDPLACE, ADDRESS, CCYCD, CREDITLMT, MTHLMT, REFCUSTID, OPNDATE, STATUS) VALUES
   ('0001000002', 'Tran Thi Binh', 'I', '023456789012', DATE '2018-07-20', 'TP Ho Chi Minh', '99 Nguyen Hue, TP Ho Chi Minh', 'VND',
    90000000, 7500000, '0001000001', DATE '2026-06-10', 'A');
-INSERT INTO APPRVEXEC (TABLE_NAME, RECORD_KEY, ACTION_FLAG, STATUS, MAKER_ID, MAKER_DT) VALUES
-  ('CUSTOMERX', 'CUSTID = ''0001000002''', 'EDIT', 'N', '0001', DATE '2026-12-14');
+INSERT INTO APPRVEXEC (TABLE_NAME, RECORD_KEY, ACTION_FLAG, STATUS) VALUES
+  ('CUSTOMERX', 'CUSTID = ''0001000002''', 'EDIT', 'N');
+
+-- The "@" button on CUSTID gives <$BRID> + the next number: 0001000004 after these three.
+INSERT INTO INVENTORY (INVNAME, LASTNUM) VALUES ('CUSTOMERX.CUSTID', 3);
 
 INSERT INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, OPNDATE, STATUS) VALUES
   ('0001000011', '0001000001', 'VND', 25000000, DATE '2026-01-05', 'A'),

@@ -36,7 +36,7 @@ Public Module modMain
                 v_frmMaster.TellerId = ConfigurationManager.AppSettings("TellerId")
                 v_frmMaster.LocalObject = "N"
                 v_frmMaster.BusDate = Inquiry("SELECT VARVALUE FROM SYSVAR WHERE VARNAME = 'CURRDATE' AND GRNAME = 'SYSTEM'")("VARVALUE")
-                Dim v_hKey As Dictionary(Of String, String) = Inquiry("SELECT FIELDCODE, FIELDTYPE FROM SEARCHFLD WHERE KEY = 'Y' AND SEARCHCODE = '" & _
+                Dim v_hKey As Dictionary(Of String, String) = Inquiry("SELECT FIELDCODE, FIELDTYPE FROM SEARCHFLD WHERE SEARCHFLD.KEY = 'Y' AND SEARCHCODE = '" & _
                                                                       Replace(v_frmMaster.TableName, "'", "''") & "'")
                 v_frmMaster.KeyFieldName = v_hKey("FIELDCODE")
                 v_frmMaster.KeyFieldType = v_hKey("FIELDTYPE")

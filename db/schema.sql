@@ -356,3 +356,12 @@ CREATE TABLE MITRAN (
   MICD VARCHAR(20),
   DESCRIPTION VARCHAR(500)
 );
+
+-- frmTransact
+-- Contract types a care-by group may open (CAREBY empty: every group): the list of GetAFtypes.
+CREATE TABLE AFTYPE (
+  ACTYPE VARCHAR(4) NOT NULL PRIMARY KEY,
+  TYPENAME VARCHAR(250),
+  EN_TYPENAME VARCHAR(250),
+  CAREBY VARCHAR(10)
+);

@@ -229,3 +229,16 @@ INSERT INTO POSTMAP (TLTXCD, SUBTXNO, DORC, ACCTNO, CCYCD, AMTEXP) VALUES
   ('1120', '1', 'C', '03', '05', '10'),
   ('1121', '1', 'D', '03', '@VND', '10'),
   ('1121', '1', 'C', '@1011000001', '@VND', '10');
+
+-- frmTransact
+-- 1122 gives an account its custody code (checked when left: 10 characters, "022C" prefilled).
+INSERT INTO TLTX (TLTXCD, TXDESC, EN_TXDESC, MODCODE, DIRECT, CHAIN, ACCTENTRY, BKDATE, BGCOLOR, MSG_ACCT, CCYCD, CONFIRM) VALUES
+  ('1122', 'Cap so luu ky cho tai khoan', 'Custody code of an account', 'TL', 'Y', 'N', 'N', 'N', 1, '03', '##', 'N');
+INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, ODRNUM, FLDTYPE, CTLTYPE, DATATYPE,
+                       FLDLEN, DISABLE, MANDATORY, SEARCHCODE, SRMODCODE, PRINTINFO) VALUES
+  ('TL', '1122', '03', 'ACCTNO', 'So tai khoan', 'Account number', 1, 'T', 'T', 'C', 10, 'N', 'Y', 'ACCTX', 'SA', '##########'),
+  ('TL', '1122', '02', 'CUSTODYCD', 'So luu ky', 'Custody code', 2, 'T', 'T', 'C', 10, 'N', 'Y', NULL, NULL, '##########'),
+  ('TL', '1122', '30', 'DESC', 'Dien giai', 'Description', 3, 'T', 'T', 'C', 100, 'N', 'N', NULL, NULL, '##########');
+INSERT INTO AFTYPE (ACTYPE, TYPENAME, EN_TYPENAME, CAREBY) VALUES
+  ('0001', 'Tai khoan thuong', 'Normal account', NULL),
+  ('0002', 'Tai khoan ky quy', 'Margin account', '0001');

@@ -516,7 +516,7 @@ Partial Public Class frmTransact
                                                     objSBCLDR = New BDSDeliveryManagement()
                                                     xmlSBCLDR = New XmlDocument
 
-                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & datLoopDate & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
+                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & strFieldValue & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
                                                     strSBCLDRSSOBJMSG = CommonLibrary.modCommond.BuildXMLObjMsg("", Me.BranchId, "", Me.TellerId, "N", "O", "SA.FLDVAL", "INQUIRY", strSBCLDRSSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
                                                     objSBCLDR.Message(strSBCLDRSSOBJMSG)
                                                     xmlSBCLDR.LoadXml(strSBCLDRSSOBJMSG)

@@ -110,7 +110,6 @@ Partial Public Class frmTransact
         '
         'frmTransact
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.ClientSize = New System.Drawing.Size(800, 450)
         Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.pnTransDetail)

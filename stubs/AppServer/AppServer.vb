@@ -276,11 +276,10 @@ Public Module AppServer
         pv_xmlRoot.SetAttribute("TXNUM", v_strTxNum)
         Insert("TLLOG", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")}, _
                {"BRID", pv_xmlRoot.GetAttribute("BRID")}, {"TLID", pv_xmlRoot.GetAttribute("TLID")}, {"TXSTATUS", "1"}, _
-               {"BUSDATE", If(v_strBusDate = String.Empty, v_datTxDate, DateValueOf(v_strBusDate))}, {"TXDESC", FieldValue(pv_xmlRoot, "DESC", "defname")}, _
-               {"TXTIME", Now.ToString("HH:mm:ss")}, {"TXMSG", pv_xmlRoot.OwnerDocument.OuterXml}})
+               {"BUSDATE", If(v_strBusDate = String.Empty, v_datTxDate, DateValueOf(v_strBusDate))}, {"TXDESC", FieldValue(pv_xmlRoot, "DESC", "defname")}})
         For Each v_xmlEntry As XmlElement In pv_xmlRoot.SelectNodes("fields/entry")
             Insert("TLLOGFLD", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"FLDCD", v_xmlEntry.GetAttribute("fldname")}, _
-                   {If(v_xmlEntry.GetAttribute("fldtype") = "N", "NVALUE", "CVALUE"), ValueOf(v_xmlEntry)}})
+                   {If(v_xmlEntry.GetAttribute("fldtype") = "N", "NVALUE", "CVALUE"), If(v_xmlEntry.GetAttribute("fldtype") = "N", ValueOf(v_xmlEntry), v_xmlEntry.InnerText)}})
         Next
         ' Each section's entries go to its table, an attribute a column; a posting's text is its amount.
         For Each v_arrSection() As String In {New String() {"postmap", "GLTRAN", "AMT"}, New String() {"vatvoucher", "VATTRAN", ""}, New String() {"mitran", "MITRAN", ""}}

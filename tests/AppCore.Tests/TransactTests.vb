@@ -142,4 +142,141 @@ Public Class TransactTests
         Assert.Empty(Answering(Sub() KeyUp(v_frm, Keys.Escape)))
         Assert.True(v_frm.IsDisposed)
     End Sub
+
+    ' ---- The rules the jobs rest on, on the 1120 screen: a rule put in place of FLDVAL's, the private members called as the screen calls them.
+    Private Function Run(ByVal pv_frm As Form, ByVal pv_strMethod As String, ByVal ParamArray pv_arrArgs() As Object) As Object
+        Return GetType(AppCore.frmTransact).GetMethod(pv_strMethod, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, pv_arrArgs)
+    End Function
+
+    Private Function Member(ByVal pv_frm As Form, ByVal pv_strField As String) As Object
+        Return GetType(AppCore.frmTransact).GetField(pv_strField, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(pv_frm)
+    End Function
+
+    ''' <summary>Makes the rule the screen's only FLDVAL row, on the field it names.</summary>
+    Private Sub SetRule(ByVal pv_frm As Form, ByVal pv_strField As String, ByVal pv_strType As String, ByVal pv_strOperator As String, ByVal pv_strExp As String, Optional ByVal pv_strExp2 As String = "")
+        Dim v_arrFields() As CFieldMaster = Member(pv_frm, "mv_arrObjFields")
+        Dim v_rule As New CFieldVal With {.FLDNAME = pv_strField, .IDXFLD = Array.FindIndex(v_arrFields, Function(f) f IsNot Nothing AndAlso f.FieldName = pv_strField), _
+                                          .VALTYPE = pv_strType, .OPERATOR = pv_strOperator, .VALEXP = pv_strExp, .VALEXP2 = pv_strExp2, _
+                                          .TAGFIELD = "", .TAGVALUE = "", .CHKLEV = "0", .EN_ERRMSG = "refused"}
+        GetType(AppCore.frmTransact).GetField("mv_arrObjFldVals", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(pv_frm, New CFieldVal() {v_rule, Nothing})
+    End Sub
+
+    ''' <summary>VerifyRules as OK runs it: whether it lets the message go, and the message it builds.</summary>
+    Private Function Verify(ByVal pv_frm As Form, ByRef pv_strMessage As String) As Boolean
+        Dim v_arrArgs() As Object = {Nothing, "1120"}
+        Dim v_blnResult As Boolean
+        Assert.Empty(Answering(Sub() v_blnResult = Run(pv_frm, "VerifyRules", v_arrArgs)).Except({"refused"}))
+        pv_strMessage = v_arrArgs(0)
+        Return v_blnResult
+    End Function
+
+    <Theory>
+    <InlineData("10", "500", ">>", "@500", False), InlineData("10", "500", ">=", "@500", True), InlineData("10", "500", "<<", "10++@1", True)>
+    <InlineData("10", "500", "<=", "@499", False), InlineData("10", "500", "==", "@500", True), InlineData("10", "500", "<>", "@500", False)>
+    <InlineData("30", "B", "IN", "ABC", True), InlineData("30", "B", "NI", "ABC", False), InlineData("30", "Cash", "==", "@Cash", True)>
+    <InlineData("11", "15/12/2026", "<=", "BD", False), InlineData("11", "12/12/2026", "==", "<$WORKDATE>", False), InlineData("11", "11/12/2026", ">=", "@10/12/2026", True)>
+    Public Sub VerifyRules_ChecksEachOperatorAgainstItsExpression(ByVal pv_strField As String, ByVal pv_strValue As String, ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_blnPasses As Boolean)
+        Using v_frm = Open("1120")
+            Fill(v_frm, "03", "0001000011", "10", "500", pv_strField, pv_strValue)
+            SetRule(v_frm, pv_strField, "V", pv_strOperator, pv_strExp)
+            Assert.Equal(pv_blnPasses, Verify(v_frm, Nothing))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("EX", "10++10", "", "1,000"), InlineData("MA", "10", "@700", "700"), InlineData("MI", "10", "@700", "500")>
+    <InlineData("IP", "@0", "10", "500"), InlineData("FM", "@7.9", "@9", "7"), InlineData("ES", "@10M3", "", "4")>
+    Public Sub ExecFldval_ComputesTheFormulaField(ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_strExp2 As String, ByVal pv_strResult As String)
+        Using v_frm = Open("1120")
+            Fill(v_frm, "10", "500")
+            SetRule(v_frm, "13", "E", pv_strOperator, pv_strExp, pv_strExp2)
+            Run(v_frm, "ExecFldval", New XmlDocument, 0)
+            Assert.Equal(pv_strResult, Fld(v_frm, "13").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BuildAMTEXPAndBuildFUNCPARA_TurnTokensIntoArithmeticAndSqlParameters()
+        Using v_frm = Open("1120")
+            Fill(v_frm, "03", "0001000011", "10", "2,000,000")
+            Dim v_xmlDocument As New XmlDocument
+            v_xmlDocument.LoadXml("<TransactMessage FEEAMT=""10000"" VATAMT=""1000"" />")
+            Assert.Equal({"2000000+10000-1000*(1)", "12", "14/12/2026"}, _
+                         {"10++FF--VV**((@1))", "@12", "BD"}.Select(Function(e) CStr(Run(v_frm, "BuildAMTEXP", v_xmlDocument, e))))
+            Assert.Equal("'0001000011',TO_DATE('14/12/2026','dd/MM/yyyy'),'0001',x,2000000,'C'", Run(v_frm, "BuildFUNCPARA", "03##BD##BR##@x##10##06"))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("2,000,000", "10000", "1000"), InlineData("50,000,000", "50000", "5000"), InlineData("2,000,000,000", "1000000", "100000")>
+    Public Sub CreateFeemap_TakesTheRateWithinItsBoundsAndItsVAT(ByVal pv_strAmount As String, ByVal pv_strFee As String, ByVal pv_strVAT As String)
+        Using v_frm = Open("1120")
+            Fill(v_frm, "10", pv_strAmount)
+            Dim v_xmlDocument As New XmlDocument
+            v_xmlDocument.LoadXml("<TransactMessage TLTXCD=""1120"" FEEAMT="""" VATAMT="""" />")
+            Run(v_frm, "CreateFeemap", v_xmlDocument)
+            Dim v_xmlEntry = CType(v_xmlDocument.SelectSingleNode("/TransactMessage/feemap/entry"), XmlElement)
+            Assert.Equal({pv_strFee, pv_strVAT, "CASHDEP", "1131000001", pv_strFee, pv_strVAT}, _
+                         {v_xmlEntry.InnerText, v_xmlEntry.GetAttribute("vatamt"), v_xmlEntry.GetAttribute("feecd"), v_xmlEntry.GetAttribute("glacctno"), _
+                          v_xmlDocument.DocumentElement.GetAttribute("FEEAMT"), v_xmlDocument.DocumentElement.GetAttribute("VATAMT")})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheMessage_CarriesTheHeaderTheFieldsAndTheFees()
+        Using v_frm = Open("1120")
+            Fill(v_frm, "03", "0001000011", "05", "USD", "10", "2,000,000")
+            Dim v_strMessage As String = Nothing
+            Assert.True(Verify(v_frm, v_strMessage))
+            Dim v_xmlDocument As New XmlDocument
+            v_xmlDocument.LoadXml(v_strMessage)
+            Dim v_xmlRoot = v_xmlDocument.DocumentElement
+            Assert.Equal("TransactMessage 1120 0001 0001 USD N 0 0 DAY 14/12/2026 10000 1000", _
+                         String.Join(" ", {v_xmlRoot.Name}.Concat({"TLTXCD", "BRID", "TLID", "CCYCD", "BACKDATE", "NOSUBMIT", "LATE", "BATCHNAME", "BUSDATE", "FEEAMT", "VATAMT"}.Select(Function(a) v_xmlRoot.GetAttribute(a)))))
+            Assert.Equal("03 C ACCTNO 0001000011|10 N AMT 2000000|13 N TOTALAMT 2010000", String.Join("|", v_xmlRoot.SelectNodes("fields/entry[@fldname='03' or @fldname='10' or @fldname='13']").Cast(Of XmlElement)() _
+                         .Select(Function(e) e.GetAttribute("fldname") & " " & e.GetAttribute("fldtype") & " " & e.GetAttribute("defname") & " " & e.InnerText)))
+            Assert.Equal("CASHDEP", v_xmlRoot.SelectSingleNode("feemap/entry/@feecd").Value)
+        End Using
+    End Sub
+
+    ' ---- The server stand-in's handling of a TransactMessage.
+    Private Function Send(ByVal pv_strTLTXCD As String, ByVal ParamArray pv_arrFields() As String) As XmlElement
+        Dim v_xmlDocument As New XmlDocument
+        v_xmlDocument.LoadXml(BuildXMLTxMsg("T", "Y", pv_strTLTXCD, "0001", "0001", "", "", "", "", "0", "N", "14/12/2026", "", "", "", "", "", "", "", "", "", "0", "0", "", "00", "N", "0", "0", "Y", "Y", "", "DAY"))
+        Dim v_xmlFields = v_xmlDocument.DocumentElement.AppendChild(v_xmlDocument.CreateElement("fields"))
+        For i As Integer = 0 To pv_arrFields.Length - 1 Step 2
+            Dim v_xmlEntry = CType(v_xmlFields.AppendChild(v_xmlDocument.CreateElement("entry")), XmlElement)
+            v_xmlEntry.SetAttribute("fldname", pv_arrFields(i))
+            v_xmlEntry.SetAttribute("fldtype", If(pv_arrFields(i) = "10", "N", "C"))
+            v_xmlEntry.InnerText = pv_arrFields(i + 1)
+        Next
+        Return Resend(v_xmlDocument.OuterXml)
+    End Function
+
+    Private Function Resend(ByVal pv_strMessage As String) As XmlElement
+        StartServer()
+        Call New BDSDeliveryManagement().Message(pv_strMessage)
+        Dim v_xmlDocument As New XmlDocument
+        v_xmlDocument.LoadXml(pv_strMessage)
+        Return v_xmlDocument.DocumentElement
+    End Function
+
+    <Fact>
+    Public Sub Server_CommitsATransaction_AsksToConfirmOneWithCONFIRM_RefusesAnUnknownOne()
+        Dim v_xmlReply = Send("1120", "03", "0001000011", "05", "VND", "10", "700000")
+        Assert.Equal({"0", "14/12/2026", "0"}, {"ERRCODE", "TXDATE", "NOSUBMIT"}.Select(Function(a) v_xmlReply.GetAttribute(a)))
+        Assert.Equal("1120 D1011000001 C0001000011 700000", Logged("SELECT MAX(L.TLTXCD) || ' ' || GROUP_CONCAT(G.DORC || G.ACCTNO ORDER BY G.DORC DESC SEPARATOR ' ') || ' ' || FLOOR(MAX(G.AMT)) " & _
+                                                                 "FROM TLLOG L, GLTRAN G WHERE L.TXNUM = '" & v_xmlReply.GetAttribute("TXNUM") & "' AND G.TXNUM = L.TXNUM"))
+        Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
+        v_xmlReply = Send("1121", "03", "0001000021", "10", "300000")
+        Assert.Equal({"0", "2", "0", ""}, {"ERRCODE", "NOSUBMIT", "LATE", "TXNUM"}.Select(Function(a) v_xmlReply.GetAttribute(a)))
+        Assert.Equal({"Tran Thi Binh", "45 Le Loi, TP Ho Chi Minh"}, {"custname", "address"}.Select(Function(a) v_xmlReply.SelectSingleNode("printinfo/entry[@fldname='03']/@" & a).Value))
+        Assert.Equal("D 0001000021 300000|C 1011000001 300000", String.Join("|", v_xmlReply.SelectNodes("postmap/entry").Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("dorc") & " " & e.GetAttribute("acctno") & " " & e.InnerText)))
+        Assert.Equal(v_strCount, Logged("SELECT COUNT(*) FROM TLLOG"))
+        v_xmlReply = Resend(v_xmlReply.OwnerDocument.OuterXml)
+        Assert.Equal("1121", Logged("SELECT TLTXCD FROM TLLOG WHERE TXNUM = '" & v_xmlReply.GetAttribute("TXNUM") & "'"))
+        Assert.Equal({"-1", "No transaction 9999"}, {"ERRCODE", "EN_ERRMSG"}.Select(Function(a) Send("9999", "03", "0001000011").GetAttribute(a)))
+        Assert.Equal("No record 0009999999", Send("1121", "03", "0009999999", "10", "1").GetAttribute("EN_ERRMSG"))
+        Assert.Equal(CStr(CInt(v_strCount) + 1), Logged("SELECT COUNT(*) FROM TLLOG"))
+    End Sub
 End Class

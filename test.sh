@@ -10,7 +10,7 @@ bash db/up.sh --fresh appcore_test
 packages=$(dotnet nuget locals global-packages --list | sed 's/^[^:]*: *//')
 runner=$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 set +e
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/AppCore.Tests/bin/Debug/net48/AppCore.Tests.dll -parallel none -noshadow | tee .data/tests.log
+timeout 1500 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/AppCore.Tests/bin/Debug/net48/AppCore.Tests.dll -parallel none -noshadow | tee .data/tests.log
 rc=${PIPESTATUS[0]}
 set -e
 awk '/Total: [0-9]+/ { gsub(/,/, ""); for (i = 1; i <= NF; i++) { if ($i == "Total:") t = $(i+1); if ($i == "Failed:") f = $(i+1); if ($i == "Errors:") e = $(i+1) } }

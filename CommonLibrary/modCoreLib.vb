@@ -47,12 +47,10 @@ Public Module modCoreLib
             If v_strDisplay = String.Empty Then v_strDisplay = RowValue(v_xmlRow, "DISPLAY")
             v_dtItems.Rows.Add(RowValue(v_xmlRow, "VALUE"), v_strDisplay)
         Next
-        pv_cboData.mv_blnFilling = True
         pv_cboData.DataSource = Nothing
         pv_cboData.DisplayMember = "DISPLAY"
         pv_cboData.ValueMember = "VALUE"
         pv_cboData.DataSource = v_dtItems
-        pv_cboData.mv_blnFilling = False
     End Sub
 #End Region
 

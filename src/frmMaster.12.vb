@@ -149,6 +149,8 @@ Partial Public Class frmMaster
         Try
             mv_resourceManager = New ResourceManager(c_ResourceManager & UserLanguage, [Assembly].GetExecutingAssembly())
             LoadResource(Me)
+            ' While the screen is built, filling and setting the combos is not a user's change.
+            mv_blnIsLoading = True
             LoadScreen()
             LoadTabPageControl()
             DisplayButton()
@@ -158,6 +160,8 @@ Partial Public Class frmMaster
             LogError.Write("Error source: AppCore.frmMaster." & ObjectName & ".frmMaster_Load" & vbNewLine & _
                            "Error message: " & ex.Message, EventLogEntryType.Error)
             MsgBox(ResourceManager.GetString("InitDialogFailed"), MsgBoxStyle.Information, "FlexCustodian")
+        Finally
+            mv_blnIsLoading = False
         End Try
     End Sub
 

@@ -31,14 +31,25 @@ Public Module TestSupport
     Public Function OpenScreen(ByVal ParamArray pv_arrArgs() As String) As Form
         StartServer()
         Dim v_frm As Form = AppCore.modMain.CreateForm(pv_arrArgs)
-        v_frm.Show()
-        Application.DoEvents()
+        Dim v_lstMessages As List(Of String) = Answering(Sub()
+                                                             v_frm.Show()
+                                                             Application.DoEvents()
+                                                         End Sub)
+        If v_lstMessages.Count > 0 Then Throw New InvalidOperationException(String.Join(vbNewLine, v_lstMessages))
         Return v_frm
     End Function
 
     Public Function Find(Of T As Control)(ByVal pv_frm As Form, ByVal pv_strName As String) As T
         Return CType(pv_frm.Controls.Find(pv_strName, True)(0), T)
     End Function
+
+    ''' <summary>Types the text into the control and leaves it for the next one, as a user does.</summary>
+    Public Sub Enter(ByVal pv_ctrl As Control, ByVal pv_strText As String, ByVal pv_ctrlNext As Control)
+        pv_ctrl.Focus()
+        pv_ctrl.Text = pv_strText
+        pv_ctrlNext.Focus()
+        Application.DoEvents()
+    End Sub
 
     ''' <summary>Raises the form's KeyUp as a key released on it.</summary>
     Public Sub KeyUp(ByVal pv_frm As Form, ByVal pv_key As Keys)
@@ -50,13 +61,26 @@ Public Module TestSupport
     ''' once they run out). Returns the texts of the boxes, in order.
     ''' </summary>
     Public Function Answering(ByVal pv_action As Action, ByVal ParamArray pv_arrAnswers() As DialogResult) As List(Of String)
+        Return Answering(pv_action, Nothing, pv_arrAnswers)
+    End Function
+
+    ''' <summary>
+    ''' As above; each other form the action shows modally is handed to pv_dialog once, which
+    ''' works and closes it.
+    ''' </summary>
+    Public Function Answering(ByVal pv_action As Action, ByVal pv_dialog As Action(Of Form), ByVal ParamArray pv_arrAnswers() As DialogResult) As List(Of String)
         Dim v_lstTexts As New List(Of String)
+        Dim v_lstSeen As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
         Dim v_timer As New Timer With {.Interval = 20}
         AddHandler v_timer.Tick, Sub()
-                                     For Each v_frm As Form In Application.OpenForms
+                                     For Each v_frm As Form In Application.OpenForms.Cast(Of Form)().ToList()
                                          If v_frm.GetType().Name = "MessageBoxForm" AndAlso v_frm.Visible Then
                                              v_lstTexts.Add(CStr(v_frm.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(v_frm)))
                                              v_frm.DialogResult = If(v_lstTexts.Count <= pv_arrAnswers.Length, pv_arrAnswers(v_lstTexts.Count - 1), DialogResult.OK)
+                                             Exit For
+                                         ElseIf pv_dialog IsNot Nothing AndAlso v_frm.Modal AndAlso v_frm.Visible AndAlso Not v_lstSeen.Contains(v_frm) Then
+                                             v_lstSeen.Add(v_frm)
+                                             pv_dialog(v_frm)
                                              Exit For
                                          End If
                                      Next

@@ -35,7 +35,6 @@ Public Class frmContractInfo
 #End Region
 
     Protected Overrides Sub LoadData()
-        Dim v_execMsg As New BDSDeliveryManagement
         Dim v_strMsg As String
         mv_retCUSTID = Nothing
         lblCaption.Text = AFACCTNO
@@ -44,7 +43,7 @@ Public Class frmContractInfo
             "FROM CUSTACCTX A, CUSTOMERX H, CUSTOMERX C WHERE A.ACCTNO = '" & Replace(Trim(AFACCTNO & String.Empty), "'", "''") & "' AND H.CUSTID = A.CUSTID " & _
             "AND (C.CUSTID = H.CUSTID OR C.REFCUSTID = H.CUSTID OR C.CUSTID = H.REFCUSTID) ORDER BY ROLETYPE, CUSTID", _
             "", "", "", "", "", "", "", "T", "", "", "VN")
-        v_execMsg.Message(v_strMsg)
+        SendMessage(v_strMsg)
         ShowRows(v_strMsg, New String() {"ROLETYPE", "CUSTID", "FULLNAME", "IDCODE", "IDDATE", "IDPLACE", "ADDRESS"}, _
                  New String() {"ROLETYPE", "CUSTID", "FULLNAME", "IDCODE", "IDDATE", "IDPLACE", "ADDRESS"}.Select(Function(c) mv_resourceManager.GetString("frmContractInfo." & c)).ToArray(), _
                  New Integer() {50, 90, 160, 100, 80, 100, 200})

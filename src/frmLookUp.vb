@@ -30,11 +30,10 @@ Public Class frmLookUp
         RETURNDATA = Nothing
         If Len(v_strMsg) = 0 Then
             v_strMsg = BuildXMLObjMsg("", "", "", "", IIf(IsLocalSearch = "Y", "Y", "N"), "O", "SA.LOOKUP", "INQUIRY", SQLCMD, "", "", "", "", "", "", "", "T", "", "", "VN")
-            Dim v_execMsg As New BDSDeliveryManagement
-            v_execMsg.Message(v_strMsg)
+                SendMessage(v_strMsg)
         End If
         FULLDATA = v_strMsg
-        mv_strDisplayColumn = IIf(mv_strLanguage = "EN" And v_strMsg.Contains("""EN_DISPLAY"""), "EN_DISPLAY", "DISPLAY")
+        mv_strDisplayColumn = IIf(mv_strLanguage = "EN" And v_strMsg.Contains("fldname=""EN_DISPLAY"""), "EN_DISPLAY", "DISPLAY")
         ShowRows(v_strMsg, New String() {"VALUE", mv_strDisplayColumn}, _
                  New String() {mv_resourceManager.GetString("frmLookUp.VALUE"), mv_resourceManager.GetString("frmLookUp.DISPLAY")}, New Integer() {120, 380})
     End Sub

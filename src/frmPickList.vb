@@ -33,6 +33,16 @@ Public Class frmPickList
 #End Region
 
 #Region "Rows"
+    ''' <summary>Sends the message; the reply replaces it. A server error is thrown with its text.</summary>
+    Protected Sub SendMessage(ByRef pv_strMessage As String)
+        Dim v_execMsg As New BDSDeliveryManagement
+        Dim v_lngErr As Long, v_strSource As String = String.Empty, v_strErrMsg As String = String.Empty
+        If v_execMsg.Message(pv_strMessage) <> 0 Then
+            GetErrorFromMessage(pv_strMessage, v_strSource, v_lngErr, v_strErrMsg, mv_strLanguage)
+            Throw New Exception(v_strErrMsg)
+        End If
+    End Sub
+
     ''' <summary>
     ''' Shows the ObjData rows of the reply. Without pv_arrColumns the columns are the fldnames of
     ''' the first row; captions and widths are optional (the column name and 100).
@@ -43,13 +53,13 @@ Public Class frmPickList
         v_xmlDocument.LoadXml(pv_strXml)
         mv_lstRows = v_xmlDocument.SelectNodes("/*/ObjData").Cast(Of XmlNode).ToList()
         If pv_arrColumns Is Nothing Then
-            pv_arrColumns = IIf(mv_lstRows.Count = 0, New String() {}, _
+            pv_arrColumns = If(mv_lstRows.Count = 0, New String() {}, _
                 mv_lstRows(0).SelectNodes("*[@fldname]").Cast(Of XmlElement).Select(Function(e) e.GetAttribute("fldname")).ToArray())
         End If
         mv_arrColumns = pv_arrColumns
         lvwData.Columns.Clear()
         For i As Integer = 0 To mv_arrColumns.Length - 1
-            lvwData.Columns.Add(IIf(pv_arrCaptions Is Nothing, mv_arrColumns(i), pv_arrCaptions(i)), IIf(pv_arrWidths Is Nothing, 100, pv_arrWidths(i)))
+            lvwData.Columns.Add(If(pv_arrCaptions Is Nothing, mv_arrColumns(i), pv_arrCaptions(i)), If(pv_arrWidths Is Nothing, 100, pv_arrWidths(i)))
         Next
         FilterRows()
     End Sub
@@ -86,6 +96,7 @@ Public Class frmPickList
             btnOK.Text = mv_resourceManager.GetString("frmPickList.btnOK")
             btnCancel.Text = mv_resourceManager.GetString("frmPickList.btnCancel")
             lblFilter.Text = mv_resourceManager.GetString("frmPickList.lblFilter")
+            lblCaption.Text = Me.Text
             LoadData()
         Catch ex As Exception
             LogError.Write(ex.Message + vbNewLine + ex.StackTrace, EventLogEntryType.Error)

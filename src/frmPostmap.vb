@@ -67,7 +67,9 @@ Public Class frmPostmap
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         Try
-            Me.Validate()
+            grdAccounts.EndEdit()
+            grdMISEntry.EndEdit()
+            grdVATVoucher.EndEdit()
             mv_arrObjAccounts = ToArrayOrNothing(Of CAccountEntry)(grdAccounts)
             mv_arrObjMISEntry = ToArrayOrNothing(Of CIEFMISEntry)(grdMISEntry)
             mv_arrObjVATVoucher = ToArrayOrNothing(Of CVATVoucher)(grdVATVoucher)

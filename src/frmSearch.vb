@@ -58,7 +58,6 @@ Public Class frmSearch
 
     ''' <summary>Reads the search's definition, runs its query and lists the rows.</summary>
     Protected Overrides Sub LoadData()
-        Dim v_execMsg As New BDSDeliveryManagement
         Dim v_xmlDocument As New XmlDocument
         Dim v_strMsg As String, v_strSQL As String = String.Empty, v_strOrderBy As String = String.Empty, v_strObjName As String = String.Empty
         Dim v_lstColumns As New List(Of String), v_lstCaptions As New List(Of String), v_lstWidths As New List(Of Integer)
@@ -67,7 +66,7 @@ Public Class frmSearch
         RefValue = Nothing
         v_strMsg = BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SY.SEARCHFLD", "INQUIRY", "SELECT * FROM V_SEARCHCD WHERE 0=0", _
                                   "UPPER(SEARCHCODE) = '" & UCase(TableName).Replace("'", "''") & "' ORDER BY POSITION", "", "", "", "", "", "", "T", "", "", "VN")
-        v_execMsg.Message(v_strMsg)
+        SendMessage(v_strMsg)
         v_xmlDocument.LoadXml(v_strMsg)
         For Each v_xmlRow As XmlNode In v_xmlDocument.SelectNodes("/ObjectMessage/ObjData")
             v_strSQL = RowValue(v_xmlRow, "SEARCHCMDSQL")
@@ -87,7 +86,7 @@ Public Class frmSearch
         v_strSQL = ReplaceSearchParams(v_strSQL, BranchId, TellerId, BusDate, ModuleCode, LinkValue) & " " & v_strOrderBy
         v_strMsg = BuildXMLObjMsg("", BranchId, "", TellerId, IIf(IsLocalSearch = "Y", "Y", "N"), "O", v_strObjName, "INQUIRY", v_strSQL, _
                                   "", "", "", "", "", "", "", IIf(Len(CMDTYPE) > 0, CMDTYPE, "T"), "", "", "VN")
-        v_execMsg.Message(v_strMsg)
+        SendMessage(v_strMsg)
         FULLDATA = v_strMsg
         ShowRows(v_strMsg, v_lstColumns.ToArray(), v_lstCaptions.ToArray(), v_lstWidths.ToArray())
     End Sub

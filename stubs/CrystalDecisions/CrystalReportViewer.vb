@@ -23,7 +23,7 @@ Namespace Windows.Forms
             End Get
             Set(ByVal Value As Object)
                 mv_objReportSource = Value
-                Text = IIf(TypeOf Value Is ReportDocument, CType(Value, ReportDocument).RenderText(), String.Empty)
+                Text = If(TypeOf Value Is ReportDocument, CType(Value, ReportDocument).RenderText(), String.Empty)
             End Set
         End Property
     End Class

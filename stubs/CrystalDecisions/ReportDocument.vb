@@ -49,9 +49,9 @@ Namespace CrystalReports.Engine
         Public Sub ExportToDisk(ByVal pv_FormatType As ExportFormatType, ByVal pv_strFileName As String)
             Dim v_lstOut As New List(Of String)
             For i As Integer = 0 To mv_lstLines.Count - 1
-                v_lstOut.Add(IIf(mv_lstLineFields(i) Is Nothing, mv_lstLines(i), mv_lstLineFields(i).Name & "=" & mv_lstLineFields(i).Text))
+                v_lstOut.Add(If(mv_lstLineFields(i) Is Nothing, mv_lstLines(i), mv_lstLineFields(i).Name & "=" & mv_lstLineFields(i).Text))
             Next
-            File.WriteAllLines(pv_strFileName, v_lstOut, Encoding.UTF8)
+            File.WriteAllLines(pv_strFileName, v_lstOut, New UTF8Encoding(False))
         End Sub
 
         ''' <summary>The report as the reader sees it: the literal lines with {@NAME} replaced by values.</summary>

@@ -6,6 +6,8 @@ set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 cd "$here"
 export MONO_IOMAP=all
+# The bank's regional settings: dates day/month/year, "." before decimals.
+export LANG=en_GB.UTF-8
 dotnet build AppCore.sln -nologo -v q >/dev/null
 bash db/up.sh appcore
 if ! (exec 3<>/dev/tcp/127.0.0.1/8790) 2>/dev/null; then

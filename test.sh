@@ -5,6 +5,8 @@ set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 cd "$here"
 export MONO_IOMAP=all
+# The bank's regional settings: dates day/month/year, "." before decimals.
+export LANG=en_GB.UTF-8
 dotnet build AppCore.sln -nologo -v q
 bash db/up.sh --fresh appcore_test
 packages=$(dotnet nuget locals global-packages --list | sed 's/^[^:]*: *//')

@@ -56,6 +56,31 @@ Public Class MasterTests
     End Sub
 
     <Fact>
+    Public Sub LeavingALookupOrSearchCodeField_ShowsItsDescriptionOrRefusesAnUnknownValue()
+        Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "add")
+            Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0001000003", Field(Of TextBox)(v_frm, "ADDRESS"))
+            Assert.Equal("Cong ty TNHH Minh Phat", Find(Of Label)(v_frm, "lblDescREFCUSTID").Text)
+            Enter(Field(Of TextBox)(v_frm, "CCYCD"), "USD", Field(Of TextBox)(v_frm, "ADDRESS"))
+            Assert.Equal("Do la My", Find(Of Label)(v_frm, "lblDescCCYCD").Text)
+            Assert.Equal({"The value of Introduced by is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0009999999", Field(Of TextBox)(v_frm, "ADDRESS"))))
+            Field(Of TextBox)(v_frm, "REFCUSTID").Text = ""
+            Assert.Equal({"The value of Currency is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "CCYCD"), "XYZ", Field(Of TextBox)(v_frm, "ADDRESS"))))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("CREDITLMT", "-5", "The credit limit must not be negative")>
+    <InlineData("IDDATE", "15/12/2026", "The issue date must not be after the business date")>
+    <InlineData("OPNDATE", "13/12/2026", "The opening date must be a working day")>
+    Public Sub Save_RefusesAValueItsRuleForbids(ByVal pv_strField As String, ByVal pv_strValue As String, ByVal pv_strMessage As String)
+        Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "edit", "0001000001")
+            Field(Of TextBox)(v_frm, pv_strField).Text = pv_strValue
+            Assert.Equal({pv_strMessage}, Click(v_frm, "btnApply"))
+            Assert.Equal("120000000 14/03/2015 05/01/2026", Execute("SELECT CREDITLMT || ' ' || TO_CHAR(IDDATE, 'DD/MM/YYYY') || ' ' || TO_CHAR(OPNDATE, 'DD/MM/YYYY') FROM CUSTOMERX WHERE CUSTID = '0001000001'"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Edit_ShowsTheRecordAndSavesAChange()
         Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "edit", "0001000003")
             Assert.Equal("Cong ty TNHH Minh Phat", Field(Of TextBox)(v_frm, "FULLNAME").Text)
@@ -79,6 +104,67 @@ Public Class MasterTests
             Assert.Equal("99 Nguyen Hue, TP Ho Chi Minh", Field(Of TextBox)(v_frm, "ADDRESS").Text)
             Assert.True(Find(Of Button)(v_frm, "btnApprove").Visible)
         End Using
+    End Sub
+
+    Private Function Grid(ByVal pv_frm As Form) As GridEx
+        Return CType(Find(Of Panel)(pv_frm, "pnACCOUNTS").Controls(0), GridEx)
+    End Function
+
+    Private Function Accounts(ByVal pv_frm As Form) As String
+        Dim v_grid = Grid(pv_frm)
+        Return String.Join(",", Enumerable.Range(0, v_grid.DataRows.Count).Select(Function(i) v_grid.DataRows(i).Cells("ACCTNO").Value))
+    End Function
+
+    Private Sub SelectRow(ByVal pv_frm As Form, ByVal pv_intRow As Integer)
+        Dim v_dgv = CType(Grid(pv_frm).Controls(0), DataGridView)
+        v_dgv.CurrentCell = v_dgv.Rows(pv_intRow).Cells(0)
+        v_dgv.Rows(pv_intRow).Selected = True
+    End Sub
+
+    <Fact>
+    Public Sub DetailTab_ListsInsertsOpensAndDeletesTheRecordsAccounts()
+        Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "edit", "0001000001")
+            Assert.Equal("0001000011,0001000012", Accounts(v_frm))
+            Find(Of TabControl)(v_frm, "tabMaster").SelectedIndex = 1
+            Dim v_lstMessages = Answering(Sub() Find(Of Button)(v_frm, "btnTabPage_ACCOUNTS_Insert").PerformClick(),
+                                          Sub(v_frmChild)
+                                              Assert.Equal("0001000001", Field(Of TextBox)(v_frmChild, "CUSTID").Text)
+                                              Enter(Field(Of TextBox)(v_frmChild, "ACCTNO"), "0001000013", Field(Of TextBox)(v_frmChild, "BALANCE"))
+                                              Find(Of Button)(v_frmChild, "btnOK").PerformClick()
+                                          End Sub)
+            Assert.Equal({"Customer account added."}, v_lstMessages)
+            Assert.Equal("0001000011,0001000012,0001000013", Accounts(v_frm))
+            For Each v_strButton In {"Edit", "View"}
+                SelectRow(v_frm, 1)
+                Dim v_strShown As String = Nothing, v_blnEnabled As Boolean
+                Answering(Sub() Find(Of Button)(v_frm, "btnTabPage_ACCOUNTS_" & v_strButton).PerformClick(),
+                          Sub(v_frmChild)
+                              v_strShown = Field(Of TextBox)(v_frmChild, "ACCTNO").Text
+                              v_blnEnabled = Find(Of Button)(v_frmChild, "btnOK").Enabled
+                              Find(Of Button)(v_frmChild, "btnCancel").PerformClick()
+                          End Sub)
+                Assert.Equal("0001000012", v_strShown)
+                Assert.Equal(v_strButton = "Edit", v_blnEnabled)
+            Next
+            SelectRow(v_frm, 0)
+            Answering(Sub() Find(Of Button)(v_frm, "btnTabPage_ACCOUNTS_Delete").PerformClick(), DialogResult.Yes)
+            Assert.Equal("0001000012,0001000013", Accounts(v_frm))
+            Assert.Equal(0L, CLng(Execute("SELECT COUNT(*) FROM CUSTACCTX WHERE ACCTNO = '0001000011'")))
+            Dim v_strFile = Path.Combine(Path.GetTempPath(), "accounts-export.txt")
+            File.Delete(v_strFile)
+            Answering(Sub() Find(Of Button)(v_frm, "btnTabPage_ACCOUNTS_Export").PerformClick(), Sub(v_dlg) SaveAs(v_dlg, v_strFile))
+            Dim v_arrLines = File.ReadAllLines(v_strFile)
+            Assert.Equal(3, v_arrLines.Length)
+            Assert.StartsWith("Account number" & vbTab, v_arrLines(0))
+            Assert.StartsWith("0001000012" & vbTab & "0001000001" & vbTab & "USD", v_arrLines(1))
+        End Using
+    End Sub
+
+    ''' <summary>Types the file name into a save dialog and presses Save.</summary>
+    Private Sub SaveAs(ByVal pv_dlg As Form, ByVal pv_strFile As String)
+        Dim v_lstControls = pv_dlg.Controls.Cast(Of Control)().ToList()
+        v_lstControls.OfType(Of ComboBox)().First(Function(c) c.Text = "").Text = pv_strFile
+        v_lstControls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
     End Sub
 
     <Fact>

@@ -50,4 +50,25 @@ Public Class MessageTests
             Assert.NotEqual("", v_strText)
         Next
     End Sub
+    Private Function Send(ByVal pv_strAction As String, ByVal pv_strClause As String, ByVal pv_strAutoId As String, ByVal pv_strData As String) As XmlElement
+        Dim v_strMessage = BuildXMLObjMsg("", "0001", "", "0001", "N", "O", "SA.APPRVEXEC", pv_strAction, "", pv_strClause, "", pv_strAutoId, "", "", "", "", "T", "", "", "VN")
+        v_strMessage = v_strMessage.Replace("/>", ">" & pv_strData & "</ObjectMessage>")
+        Call New BDSDeliveryManagement().Message(v_strMessage)
+        Dim v_xmlDocument As New XmlDocument
+        v_xmlDocument.LoadXml(v_strMessage)
+        Return v_xmlDocument.DocumentElement
+    End Function
+
+    <Fact>
+    Public Sub AddEditDelete_WriteTheObjectsTableFromTheMessagesData()
+        StartServer()
+        Dim v_xmlReply = Send("ADD", "", "Y", "<ObjData><Entry fldname=""TABLE_NAME"">CUSTOMERX</Entry><Entry fldname=""RECORD_KEY"">CUSTID = '9'</Entry><Entry fldname=""ACTION_FLAG"">ADD</Entry></ObjData>")
+        Dim v_strAutoId = v_xmlReply.GetAttribute("REFERENCE")
+        Assert.Equal(CStr(Execute("SELECT MAX(AUTOID) FROM APPRVEXEC")), v_strAutoId)
+        Send("EDIT", "AUTOID = " & v_strAutoId, "", "<ObjData><Entry fldname=""STATUS"">A</Entry></ObjData>")
+        Assert.Equal("ADD A", Execute("SELECT ACTION_FLAG || ' ' || STATUS FROM APPRVEXEC WHERE AUTOID = " & v_strAutoId))
+        Assert.Equal("-1", Send("DELETE", "", "", "").GetAttribute("ERRCODE"))
+        Send("DELETE", "", "", "<ObjData><Entry fldname=""AUTOID"" fldtype=""N"">" & v_strAutoId & "</Entry></ObjData>")
+        Assert.Equal(0L, CLng(Execute("SELECT COUNT(*) FROM APPRVEXEC WHERE AUTOID = " & v_strAutoId)))
+    End Sub
 End Class

@@ -80,7 +80,8 @@ Public Module TestSupport
                                              Exit For
                                          ElseIf pv_dialog IsNot Nothing AndAlso v_frm.Modal AndAlso v_frm.Visible AndAlso Not v_lstSeen.Contains(v_frm) Then
                                              v_lstSeen.Add(v_frm)
-                                             pv_dialog(v_frm)
+                                             ' Run from the dialog's own loop, so that the boxes it shows are answered too.
+                                             v_frm.BeginInvoke(pv_dialog, v_frm)
                                              Exit For
                                          End If
                                      Next

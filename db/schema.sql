@@ -356,3 +356,11 @@ CREATE TABLE MITRAN (
   MICD VARCHAR(20),
   DESCRIPTION VARCHAR(500)
 );
+
+-- The broker fees a customer pays (detail object OD.ODPROBRKAF of SA.CUSTOMERX); its Insert
+-- searches the broker fee list (search ODFEEBRK).
+CREATE TABLE ODPROBRKAF (
+  CUSTID VARCHAR(10) NOT NULL,
+  FEECD VARCHAR(10) NOT NULL,
+  PRIMARY KEY (CUSTID, FEECD)
+);

@@ -15,7 +15,7 @@ Public Class MasterTests
     Public Sub Add_BuildsTheScreenFromTheMetadataWithDefaultsAndCombos()
         Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "add")
             Dim v_tab = Find(Of TabControl)(v_frm, "tabMaster")
-            Assert.Equal({"MAIN", "ACCOUNTS"}, v_tab.TabPages.Cast(Of TabPage)().Select(Function(p) p.Name))
+            Assert.Equal({"MAIN", "ACCOUNTS", "FEES"}, v_tab.TabPages.Cast(Of TabPage)().Select(Function(p) p.Name))
             Assert.Equal("14/12/2026", Field(Of TextBox)(v_frm, "OPNDATE").Text)
             Dim v_cbo = Field(Of ComboBoxEx)(v_frm, "CUSTTYPE")
             Assert.True(v_cbo.Items.Count > 1)

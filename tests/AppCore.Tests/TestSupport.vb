@@ -51,6 +51,19 @@ Public Module TestSupport
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Works a pick list dialog: narrows it with the filter text, picks the first row left and
+    ''' presses OK. Returns the rows it listed before the filter, a line each (columns "|"-joined).
+    ''' </summary>
+    Public Function Pick(ByVal pv_dlg As Form, ByVal pv_strFilter As String) As List(Of String)
+        Dim v_lvw = Find(Of ListView)(pv_dlg, "lvwData")
+        Dim v_lstRows = v_lvw.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(c) c.Text))).ToList()
+        Find(Of TextBox)(pv_dlg, "txtFilter").Text = pv_strFilter
+        v_lvw.Items(0).Selected = True
+        Find(Of Button)(pv_dlg, "btnOK").PerformClick()
+        Return v_lstRows
+    End Function
+
     ''' <summary>Raises the form's KeyUp as a key released on it.</summary>
     Public Sub KeyUp(ByVal pv_frm As Form, ByVal pv_key As Keys)
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})

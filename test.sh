@@ -9,6 +9,7 @@ export MONO_IOMAP=all
 export LANG=en_GB.UTF-8
 dotnet build AppCore.sln -nologo -v q
 bash db/up.sh --fresh appcore_test
+mkdir -p .data
 packages=$(dotnet nuget locals global-packages --list | sed 's/^[^:]*: *//')
 runner=$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 set +e

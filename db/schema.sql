@@ -357,6 +357,14 @@ CREATE TABLE MITRAN (
   DESCRIPTION VARCHAR(500)
 );
 
+-- The broker fees a customer pays (detail object OD.ODPROBRKAF of SA.CUSTOMERX); its Insert
+-- searches the broker fee list (search ODFEEBRK).
+CREATE TABLE ODPROBRKAF (
+  CUSTID VARCHAR(10) NOT NULL,
+  FEECD VARCHAR(10) NOT NULL,
+  PRIMARY KEY (CUSTID, FEECD)
+);
+
 -- frmTransact
 -- Contract types a care-by group may open (CAREBY empty: every group): the list of GetAFtypes.
 CREATE TABLE AFTYPE (

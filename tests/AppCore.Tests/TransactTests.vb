@@ -3,6 +3,12 @@ Imports CommonLibrary
 
 ''' <summary>The transaction screen as "transact [CODE]" starts it: 1120 (deposit, with a fee) and 1121 (withdrawal, confirmed).</summary>
 Public Class TransactTests
+    ''' <summary>The tests' own customer and account (0001000091), which no other test changes.</summary>
+    Public Sub New()
+        Execute("INSERT IGNORE INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, ADDRESS, CCYCD, STATUS) VALUES ('0001000009', 'Pham Thi Dung', 'I', '034567890123', '7 Hang Bac, Ha Noi', 'VND', 'A')")
+        Execute("INSERT IGNORE INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, STATUS) VALUES ('0001000091', '0001000009', 'VND', 9000000, 'A')")
+    End Sub
+
     Private Function Open(ByVal ParamArray pv_arrArgs() As String) As Form
         Dim v_frm As Form = Nothing
         Answering(Sub() v_frm = OpenScreen(New String() {"transact"}.Concat(pv_arrArgs).ToArray()))
@@ -35,6 +41,10 @@ Public Class TransactTests
         Return Answering(Sub() Find(Of Button)(pv_frm, pv_strButton).PerformClick())
     End Function
 
+    Private Sub KeyDown(ByVal pv_frm As Form, ByVal pv_key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})
+    End Sub
+
     Private Function Logged(ByVal pv_strSQL As String) As String
         Return Convert.ToString(Execute(pv_strSQL))
     End Function
@@ -43,12 +53,11 @@ Public Class TransactTests
     Public Sub Job1_ACodeAndEnterBuildTheScreenFromTheMetadata()
         Using v_frm = Open()
             Dim v_txtCode = Find(Of Control)(v_frm, "mskTransCode")
-            Dim v_OnKeyDown = GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic)
             v_txtCode.Focus()
             v_txtCode.Text = "9999"
-            Assert.Equal({"The transaction code does not exist."}, Answering(Sub() v_OnKeyDown.Invoke(v_frm, {New KeyEventArgs(Keys.Enter)})))
+            Assert.Equal({"The transaction code does not exist."}, Answering(Sub() KeyDown(v_frm, Keys.Enter)))
             v_txtCode.Text = "1120"
-            Assert.Empty(Answering(Sub() v_OnKeyDown.Invoke(v_frm, {New KeyEventArgs(Keys.Enter)})))
+            Assert.Empty(Answering(Sub() KeyDown(v_frm, Keys.Enter)))
             Assert.Equal("Cash deposit to an account", Find(Of Label)(v_frm, "lblTransCaption").Text)
             Assert.Equal({"14/12/2026", "14/12/2026", "0001", "VND", "Cash deposit to an account"}, _
                          {"BUSDATE", "11", "88", "05", "30"}.Select(Function(f) Fld(v_frm, f).Text))
@@ -56,14 +65,23 @@ Public Class TransactTests
             Assert.Equal({"Account number", "Red"}, {Find(Of Label)(v_frm, "lblCaption03").Text, Find(Of Label)(v_frm, "lblCaption03").ForeColor.Name})
             Assert.False(Fld(v_frm, "12").Enabled)
         End Using
+        Using v_frm = Open()
+            Dim v_lstRows As List(Of String) = Nothing
+            Find(Of Control)(v_frm, "mskTransCode").Focus()
+            Answering(Sub() KeyUp(v_frm, Keys.F5), Sub(dlg) v_lstRows = Pick(dlg, "withdrawal"))
+            Assert.Equal({"1120|Cash deposit to an account", "1121|Cash withdrawal from an account", "1122|Custody code of an account"}, v_lstRows)
+            Assert.Equal("1121", Find(Of Control)(v_frm, "mskTransCode").Text)
+            Answering(Sub() KeyDown(v_frm, Keys.Enter))
+            Assert.Equal("Cash withdrawal from an account", Find(Of Label)(v_frm, "lblTransCaption").Text)
+        End Using
     End Sub
 
     <Fact>
     Public Sub Job2_LeavingAFieldChecksItAndFillsDescriptionsAndFormulas()
         Using v_frm = Open("1120")
             Assert.Equal({"This field is required."}, Type(v_frm, "03", ""))
-            Assert.Empty(Type(v_frm, "03", "0001000011"))
-            Assert.Equal("Nguyen Van An", Find(Of Label)(v_frm, "lblDesc03").Text)
+            Assert.Empty(Type(v_frm, "03", "0001000091"))
+            Assert.Equal("Pham Thi Dung", Find(Of Label)(v_frm, "lblDesc03").Text)
             Assert.Equal({"The value is not in the list."}, Type(v_frm, "05", "XYZ"))
             Assert.Empty(Type(v_frm, "05", "USD"))
             Assert.Equal("Do la My", Find(Of Label)(v_frm, "lblDesc05").Text)
@@ -87,22 +105,22 @@ Public Class TransactTests
     Public Sub Job3_OKSendsTheTransactionWithItsFee_AMistakeIsRefusedAndNothingSent()
         Using v_frm = Open("1120")
             Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
-            Fill(v_frm, "03", "0001000011", "10", "2000000", "11", "13/12/2026")
+            Fill(v_frm, "03", "0001000091", "10", "2000000", "11", "13/12/2026")
             Assert.Equal({"The value date is a holiday"}, Click(v_frm, "btnOK"))
             Fill(v_frm, "11", "11/12/2026", "03", "")
             Assert.Equal({"This field is required."}, Click(v_frm, "btnOK"))
             Assert.Equal(v_strCount, Logged("SELECT COUNT(*) FROM TLLOG"))
-            Fill(v_frm, "03", "0001000011")
+            Fill(v_frm, "03", "0001000091")
             Assert.Empty(Click(v_frm, "btnOK"))
             Dim v_grdFees = CType(Find(Of TabPage)(v_frm, "TabFEEDetails").Controls(0), GridEx)
             Assert.Equal({"CASHDEP", "10000"}, {v_grdFees.DataRows(0).Cells("FEECD").Value, CStr(v_grdFees.DataRows(0).Cells("MINVAL").Value)})
-            Assert.Equal("03=0001000011|10=2000000|11=11/12/2026|12=10000|13=2010000", _
+            Assert.Equal("03=0001000091|10=2000000|11=11/12/2026|12=10000|13=2010000", _
                          Logged("SELECT GROUP_CONCAT(FLDCD || '=' || NVL(CVALUE, FLOOR(NVALUE)) ORDER BY FLDCD SEPARATOR '|') FROM TLLOGFLD " & _
                                 "WHERE FLDCD IN ('03','10','11','12','13') AND TXNUM = (SELECT MAX(TXNUM) FROM TLLOG WHERE TLTXCD = '1120')"))
             Assert.True(Find(Of Control)(v_frm, "mskTransCode").Enabled)
         End Using
         Using v_frm = Open("1121")
-            Fill(v_frm, "03", "0001000011", "10", "12a")
+            Fill(v_frm, "03", "0001000091", "10", "12a")
             Assert.Equal({"The value is not a valid number."}, Click(v_frm, "btnOK"))
         End Using
     End Sub
@@ -110,19 +128,19 @@ Public Class TransactTests
     <Fact>
     Public Sub Job4_AConfirmedTransactionShowsTheServersValues_OKCommits_AdjustReturnsToEntry()
         Using v_frm = Open("1121")
-            Type(v_frm, "03", "0001000011", "10", "500000")
+            Type(v_frm, "03", "0001000091", "10", "500000")
             Fld(v_frm, "32").Text = String.Empty
             Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
             Assert.Empty(Click(v_frm, "btnOK"))
             Assert.False(Find(Of Control)(v_frm, "mskTransCode").Enabled)
-            Assert.Equal("12 Ly Thuong Kiet, Ha Noi", Fld(v_frm, "32").Text)
+            Assert.Equal("7 Hang Bac, Ha Noi", Fld(v_frm, "32").Text)
             Assert.Equal(2, CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), GridEx).DataRows.Count)
             Assert.Equal(v_strCount, Logged("SELECT COUNT(*) FROM TLLOG"))
             Assert.Empty(Click(v_frm, "btnAdjust"))
-            Assert.Equal({"True", "0001000011", "500000"}, {Find(Of Control)(v_frm, "mskTransCode").Enabled.ToString(), Fld(v_frm, "03").Text, Fld(v_frm, "10").Text})
+            Assert.Equal({"True", "0001000091", "500000"}, {Find(Of Control)(v_frm, "mskTransCode").Enabled.ToString(), Fld(v_frm, "03").Text, Fld(v_frm, "10").Text})
             Click(v_frm, "btnOK")
             Assert.Empty(Click(v_frm, "btnOK"))
-            Assert.Equal("1121 12 Ly Thuong Kiet, Ha Noi D0001000011 C1011000001", _
+            Assert.Equal("1121 7 Hang Bac, Ha Noi D0001000091 C1011000001", _
                          Logged("SELECT MAX(L.TLTXCD) || ' ' || MAX(F.CVALUE) || ' ' || GROUP_CONCAT(G.DORC || G.ACCTNO ORDER BY G.DORC DESC SEPARATOR ' ') " & _
                                 "FROM TLLOG L, TLLOGFLD F, GLTRAN G WHERE L.AUTOID = (SELECT MAX(AUTOID) FROM TLLOG) AND F.TXNUM = L.TXNUM AND F.FLDCD = '32' AND G.TXNUM = L.TXNUM"))
         End Using
@@ -131,14 +149,14 @@ Public Class TransactTests
     <Fact>
     Public Sub Job5_CancelResetsAConfirmationAndClosesAnEntry_EscapeCloses()
         Dim v_frm = Open("1121")
-        Type(v_frm, "03", "0001000011", "10", "500000")
+        Type(v_frm, "03", "0001000091", "10", "500000")
         Click(v_frm, "btnOK")
         Click(v_frm, "btnCANCEL")
         Assert.Equal({"False", "True", "False"}, {v_frm.IsDisposed.ToString(), Find(Of Control)(v_frm, "mskTransCode").Enabled.ToString(), Find(Of Panel)(v_frm, "pnTransDetail").Visible.ToString()})
         Click(v_frm, "btnCANCEL")
         Assert.True(v_frm.IsDisposed)
         v_frm = Open("1120")
-        Type(v_frm, "03", "0001000011")
+        Type(v_frm, "03", "0001000091")
         Assert.Empty(Answering(Sub() KeyUp(v_frm, Keys.Escape)))
         Assert.True(v_frm.IsDisposed)
     End Sub
@@ -177,7 +195,7 @@ Public Class TransactTests
     <InlineData("11", "15/12/2026", "<=", "BD", False), InlineData("11", "12/12/2026", "==", "<$WORKDATE>", False), InlineData("11", "11/12/2026", ">=", "@10/12/2026", True)>
     Public Sub VerifyRules_ChecksEachOperatorAgainstItsExpression(ByVal pv_strField As String, ByVal pv_strValue As String, ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_blnPasses As Boolean)
         Using v_frm = Open("1120")
-            Fill(v_frm, "03", "0001000011", "10", "500", pv_strField, pv_strValue)
+            Fill(v_frm, "03", "0001000091", "10", "500", pv_strField, pv_strValue)
             SetRule(v_frm, pv_strField, "V", pv_strOperator, pv_strExp)
             Assert.Equal(pv_blnPasses, Verify(v_frm, Nothing))
         End Using
@@ -198,12 +216,12 @@ Public Class TransactTests
     <Fact>
     Public Sub BuildAMTEXPAndBuildFUNCPARA_TurnTokensIntoArithmeticAndSqlParameters()
         Using v_frm = Open("1120")
-            Fill(v_frm, "03", "0001000011", "10", "2,000,000")
+            Fill(v_frm, "03", "0001000091", "10", "2,000,000")
             Dim v_xmlDocument As New XmlDocument
             v_xmlDocument.LoadXml("<TransactMessage FEEAMT=""10000"" VATAMT=""1000"" />")
             Assert.Equal({"2000000+10000-1000*(1)", "12", "14/12/2026"}, _
                          {"10++FF--VV**((@1))", "@12", "BD"}.Select(Function(e) CStr(Run(v_frm, "BuildAMTEXP", v_xmlDocument, e))))
-            Assert.Equal("'0001000011',TO_DATE('14/12/2026','dd/MM/yyyy'),'0001',x,2000000,'C'", Run(v_frm, "BuildFUNCPARA", "03##BD##BR##@x##10##06"))
+            Assert.Equal("'0001000091',TO_DATE('14/12/2026','dd/MM/yyyy'),'0001',x,2000000,'C'", Run(v_frm, "BuildFUNCPARA", "03##BD##BR##@x##10##06"))
         End Using
     End Sub
 
@@ -225,7 +243,7 @@ Public Class TransactTests
     <Fact>
     Public Sub TheMessage_CarriesTheHeaderTheFieldsAndTheFees()
         Using v_frm = Open("1120")
-            Fill(v_frm, "03", "0001000011", "05", "USD", "10", "2,000,000")
+            Fill(v_frm, "03", "0001000091", "05", "USD", "10", "2,000,000")
             Dim v_strMessage As String = Nothing
             Assert.True(Verify(v_frm, v_strMessage))
             Dim v_xmlDocument As New XmlDocument
@@ -233,7 +251,7 @@ Public Class TransactTests
             Dim v_xmlRoot = v_xmlDocument.DocumentElement
             Assert.Equal("TransactMessage 1120 0001 0001 USD N 0 0 DAY 14/12/2026 10000 1000", _
                          String.Join(" ", {v_xmlRoot.Name}.Concat({"TLTXCD", "BRID", "TLID", "CCYCD", "BACKDATE", "NOSUBMIT", "LATE", "BATCHNAME", "BUSDATE", "FEEAMT", "VATAMT"}.Select(Function(a) v_xmlRoot.GetAttribute(a)))))
-            Assert.Equal("03 C ACCTNO 0001000011|10 N AMT 2000000|13 N TOTALAMT 2010000", String.Join("|", v_xmlRoot.SelectNodes("fields/entry[@fldname='03' or @fldname='10' or @fldname='13']").Cast(Of XmlElement)() _
+            Assert.Equal("03 C ACCTNO 0001000091|10 N AMT 2000000|13 N TOTALAMT 2010000", String.Join("|", v_xmlRoot.SelectNodes("fields/entry[@fldname='03' or @fldname='10' or @fldname='13']").Cast(Of XmlElement)() _
                          .Select(Function(e) e.GetAttribute("fldname") & " " & e.GetAttribute("fldtype") & " " & e.GetAttribute("defname") & " " & e.InnerText)))
             Assert.Equal("CASHDEP", v_xmlRoot.SelectSingleNode("feemap/entry/@feecd").Value)
         End Using
@@ -263,19 +281,19 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Server_CommitsATransaction_AsksToConfirmOneWithCONFIRM_RefusesAnUnknownOne()
-        Dim v_xmlReply = Send("1120", "03", "0001000011", "05", "VND", "10", "700000")
+        Dim v_xmlReply = Send("1120", "03", "0001000091", "05", "VND", "10", "700000")
         Assert.Equal({"0", "14/12/2026", "0"}, {"ERRCODE", "TXDATE", "NOSUBMIT"}.Select(Function(a) v_xmlReply.GetAttribute(a)))
-        Assert.Equal("1120 D1011000001 C0001000011 700000", Logged("SELECT MAX(L.TLTXCD) || ' ' || GROUP_CONCAT(G.DORC || G.ACCTNO ORDER BY G.DORC DESC SEPARATOR ' ') || ' ' || FLOOR(MAX(G.AMT)) " & _
+        Assert.Equal("1120 D1011000001 C0001000091 700000", Logged("SELECT MAX(L.TLTXCD) || ' ' || GROUP_CONCAT(G.DORC || G.ACCTNO ORDER BY G.DORC DESC SEPARATOR ' ') || ' ' || FLOOR(MAX(G.AMT)) " & _
                                                                  "FROM TLLOG L, GLTRAN G WHERE L.TXNUM = '" & v_xmlReply.GetAttribute("TXNUM") & "' AND G.TXNUM = L.TXNUM"))
         Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
-        v_xmlReply = Send("1121", "03", "0001000021", "10", "300000")
+        v_xmlReply = Send("1121", "03", "0001000091", "10", "300000")
         Assert.Equal({"0", "2", "0", ""}, {"ERRCODE", "NOSUBMIT", "LATE", "TXNUM"}.Select(Function(a) v_xmlReply.GetAttribute(a)))
-        Assert.Equal({"Tran Thi Binh", "45 Le Loi, TP Ho Chi Minh"}, {"custname", "address"}.Select(Function(a) v_xmlReply.SelectSingleNode("printinfo/entry[@fldname='03']/@" & a).Value))
-        Assert.Equal("D 0001000021 300000|C 1011000001 300000", String.Join("|", v_xmlReply.SelectNodes("postmap/entry").Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("dorc") & " " & e.GetAttribute("acctno") & " " & e.InnerText)))
+        Assert.Equal({"Pham Thi Dung", "7 Hang Bac, Ha Noi"}, {"custname", "address"}.Select(Function(a) v_xmlReply.SelectSingleNode("printinfo/entry[@fldname='03']/@" & a).Value))
+        Assert.Equal("D 0001000091 300000|C 1011000001 300000", String.Join("|", v_xmlReply.SelectNodes("postmap/entry").Cast(Of XmlElement)().Select(Function(e) e.GetAttribute("dorc") & " " & e.GetAttribute("acctno") & " " & e.InnerText)))
         Assert.Equal(v_strCount, Logged("SELECT COUNT(*) FROM TLLOG"))
         v_xmlReply = Resend(v_xmlReply.OwnerDocument.OuterXml)
         Assert.Equal("1121", Logged("SELECT TLTXCD FROM TLLOG WHERE TXNUM = '" & v_xmlReply.GetAttribute("TXNUM") & "'"))
-        Assert.Equal({"-1", "No transaction 9999"}, {"ERRCODE", "EN_ERRMSG"}.Select(Function(a) Send("9999", "03", "0001000011").GetAttribute(a)))
+        Assert.Equal({"-1", "No transaction 9999"}, {"ERRCODE", "EN_ERRMSG"}.Select(Function(a) Send("9999", "03", "0001000091").GetAttribute(a)))
         Assert.Equal("No record 0009999999", Send("1121", "03", "0009999999", "10", "1").GetAttribute("EN_ERRMSG"))
         Assert.Equal(CStr(CInt(v_strCount) + 1), Logged("SELECT COUNT(*) FROM TLLOG"))
     End Sub

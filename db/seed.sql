@@ -261,3 +261,29 @@ INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, 
 INSERT INTO AFTYPE (ACTYPE, TYPENAME, EN_TYPENAME, CAREBY) VALUES
   ('0001', 'Tai khoan thuong', 'Normal account', NULL),
   ('0002', 'Tai khoan ky quy', 'Margin account', '0001');
+
+-- issue 7
+-- The voucher: the branch and teller it names, the branch's report settings (no DIRRPTFILES:
+-- the forms are in REPORTS beside the program), and 1123, a cash deposit whose form is
+-- REPORTS/V1123.rpt (formula fields named by PDEFNAME). 1121's form C1121 is not shipped.
+INSERT INTO BRGRP (BRID, BRNAME) VALUES ('0001', 'Chi nhanh Ha Noi');
+INSERT INTO TLPROFILES (TLID, TLFULLNAME) VALUES ('0001', 'Nguyen Van An');
+INSERT INTO SYSVAR (GRNAME, VARNAME, VARVALUE, VARDESC, EN_VARDESC) VALUES
+  ('SYSTEM', 'BRNAME', 'Cong ty Chung khoan - Chi nhanh Ha Noi', 'Ten chi nhanh', 'Branch name'),
+  ('SYSTEM', 'BRADDRESS', '12 Ly Thai To, Ha Noi', 'Dia chi chi nhanh', 'Branch address'),
+  ('SYSTEM', 'BRPHONEFAX', '024 3825 0000 / 024 3825 0001', 'Dien thoai / fax', 'Phone / fax'),
+  ('SYSTEM', 'HEADOFFICE', '1 Trang Tien, Ha Noi', 'Tru so chinh', 'Head office'),
+  ('SYSTEM', 'DEALINGCUSTODYCD', '022C', 'Ma luu ky giao dich', 'Dealing custody code');
+INSERT INTO TLTX (TLTXCD, TXDESC, EN_TXDESC, MODCODE, DIRECT, CHAIN, ACCTENTRY, BKDATE, BGCOLOR, VOUCHERID, MSG_ACCT, CCYCD, CONFIRM) VALUES
+  ('1123', 'Nop tien mat co phieu thu', 'Cash deposit with a voucher', 'TL', 'Y', 'N', 'N', 'N', 0, 'V1123', '03', '##', 'N');
+UPDATE TLTX SET VOUCHERID = 'C1121' WHERE TLTXCD = '1121';
+INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, ODRNUM, FLDTYPE, CTLTYPE, DATATYPE,
+                       FLDMASK, FLDFORMAT, FLDLEN, DISABLE, MANDATORY, SEARCHCODE, SRMODCODE, PDEFNAME) VALUES
+  ('TL', '1123', '03', 'ACCTNO', 'So tai khoan', 'Account number', 1, 'T', 'T', 'C', NULL, NULL, 10, 'N', 'Y', 'ACCTX', 'SA', 'P_ACCTNO'),
+  ('TL', '1123', '10', 'AMT', 'So tien', 'Amount', 2, 'M', 'M', 'N', '#,##0', '#,##0', 20, 'N', 'Y', NULL, NULL, 'P_AMT'),
+  ('TL', '1123', '30', 'DESC', 'Dien giai', 'Description', 3, 'T', 'T', 'C', NULL, NULL, 100, 'N', 'N', NULL, NULL, 'P_DESC');
+INSERT INTO FLDVAL (OBJNAME, FLDNAME, ODRNUM, VALTYPE, OPERATOR, VALEXP, ERRMSG, EN_ERRMSG, CHKLEV) VALUES
+  ('1123', '10', 1, 'V', '>>', '@0', 'So tien phai lon hon 0', 'The amount must be greater than 0', '0');
+INSERT INTO POSTMAP (TLTXCD, SUBTXNO, DORC, ACCTNO, CCYCD, AMTEXP) VALUES
+  ('1123', '1', 'D', '@1011000001', '@VND', '10'),
+  ('1123', '1', 'C', '03', '@VND', '10');

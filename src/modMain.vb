@@ -3,7 +3,7 @@ Imports System.Configuration
 ''' <summary>
 ''' Starts the screen that the command line names, with the settings of App.config:
 ''' "replicate" or "replicate recovery"; "master MOD.OBJ add", or "master MOD.OBJ edit|view|approve KEY";
-''' "transact" (an empty code box) or "transact CODE".
+''' "transact" (an empty code box), "transact CODE" or "transact view DD/MM/YYYY TXNUM".
 ''' </summary>
 Public Module modMain
     Public Sub Main(ByVal pv_arrArgs() As String)
@@ -49,11 +49,17 @@ Public Module modMain
                 v_frmTransact.TellerId = ConfigurationManager.AppSettings("TellerId")
                 v_frmTransact.LocalObject = "N"
                 v_frmTransact.BusDate = Inquiry("SELECT VARVALUE FROM SYSVAR WHERE VARNAME = 'CURRDATE' AND GRNAME = 'SYSTEM'")("VARVALUE")
+                If LCase(Arg(pv_arrArgs, 1)) = "view" Then
+                    ' A posted transaction, by its date and number, shown as the screen loads.
+                    v_frmTransact.TxDate = Arg(pv_arrArgs, 2)
+                    v_frmTransact.TxNum = Arg(pv_arrArgs, 3)
+                    Return v_frmTransact
+                End If
                 v_frmTransact.mskTransCode.Text = Arg(pv_arrArgs, 1)
                 v_frmTransact.AutoSubmitWhenExecute = (Arg(pv_arrArgs, 1) <> String.Empty)
                 Return v_frmTransact
         End Select
-        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY | transact [CODE]")
+        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY | transact [CODE] | transact view DD/MM/YYYY TXNUM")
     End Function
 
     ''' <summary>The first row of the query's reply, by column name.</summary>

@@ -236,6 +236,8 @@ Public Module AppServer
                             v_xmlEntry.InnerText = CType(v_objValue, DateTime).ToString("dd/MM/yyyy")
                         Else
                             v_xmlEntry.SetAttribute("fldtype", IIf(IsNumeric(v_objValue) AndAlso Not TypeOf v_objValue Is String, "N", "C"))
+                            ' Numbers as Oracle prints them: no trailing zeros after the point.
+                            If TypeOf v_objValue Is Decimal Then v_objValue = CDec(v_objValue).ToString("0.############################", Globalization.CultureInfo.InvariantCulture)
                             v_xmlEntry.InnerText = Convert.ToString(v_objValue, Globalization.CultureInfo.InvariantCulture)
                         End If
                         v_xmlRow.AppendChild(v_xmlEntry)

@@ -10,7 +10,7 @@ Public Class DialogTests
                           v_lstRows = Pick(v_dlg, "uu dai")
                           v_strPicked = CType(v_dlg, AppCore.frmSearch).ReturnValue
                       End Sub)
-            Assert.Equal({"BRKSTD|Phi moi gioi chuan|0.2500", "BRKVIP|Phi moi gioi uu dai|0.1500"}, v_lstRows)
+            Assert.Equal({"BRKSTD|Phi moi gioi chuan|0.25", "BRKVIP|Phi moi gioi uu dai|0.15"}, v_lstRows)
             Assert.Equal("BRKVIP", v_strPicked)
         End Using
     End Sub

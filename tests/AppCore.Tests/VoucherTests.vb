@@ -45,7 +45,7 @@ Public Class VoucherTests
             End Using
             For Each v_strLine As String In {"Cong ty Chung khoan - Chi nhanh Ha Noi", "12 Ly Thai To, Ha Noi  Tel/Fax: 024 3825 0000 / 024 3825 0001", _
                                              "No.: " & v_strTxNum & " ", "Date: 14/12/2026", "Branch: Chi nhanh Ha Noi", "Account: 0001000091", _
-                                             "Amount: 2500000.0000", "In words: Hai triệu năm trăm nghìn đồng", "Description: Nop tien hoc phi", _
+                                             "Amount: 2500000", "In words: Hai triệu năm trăm nghìn đồng", "Description: Nop tien hoc phi", _
                                              "Ngày 14 tháng 12 năm 2026", "Teller: Nguyen Van An (0001)"}
                 Assert.Contains(v_strLine, v_strReport)
             Next

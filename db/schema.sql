@@ -373,3 +373,18 @@ CREATE TABLE AFTYPE (
   EN_TYPENAME VARCHAR(250),
   CAREBY VARCHAR(10)
 );
+
+-- issue 5
+-- An inquiry, history or schedule transaction answers with the rows of its query (parameters
+-- @F<field code> take the message's field values).
+ALTER TABLE TLTX ADD INQSQL VARCHAR(2000);
+
+-- Clearing schedule (8873): DUETYPE RM/SM receive/send money, RS/SS receive/send securities.
+CREATE TABLE CLRSCHD (
+  AUTOID INT NOT NULL PRIMARY KEY,
+  DUETYPE VARCHAR(2) NOT NULL,
+  ACCTNO VARCHAR(10) NOT NULL,
+  AMT DECIMAL(20,0) DEFAULT 0,
+  DUEDATE DATE NOT NULL,
+  STATUS VARCHAR(1) DEFAULT 'P'
+);

@@ -261,3 +261,45 @@ INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, 
 INSERT INTO AFTYPE (ACTYPE, TYPENAME, EN_TYPENAME, CAREBY) VALUES
   ('0001', 'Tai khoan thuong', 'Normal account', NULL),
   ('0002', 'Tai khoan ky quy', 'Margin account', '0001');
+
+-- issue 5
+-- 1130 manual entries (Entries button), 1171 account inquiry (its row offers 1123), 1172 account history, 8873 clearing schedule (its
+-- rows open 8821-8824 by DUETYPE); 1123 withdrawal by the holder or a linked person (F9 on 03).
+INSERT INTO TLTX (TLTXCD, TXDESC, EN_TXDESC, MODCODE, DIRECT, CHAIN, MSG_ACCT, CCYCD, CONFIRM, INQSQL) VALUES
+  ('1171', 'Tra cuu tai khoan', 'Account inquiry', 'TL', 'Y', 'N', '03', '##', 'N',
+   'SELECT A.ACCTNO, C.FULLNAME CUSTNAME, A.CCYCD, A.BALANCE, ''1123'' TLTXCD FROM CUSTACCTX A, CUSTOMERX C WHERE C.CUSTID = A.CUSTID AND A.ACCTNO = @F03'),
+  ('1172', 'Lich su giao dich tai khoan', 'Account history', 'TL', 'Y', 'N', '03', '##', 'N',
+   'SELECT TXNUM, TXDATE, DORC, CCYCD, AMT FROM GLTRAN WHERE ACCTNO = @F03 ORDER BY TXDATE, TXNUM'),
+  ('8873', 'Lich thanh toan bu tru', 'Clearing schedule', 'TL', 'Y', 'N', NULL, '##', 'N',
+   'SELECT AUTOID, DUETYPE, ACCTNO, AMT, DUEDATE FROM CLRSCHD WHERE DUEDATE <= TO_DATE(@F11, ''dd/MM/yyyy'') AND STATUS = ''P'' ORDER BY AUTOID'),
+  ('1123', 'Rut tien mat theo uy quyen', 'Cash withdrawal by a holder or linked person', 'TL', 'N', 'Y', '03', '##', 'N', NULL),
+  ('1130', 'Hach toan thu cong', 'Manual entries', 'TL', 'Y', 'N', NULL, '##', 'N', NULL),
+  ('8821', 'Thanh toan tien', 'Money paid out', 'TL', 'N', 'Y', '03', '##', 'N', NULL),
+  ('8822', 'Nhan tien', 'Money received', 'TL', 'N', 'Y', '03', '##', 'N', NULL),
+  ('8823', 'Giao chung khoan', 'Securities delivered', 'TL', 'N', 'Y', '03', '##', 'N', NULL),
+  ('8824', 'Nhan chung khoan', 'Securities received', 'TL', 'N', 'Y', '03', '##', 'N', NULL);
+INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, ODRNUM, FLDTYPE, CTLTYPE, DATATYPE,
+                       FLDMASK, FLDFORMAT, FLDLEN, DEFVAL, DISABLE, MANDATORY, SEARCHCODE, SRMODCODE, LCHK, LOOKUPNAME, CHAINNAME) VALUES
+  ('TL', '1171', '03', 'ACCTNO', 'So tai khoan', 'Account number', 1, 'T', 'T', 'C', NULL, NULL, 10, NULL, 'N', 'Y', 'ACCTX', 'SA', 'N', NULL, NULL),
+  ('TL', '1171', '04', 'TLTXCD', 'Giao dich tiep theo', 'Next transaction', 2, 'T', 'T', 'C', NULL, NULL, 4, NULL, 'N', 'N', NULL, NULL, 'N', NULL, NULL),
+  ('TL', '1130', '30', 'DESC', 'Dien giai', 'Description', 1, 'T', 'T', 'C', NULL, NULL, 100, NULL, 'N', 'N', NULL, NULL, 'N', NULL, NULL),
+  ('TL', '1172', '03', 'ACCTNO', 'So tai khoan', 'Account number', 1, 'T', 'T', 'C', NULL, NULL, 10, NULL, 'N', 'Y', 'ACCTX', 'SA', 'N', NULL, NULL),
+  ('TL', '8873', '11', 'DUEDATE', 'Den ngay', 'Due by', 1, 'M', 'M', 'D', '99/99/9999', 'dd/MM/yyyy', 10, '<$BUSDATE>', 'N', 'Y', NULL, NULL, 'N', NULL, NULL),
+  ('TL', '1123', '03', 'ACCTNO', 'So tai khoan', 'Account number', 1, 'T', 'T', 'C', NULL, NULL, 10, NULL, 'N', 'Y', NULL, NULL, 'Y', NULL, 'ACCTNO'),
+  ('TL', '1123', '31', 'FULLNAME', 'Nguoi nhan tien', 'Paid to', 2, 'T', 'T', 'C', NULL, NULL, 50, NULL, 'N', 'Y', NULL, NULL, 'N', '03FULLNAME', 'CUSTNAME'),
+  ('TL', '1123', '33', 'LICENSE', 'So giay to', 'ID number', 3, 'T', 'T', 'C', NULL, NULL, 12, NULL, 'N', 'N', NULL, NULL, 'N', '03LICENSE', NULL),
+  ('TL', '1123', '34', 'CUSTID', 'Ma khach hang', 'Customer ID', 4, 'T', 'T', 'C', NULL, NULL, 10, NULL, 'Y', 'N', NULL, NULL, 'N', '03CUSTID', NULL),
+  ('TL', '1123', '10', 'AMT', 'So tien', 'Amount', 5, 'M', 'M', 'N', '#,##0', '#,##0', 20, NULL, 'N', 'Y', NULL, NULL, 'N', NULL, NULL);
+INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, ODRNUM, FLDTYPE, CTLTYPE, DATATYPE, FLDMASK, FLDFORMAT, FLDLEN, DISABLE, CHAINNAME)
+  SELECT 'TL', T.TLTXCD, F.* FROM TLTX T, (
+    SELECT '01' FLDNAME, 'AUTOID' DEFNAME, 'So lich' CAPTION, 'Schedule number' EN_CAPTION, 1 ODRNUM, 'T' FLDTYPE, 'T' CTLTYPE, 'C' DATATYPE, NULL FLDMASK, NULL FLDFORMAT, 10 FLDLEN, 'Y' DISABLE, 'AUTOID' CHAINNAME FROM DUAL
+    UNION ALL SELECT '03', 'ACCTNO', 'So tai khoan', 'Account number', 2, 'T', 'T', 'C', NULL, NULL, 10, 'N', 'ACCTNO' FROM DUAL
+    UNION ALL SELECT '10', 'AMT', 'So tien', 'Amount', 3, 'M', 'M', 'N', '#,##0', '#,##0', 20, 'N', 'AMT' FROM DUAL) F
+  WHERE T.TLTXCD BETWEEN '8821' AND '8824';
+UPDATE TLTX SET ACCTENTRY = 'Y' WHERE TLTXCD = '1130';
+INSERT INTO CLRSCHD (AUTOID, DUETYPE, ACCTNO, AMT, DUEDATE, STATUS) VALUES
+  (1, 'RM', '0001000011', 5000000, DATE '2026-12-14', 'P'), (2, 'SM', '0001000021', 3000000, DATE '2026-12-14', 'P'),
+  (3, 'RS', '0001000012', 100, DATE '2026-12-11', 'P'), (4, 'SS', '0001000031', 200, DATE '2026-12-14', 'P'),
+  (5, 'SS', '0001000011', 300, DATE '2026-12-15', 'P');
+INSERT INTO GLTRAN (TXNUM, TXDATE, SUBTXNO, DORC, CCYCD, ACCTNO, AMT) VALUES
+  ('0001000901', DATE '2026-12-10', '1', 'C', 'USD', '0001000012', 700), ('0001000902', DATE '2026-12-11', '1', 'D', 'USD', '0001000012', 250);

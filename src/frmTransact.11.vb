@@ -479,7 +479,7 @@ Partial Public Class frmTransact
                             v_xmlElement = v_xmlDocument.CreateElement(1, "ObjData", "")
                             For j = 0 To xmlNodes.Item(i).ChildNodes.Count - 1
                                 v_xmlChildNodeEntry = xmlNodes.Item(i).ChildNodes(j)
-                                v_xmlNodeEntry = v_xmlDocument.CreateNode(XmlNodeType.Element, "entry", "")
+                                v_xmlNodeEntry = v_xmlDocument.CreateNode(XmlNodeType.Element, "Entry", "")
                                 v_xmlAttributeFldName = v_xmlDocument.CreateAttribute("fldname")
                                 ' Each source entry must carry fldname, fldtype and oldval
                                 ' attributes. A missing one makes .Value fail, and the handler

@@ -257,6 +257,7 @@ Public Module AppServer
         Dim v_strConfirm As String = Scalar("SELECT NVL(CONFIRM, 'N') FROM TLTX WHERE TLTXCD = @TLTXCD", New MySqlParameter("@TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")))
         If v_strConfirm = String.Empty Then Throw New ArgumentException("No transaction " & pv_xmlRoot.GetAttribute("TLTXCD"))
         If pv_xmlRoot.SelectSingleNode("postmap") Is Nothing Then AddPostmap(pv_xmlRoot)
+        AddInquiryRows(pv_xmlRoot, Scalar("SELECT INQSQL FROM TLTX WHERE TLTXCD = @TLTXCD", New MySqlParameter("@TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD"))))
         pv_xmlRoot.SetAttribute("TXDATE", Scalar("SELECT VARVALUE FROM SYSVAR WHERE GRNAME = 'SYSTEM' AND VARNAME = 'CURRDATE'"))
         pv_xmlRoot.SetAttribute("LATE", "0")
         If v_strConfirm = "Y" AndAlso pv_xmlRoot.GetAttribute("NOSUBMIT") <> "2" Then
@@ -266,6 +267,20 @@ Public Module AppServer
             Commit(pv_xmlRoot)
             pv_xmlRoot.SetAttribute("NOSUBMIT", "0")
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The rows an inquiry, history or schedule transaction answers with: the query its TLTX.INQSQL
+    ''' holds, with the message's fields as parameters @F&lt;field code&gt;; each entry keeps its value as
+    ''' oldval too (what a chained transaction copies).
+    ''' </summary>
+    Private Sub AddInquiryRows(ByVal pv_xmlRoot As XmlElement, ByVal pv_strSQL As String)
+        If pv_strSQL = String.Empty Then Exit Sub
+        AddRows(pv_xmlRoot.OwnerDocument, pv_strSQL, pv_xmlRoot.SelectNodes("fields/entry").Cast(Of XmlElement)() _
+                .Select(Function(e) New MySqlParameter("@F" & e.GetAttribute("fldname"), e.InnerText)).ToArray())
+        For Each v_xmlEntry As XmlElement In pv_xmlRoot.SelectNodes("ObjData/Entry")
+            v_xmlEntry.SetAttribute("oldval", v_xmlEntry.InnerText)
+        Next
     End Sub
 
     ''' <summary>Keeps the transaction, under the next TXNUM of the branch (BRID and six digits).</summary>

@@ -69,7 +69,7 @@ Public Class TransactTests
             Dim v_lstRows As List(Of String) = Nothing
             Find(Of Control)(v_frm, "mskTransCode").Focus()
             Answering(Sub() KeyUp(v_frm, Keys.F5), Sub(dlg) v_lstRows = Pick(dlg, "withdrawal"))
-            Assert.Equal({"1120|Cash deposit to an account", "1121|Cash withdrawal from an account", "1122|Custody code of an account"}, v_lstRows)
+            Assert.Equal({"1120|Cash deposit to an account", "1121|Cash withdrawal from an account", "1122|Custody code of an account", "1130|Manual entries", "1171|Account inquiry", "1172|Account history", "8873|Clearing schedule"}, v_lstRows)
             Assert.Equal("1121", Find(Of Control)(v_frm, "mskTransCode").Text)
             Answering(Sub() KeyDown(v_frm, Keys.Enter))
             Assert.Equal("Cash withdrawal from an account", Find(Of Label)(v_frm, "lblTransCaption").Text)

@@ -373,3 +373,26 @@ CREATE TABLE AFTYPE (
   EN_TYPENAME VARCHAR(250),
   CAREBY VARCHAR(10)
 );
+
+-- issue 6
+-- The approval of a kept transaction: the sign-offs it needs (OVRRQD, "@00" an officer's) and
+-- the reason of a reject or refuse.
+ALTER TABLE TLLOG ADD (OVRRQD VARCHAR(20) DEFAULT '' NOT NULL, CHKID VARCHAR(4), RJDESC VARCHAR(500));
+-- A field's number is 0, not NULL, when its value is text (ViewMessage takes a nonzero NVALUE).
+ALTER TABLE TLLOGFLD MODIFY NVALUE DECIMAL(30,4) DEFAULT 0 NOT NULL;
+-- The log of the days before the business date (ViewMessage reads them for another day).
+CREATE TABLE TLLOGALL LIKE TLLOG;
+CREATE TABLE TLLOGFLDALL LIKE TLLOGFLD;
+CREATE TABLE GLTRANA LIKE GLTRAN;
+-- Tellers (a transaction whose amount is over TLLIMIT waits for approval) and branches.
+CREATE TABLE TLPROFILES (
+  TLID VARCHAR(4) NOT NULL PRIMARY KEY,
+  TLNAME VARCHAR(50),
+  TLFULLNAME VARCHAR(250),
+  BRID VARCHAR(4),
+  TLLIMIT DECIMAL(20,2)
+);
+CREATE TABLE BRGRP (
+  BRID VARCHAR(4) NOT NULL PRIMARY KEY,
+  BRNAME VARCHAR(250)
+);

@@ -261,3 +261,21 @@ INSERT INTO FLDMASTER (MODCODE, OBJNAME, FLDNAME, DEFNAME, CAPTION, EN_CAPTION, 
 INSERT INTO AFTYPE (ACTYPE, TYPENAME, EN_TYPENAME, CAREBY) VALUES
   ('0001', 'Tai khoan thuong', 'Normal account', NULL),
   ('0002', 'Tai khoan ky quy', 'Margin account', '0001');
+
+-- issue 6
+-- Teller 0001 may post up to 100,000,000 alone; a larger amount waits for an officer's approval.
+INSERT INTO TLPROFILES (TLID, TLNAME, TLFULLNAME, BRID, TLLIMIT) VALUES
+  ('0001', 'an.nv', 'Nguyen Van An', '0001', 100000000),
+  ('0002', 'binh.tt', 'Tran Thi Binh', '0001', 5000000000);
+INSERT INTO BRGRP (BRID, BRNAME) VALUES ('0001', 'Chi nhanh Ha Noi');
+-- A cash deposit of the day before, completed and approved (the log of past days).
+INSERT INTO TLLOGALL (TXNUM, TXDATE, TLTXCD, BRID, TLID, OFFID, TXSTATUS, BUSDATE, TXDESC, OVRRQD, CHKTIME) VALUES
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '1120', '0001', '0001', '0002', '1', TO_DATE('11/12/2026', 'dd/MM/yyyy'), 'Nop tien', '@00', '10:15:00');
+INSERT INTO TLLOGFLDALL (TXNUM, TXDATE, FLDCD, NVALUE, CVALUE) VALUES
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '03', 0, '0001000001'),
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '05', 0, 'VND'),
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '10', 250000000, NULL),
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '30', 0, 'Nop tien');
+INSERT INTO GLTRANA (TXNUM, TXDATE, SUBTXNO, DORC, CCYCD, ACCTNO, AMT) VALUES
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '1', 'D', 'VND', '1011000001', 250000000),
+  ('0001000900', TO_DATE('11/12/2026', 'dd/MM/yyyy'), '1', 'C', 'VND', '0001000001', 250000000);

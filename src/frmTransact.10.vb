@@ -66,6 +66,7 @@ Partial Public Class frmTransact
             frmNextTran.TxNum = strTxnum
             frmNextTran.BranchId = BranchId
             frmNextTran.TellerId = TellerId
+            frmNextTran.BusDate = BusDate
             ' It is modal, so this call returns only after the next transaction form is closed.
             frmNextTran.ShowDialog()
         Else

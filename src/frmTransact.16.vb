@@ -18,6 +18,9 @@ Partial Public Class frmTransact
             ResetScreen(True)
             If TxDate.Length > 0 AndAlso TxNum.Length > 0 Then
                 ViewMessage(TxDate, TxNum)
+                ' A viewed transaction is not entered: it has no entry rules (FLDVAL), and its
+                ' fields, checked again as the form closes, meet none.
+                mv_arrObjFldVals = New CFieldVal() {}
             End If
         Catch ex As Exception
             LogError.Write("Error source: AppCore.frmTransact.InitDialog" & vbNewLine & "Error message: " & ex.Message, EventLogEntryType.Error)

@@ -3,7 +3,8 @@ Imports System.Configuration
 ''' <summary>
 ''' Starts the screen that the command line names, with the settings of App.config:
 ''' "replicate" or "replicate recovery"; "master MOD.OBJ add", or "master MOD.OBJ edit|view|approve KEY";
-''' "transact" (an empty code box) or "transact CODE".
+''' "transact" (an empty code box) or "transact CODE"; "transact view DD/MM/YYYY TXNUM" (a posted
+''' transaction, read-only) or "transact next" (the newest transaction waiting for approval).
 ''' </summary>
 Public Module modMain
     Public Sub Main(ByVal pv_arrArgs() As String)
@@ -49,11 +50,25 @@ Public Module modMain
                 v_frmTransact.TellerId = ConfigurationManager.AppSettings("TellerId")
                 v_frmTransact.LocalObject = "N"
                 v_frmTransact.BusDate = Inquiry("SELECT VARVALUE FROM SYSVAR WHERE VARNAME = 'CURRDATE' AND GRNAME = 'SYSTEM'")("VARVALUE")
-                v_frmTransact.mskTransCode.Text = Arg(pv_arrArgs, 1)
-                v_frmTransact.AutoSubmitWhenExecute = (Arg(pv_arrArgs, 1) <> String.Empty)
+                Select Case LCase(Arg(pv_arrArgs, 1))
+                    Case "view"
+                        ' As a transaction list opens one: the screen shows it as it loads.
+                        v_frmTransact.TxDate = Arg(pv_arrArgs, 2)
+                        v_frmTransact.TxNum = Arg(pv_arrArgs, 3)
+                    Case "next"
+                        ' As the approver's menu asks for it: the next one opens over this screen,
+                        ' which closes with it.
+                        AddHandler v_frmTransact.Shown, Sub()
+                                                            v_frmTransact.ShowNextTran()
+                                                            v_frmTransact.Close()
+                                                        End Sub
+                    Case Else
+                        v_frmTransact.mskTransCode.Text = Arg(pv_arrArgs, 1)
+                        v_frmTransact.AutoSubmitWhenExecute = (Arg(pv_arrArgs, 1) <> String.Empty)
+                End Select
                 Return v_frmTransact
         End Select
-        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY | transact [CODE]")
+        Throw New ArgumentException("Usage: AppCore.exe replicate [recovery] | master MOD.OBJ add | master MOD.OBJ edit|view|approve KEY | transact [CODE | view DD/MM/YYYY TXNUM | next]")
     End Function
 
     ''' <summary>The first row of the query's reply, by column name.</summary>

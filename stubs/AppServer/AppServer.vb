@@ -77,6 +77,10 @@ Public Module AppServer
                     Record("RecoveryBranch " & v_xmlRoot.GetAttribute("BRID"))
                 Case "TRANSACT:"
                     Transact(v_xmlRoot)
+                Case "INQUIRY:GetMessage"
+                    GetMessage(v_xmlRoot)
+                Case "INQUIRY:ApproveMessage", "INQUIRY:ApproveDeleteMessage", "INQUIRY:RejectMessage", "INQUIRY:RefuseMessage"
+                    Authorize(v_xmlRoot)
                 Case "INQUIRY:BankHoldDirect"
                     Record("BankHoldDirect " & v_xmlRoot.GetAttribute("BRID") & " " & v_xmlRoot.GetAttribute("TLID"))
                 Case "INQUIRY:GetBankBalance"
@@ -89,7 +93,8 @@ Public Module AppServer
                 Case Else
                     Throw New NotSupportedException("The server does not serve " & v_xmlRoot.GetAttribute("OBJNAME") & " " & v_strAction)
             End Select
-            v_xmlRoot.SetAttribute("ERRCODE", "0")
+            ' A transaction kept to wait for approval is accepted with the code of a held one (REASON).
+            v_xmlRoot.SetAttribute("ERRCODE", If(v_strAction = "TRANSACT:" AndAlso v_xmlRoot.GetAttribute("TXSTATUS") = "4", "-100010", "0"))
         Catch ex As Exception
             v_xmlRoot.SetAttribute("ERRCODE", "-1")
             v_xmlRoot.SetAttribute("ERRSOURCE", v_xmlRoot.GetAttribute("OBJNAME"))
@@ -190,12 +195,13 @@ Public Module AppServer
         Return v_strValue
     End Function
 
-    Private Sub Execute(ByVal pv_strSQL As String, ByVal ParamArray pv_arrParameters() As MySqlParameter)
+    ''' <summary>Runs the statement; returns the number of rows it matched.</summary>
+    Private Function Execute(ByVal pv_strSQL As String, ByVal ParamArray pv_arrParameters() As MySqlParameter) As Integer
         Using v_connection As MySqlConnection = Connect(), v_command As New MySqlCommand(pv_strSQL, v_connection)
             v_command.Parameters.AddRange(pv_arrParameters)
-            v_command.ExecuteNonQuery()
+            Return v_command.ExecuteNonQuery()
         End Using
-    End Sub
+    End Function
 
     Private Function Scalar(ByVal pv_strSQL As String, ByVal ParamArray pv_arrParameters() As MySqlParameter) As String
         Using v_connection As MySqlConnection = Connect(), v_command As New MySqlCommand(pv_strSQL, v_connection)
@@ -268,18 +274,32 @@ Public Module AppServer
         End If
     End Sub
 
-    ''' <summary>Keeps the transaction, under the next TXNUM of the branch (BRID and six digits).</summary>
+    ''' <summary>
+    ''' Keeps the transaction, under the next TXNUM of the branch (BRID and six digits). One whose
+    ''' amount (the field named AMT) is over the teller's limit (TLPROFILES.TLLIMIT) waits for an
+    ''' officer's approval: TXSTATUS 4, OVRRQD @00, and REASON says so; any other is complete (1).
+    ''' </summary>
     Private Sub Commit(ByVal pv_xmlRoot As XmlElement)
         Dim v_datTxDate As Date = Date.ParseExact(pv_xmlRoot.GetAttribute("TXDATE"), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
         Dim v_strTxNum As String = pv_xmlRoot.GetAttribute("BRID") & Right("00000" & Scalar("SELECT NVL(MAX(AUTOID), 0) + 1 FROM TLLOG"), 6)
         Dim v_strBusDate As String = pv_xmlRoot.GetAttribute("BUSDATE")
         pv_xmlRoot.SetAttribute("TXNUM", v_strTxNum)
+        Dim v_xmlAmount As XmlElement = pv_xmlRoot.SelectSingleNode("fields/entry[@defname='AMT']")
+        Dim v_blnHeld As Boolean = v_xmlAmount IsNot Nothing AndAlso Scalar("SELECT COUNT(*) FROM TLPROFILES WHERE TLID = @TLID AND TLLIMIT < @AMT", _
+                                   New MySqlParameter("@TLID", pv_xmlRoot.GetAttribute("TLID")), New MySqlParameter("@AMT", ValueOf(v_xmlAmount))) <> "0"
+        pv_xmlRoot.SetAttribute("TXSTATUS", If(v_blnHeld, "4", "1"))
+        pv_xmlRoot.SetAttribute("OVRRQD", If(v_blnHeld, "@00", String.Empty))
+        If v_blnHeld Then
+            pv_xmlRoot.SetAttribute("REASON", "Giao dich " & v_strTxNum & " vuot han muc cua giao dich vien, cho duyet")
+            pv_xmlRoot.SetAttribute("EN_REASON", "Transaction " & v_strTxNum & " is over the teller's limit and waits for approval")
+        End If
         Insert("TLLOG", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"TLTXCD", pv_xmlRoot.GetAttribute("TLTXCD")}, _
-               {"BRID", pv_xmlRoot.GetAttribute("BRID")}, {"TLID", pv_xmlRoot.GetAttribute("TLID")}, {"TXSTATUS", "1"}, _
+               {"BRID", pv_xmlRoot.GetAttribute("BRID")}, {"TLID", pv_xmlRoot.GetAttribute("TLID")}, {"TXSTATUS", pv_xmlRoot.GetAttribute("TXSTATUS")}, _
+               {"OVRRQD", pv_xmlRoot.GetAttribute("OVRRQD")}, _
                {"BUSDATE", If(v_strBusDate = String.Empty, v_datTxDate, DateValueOf(v_strBusDate))}, {"TXDESC", FieldValue(pv_xmlRoot, "DESC", "defname")}})
         For Each v_xmlEntry As XmlElement In pv_xmlRoot.SelectNodes("fields/entry")
             Insert("TLLOGFLD", New Dictionary(Of String, Object) From {{"TXNUM", v_strTxNum}, {"TXDATE", v_datTxDate}, {"FLDCD", v_xmlEntry.GetAttribute("fldname")}, _
-                   {If(v_xmlEntry.GetAttribute("fldtype") = "N", "NVALUE", "CVALUE"), If(v_xmlEntry.GetAttribute("fldtype") = "N", ValueOf(v_xmlEntry), v_xmlEntry.InnerText)}})
+                   {If(v_xmlEntry.GetAttribute("fldtype") = "N", "NVALUE", "CVALUE"), If(v_xmlEntry.GetAttribute("fldtype") = "N", Val(Replace(v_xmlEntry.InnerText, ",", "")), v_xmlEntry.InnerText)}})
         Next
         ' Each section's entries go to its table, an attribute a column; a posting's text is its amount.
         For Each v_arrSection() As String In {New String() {"postmap", "GLTRAN", "AMT"}, New String() {"vatvoucher", "VATTRAN", ""}, New String() {"mitran", "MITRAN", ""}}
@@ -292,6 +312,44 @@ Public Module AppServer
                 Insert(v_arrSection(1), v_dicData)
             Next
         Next
+    End Sub
+
+    ''' <summary>
+    ''' GetMessage: the status of the kept transaction TXNUM (REFERENCE) of TXDATE, as root attributes
+    ''' STATUS, OVRRQD, CHKID, OFFID, DELTD (and TLTXCD); an unknown one is an error.
+    ''' </summary>
+    Private Sub GetMessage(ByVal pv_xmlRoot As XmlElement)
+        Dim v_xmlRows As XmlNodeList = Rows("SELECT TLTXCD, TXSTATUS STATUS, OVRRQD, CHKID, OFFID, DELTD FROM TLLOG WHERE TXNUM = @TXNUM AND TXDATE = @TXDATE", _
+                                            New MySqlParameter("@TXNUM", pv_xmlRoot.GetAttribute("REFERENCE")), New MySqlParameter("@TXDATE", DateValueOf(pv_xmlRoot.GetAttribute("TXDATE"))))
+        If v_xmlRows.Count = 0 Then Throw New ArgumentException("No transaction " & pv_xmlRoot.GetAttribute("REFERENCE") & " of " & pv_xmlRoot.GetAttribute("TXDATE"))
+        For Each v_xmlColumn As XmlElement In v_xmlRows(0).ChildNodes
+            pv_xmlRoot.SetAttribute(v_xmlColumn.GetAttribute("fldname"), v_xmlColumn.InnerText)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The approver's decision on the kept transaction TXNUM (REFERENCE) of TXDATE: ApproveMessage,
+    ''' RejectMessage and RefuseMessage take one waiting for approval (4) to complete (1), rejected
+    ''' (7) or refused (8), with the reason (RESERVER) in RJDESC; ApproveDeleteMessage deletes a
+    ''' rejected one (DELTD Y). The approver (TLID) closes the open sign-off: OFFID for an
+    ''' officer's (@00), else CHKID. Any other transaction is an error.
+    ''' </summary>
+    Private Sub Authorize(ByVal pv_xmlRoot As XmlElement)
+        Dim v_strAction As String = pv_xmlRoot.GetAttribute("FUNCNAME")
+        Dim v_strFrom As String = If(v_strAction = "ApproveDeleteMessage", "7", "4")
+        Dim v_strTo As String = Choose(Array.IndexOf({"ApproveMessage", "RejectMessage", "RefuseMessage", "ApproveDeleteMessage"}, v_strAction) + 1, "1", "7", "8", "7")
+        Dim v_strReason As String = pv_xmlRoot.GetAttribute("RESERVER")
+        If Execute("UPDATE TLLOG SET TXSTATUS = @TO, DELTD = @DELTD, CHKTIME = @CHKTIME, RJDESC = NVL(@RJDESC, RJDESC), " & _
+                   "OFFID = CASE WHEN INSTR(OVRRQD, '@00') > 0 THEN @TLID ELSE OFFID END, CHKID = CASE WHEN INSTR(OVRRQD, '@00') > 0 THEN CHKID ELSE @TLID END " & _
+                   "WHERE TXNUM = @TXNUM AND TXDATE = @TXDATE AND TXSTATUS = @FROM AND DELTD <> 'Y'", _
+                   New MySqlParameter("@TO", v_strTo), New MySqlParameter("@DELTD", If(v_strFrom = "7", "Y", "N")), New MySqlParameter("@CHKTIME", Now.ToString("HH:mm:ss")), _
+                   New MySqlParameter("@RJDESC", If(v_strReason = String.Empty, DBNull.Value, v_strReason)), New MySqlParameter("@TLID", pv_xmlRoot.GetAttribute("TLID")), _
+                   New MySqlParameter("@TXNUM", pv_xmlRoot.GetAttribute("REFERENCE")), New MySqlParameter("@TXDATE", DateValueOf(pv_xmlRoot.GetAttribute("TXDATE"))), _
+                   New MySqlParameter("@FROM", v_strFrom)) = 0 Then
+            GetMessage(pv_xmlRoot)
+            Throw New InvalidOperationException("Transaction " & pv_xmlRoot.GetAttribute("REFERENCE") & " has status " & pv_xmlRoot.GetAttribute("STATUS") & _
+                                                If(pv_xmlRoot.GetAttribute("DELTD") = "Y", " (deleted)", String.Empty) & ": " & v_strAction & " does not apply")
+        End If
     End Sub
 
     ''' <summary>

@@ -308,7 +308,7 @@ CREATE TABLE TLLOGFLD (
   TXNUM VARCHAR(20) NOT NULL,
   TXDATE DATE NOT NULL,
   FLDCD VARCHAR(30) NOT NULL,
-  NVALUE DECIMAL(30,4) DEFAULT 0,           -- 0 for a text field: the view compares NVALUE with 0
+  NVALUE DECIMAL(30,4) DEFAULT 0 NOT NULL,  -- 0 for a text field: the view compares NVALUE with 0
   CVALUE VARCHAR(1000)
 );
 
@@ -374,16 +374,25 @@ CREATE TABLE AFTYPE (
   CAREBY VARCHAR(10)
 );
 
--- issue 7
--- The branches and the tellers a voucher names (frmTransact.PrintTransact: BRNAME, TLFULLNAME).
+-- issue 6 (and 7: a voucher names the branch and teller, BRNAME and TLFULLNAME)
+-- The approval of a kept transaction: the sign-offs it needs (OVRRQD, "@00" an officer's) and
+-- the reason of a reject or refuse.
+ALTER TABLE TLLOG ADD (OVRRQD VARCHAR(20) DEFAULT '' NOT NULL, CHKID VARCHAR(4), RJDESC VARCHAR(500));
+-- The log of the days before the business date (ViewMessage reads them for another day).
+CREATE TABLE TLLOGALL LIKE TLLOG;
+CREATE TABLE TLLOGFLDALL LIKE TLLOGFLD;
+CREATE TABLE GLTRANA LIKE GLTRAN;
+-- Tellers (a transaction whose amount is over TLLIMIT waits for approval) and branches.
+CREATE TABLE TLPROFILES (
+  TLID VARCHAR(4) NOT NULL PRIMARY KEY,
+  TLNAME VARCHAR(50),
+  TLFULLNAME VARCHAR(250),
+  BRID VARCHAR(4),
+  TLLIMIT DECIMAL(20,2)
+);
 CREATE TABLE BRGRP (
   BRID VARCHAR(4) NOT NULL PRIMARY KEY,
   BRNAME VARCHAR(250)
-);
-
-CREATE TABLE TLPROFILES (
-  TLID VARCHAR(4) NOT NULL PRIMARY KEY,
-  TLFULLNAME VARCHAR(250)
 );
 
 -- issue 5

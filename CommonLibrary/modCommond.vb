@@ -84,19 +84,18 @@ Public Module modCommond
                                   ByVal pv_strFEEAMT As String, ByVal pv_strVATAMT As String, ByVal pv_strREFTXNUM As String, _
                                   ByVal pv_strCCYCD As String, ByVal pv_strBACKDATE As String, ByVal pv_strNOSUBMIT As String, _
                                   ByVal pv_strLATE As String, ByVal pv_strDIRECT As String, ByVal pv_strONLINE As String, _
-                                  ByVal pv_strNOTE As String, ByVal pv_strBATCHNAME As String, _
-                                  Optional ByVal pv_strRESERVER As String = "") As String
+                                  ByVal pv_strNOTE As String, ByVal pv_strBATCHNAME As String) As String
         Dim v_xmlDocument As New XmlDocument
         Dim v_xmlRoot As XmlElement = v_xmlDocument.CreateElement("TransactMessage")
         Dim v_arrName() As String = {"MSGTYPE", "LOCAL", "TLTXCD", "BRID", "TLID", "IPADDRESS", "WSNAME", "TXDATE", "TXNUM", "TXSTATUS", _
                                      "DELTD", "BUSDATE", "TXTIME", "OFFID", "CHKID", "OFFTIME", "CHKTIME", "OVRRQD", "TXDESC", "MSGACCT", _
                                      "MSGAMT", "FEEAMT", "VATAMT", "REFTXNUM", "CCYCD", "BACKDATE", "NOSUBMIT", "LATE", "DIRECT", "ONLINE", _
-                                     "NOTE", "BATCHNAME", "RESERVER"}
+                                     "NOTE", "BATCHNAME"}
         Dim v_arrValue() As String = {pv_strMSGTYPE, pv_strLOCAL, pv_strTLTXCD, pv_strBRID, pv_strTLID, pv_strIPADDRESS, pv_strWSNAME, _
                                       pv_strTXDATE, pv_strTXNUM, pv_strTXSTATUS, pv_strDELTD, pv_strBUSDATE, pv_strTXTIME, pv_strOFFID, _
                                       pv_strCHKID, pv_strOFFTIME, pv_strCHKTIME, pv_strOVRRQD, pv_strTXDESC, pv_strMSGACCT, pv_strMSGAMT, _
                                       pv_strFEEAMT, pv_strVATAMT, pv_strREFTXNUM, pv_strCCYCD, pv_strBACKDATE, pv_strNOSUBMIT, pv_strLATE, _
-                                      pv_strDIRECT, pv_strONLINE, pv_strNOTE, pv_strBATCHNAME, pv_strRESERVER}
+                                      pv_strDIRECT, pv_strONLINE, pv_strNOTE, pv_strBATCHNAME}
         For i As Integer = 0 To v_arrName.Length - 1
             v_xmlRoot.SetAttribute(v_arrName(i), v_arrValue(i))
         Next

@@ -470,7 +470,7 @@ Partial Public Class frmTransact
                                                             WsName, "", "", _
                                                             "0", "N", "", _
                                                             "", "", "", "", "", _
-                                                            "", "", "", "", "", "", "", "", _
+                                                            "", "", "", "", "", "", "", _
                                                             "00", "N", "0", "0", _
                                                             "Y", "Y", "", "DAY")
                             v_xmlDocument.LoadXml(v_strMessageData)

@@ -297,10 +297,10 @@ Partial Public Class frmTransact
                         If Len(v_strCHAIN) = 0 Then
                             LoadScreen(v_strTLTXCD, True, False, v_strMessageData)
                             Me.ActiveControl = mskTransCode
-                            ' SendKeys.Send only queues the Tab and returns at once. The keystroke
-                            ' is handled after this method finishes, so it acts on whichever
-                            ' control has focus then, which is BUSDATE when that field exists.
-                            SendKeys.Send("{Tab}")
+                            ' The move to the next control is only queued. It runs after this
+                            ' method finishes, so it acts on whichever control has focus then,
+                            ' which is BUSDATE when that field exists.
+                            Me.BeginInvoke(New MethodInvoker(Sub() Me.SelectNextControl(Me.ActiveControl, True, True, True, True)))
                             If Not pnTransDetail.Controls("mskDataBUSDATE") Is Nothing Then
                                 Me.ActiveControl = pnTransDetail.Controls("mskDataBUSDATE")
                             End If

@@ -16,6 +16,7 @@ Partial Public Class frmTransact
 
 #Region "Object Inventory Event"
     Public Overridable Sub v_cboData_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        If CancelClick Then Exit Sub
         Dim strFldname As String
         Dim iIndex As Integer
         Dim xmlDOMSeqeval As New Xml.XmlDocument
@@ -249,6 +250,7 @@ Partial Public Class frmTransact
         End Try
     End Sub
     Private Sub v_ctl_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        If CancelClick Then Exit Sub
 
         Dim strDate As String
         Dim objwsBDSCommon As New BDSDeliveryManagement

@@ -32,9 +32,12 @@ Partial Public Class frmTransact
             Dim strMessage As String
             Dim strLookUpList As String
 
+            ' The form is closing at the user's request (Cancel or Escape): no check runs on the way out.
+            If CancelClick Then Exit Sub
             If Me.ActiveControl Is btnCANCEL Then
                 CancelClick = True
-                OnClose()
+                ' The close waits until the click that moved the focus here is handled.
+                BeginInvoke(New MethodInvoker(AddressOf OnClose))
                 Exit Sub
             End If
             BoolLookUp = False

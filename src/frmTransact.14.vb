@@ -344,14 +344,13 @@ Partial Public Class frmTransact
                         ' show the previous transaction's text.
                         mv_strTxDesc = String.Empty
                         LoadScreen(Trim(mskTransCode.Text), False, False, Nothing)
-                        ' After loading, focus moves on to the next control as if Tab had been
-                        ' pressed.
-                        SendKeys.Send("{Tab}")
+                        ' After loading, focus moves on to the next control as Tab would move it.
+                        Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
                         e.Handled = True
 
                     End If
                 ElseIf InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
-                    SendKeys.Send("{Tab}")
+                    Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
                     e.Handled = True
                 End If
 

@@ -12,6 +12,7 @@ Partial Public Class frmTransact
         Try
             Select Case e.KeyCode
                 Case Keys.Escape
+                    Me.CancelClick = True
                     Me.OnClose()
                 Case Keys.F5
                     ' F5 does nothing on the business date field.
@@ -31,9 +32,9 @@ Partial Public Class frmTransact
                         l_ReturnValue = InStr(l_frmLookup.RETURNDATA, Chr(9))
                         If l_ReturnValue > 0 Then
                             Me.ActiveControl.Text = Mid(l_frmLookup.RETURNDATA, 1, l_ReturnValue - 1)
-                            ' Enter is sent so the chosen code is handled as if the user had typed
-                            ' and confirmed it.
-                            System.Windows.Forms.SendKeys.Send("{Enter}")
+                            ' The code box's Enter runs, so the chosen code is handled as if the user
+                            ' had typed and confirmed it.
+                            frmTransact_KeyDown(Me, New KeyEventArgs(Keys.Enter))
                             e.Handled = True
                         End If
 
@@ -482,9 +483,9 @@ Partial Public Class frmTransact
                         MsgBox(l_strErrMsg, vbInformation, Me.Text)
                     Else
                         MessageBox.Show(mv_ResourceManager.GetString("frmTransact.ApproveSuccessful"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        ' The screen is disposed on success, so nothing after this point may touch
-                        ' its controls; the Return below relies on that.
-                        Me.Dispose()
+                        ' The screen closes on success; nothing after this point touches its
+                        ' controls.
+                        Me.Close()
                     End If
                     Return
                 End If  ' Check Override level / CHKID / OFFID
@@ -503,7 +504,7 @@ Partial Public Class frmTransact
                         MsgBox(l_strErrMsg, vbInformation, Me.Text)
                     Else
                         MessageBox.Show(mv_ResourceManager.GetString("frmTransact.DeleteSuccessful"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        Me.Dispose()
+                        Me.Close()
                     End If
                 End If
             End If
@@ -566,7 +567,7 @@ Partial Public Class frmTransact
                             MsgBox(l_strErrMsg, vbInformation, Me.Text)
                         Else
                             MessageBox.Show(mv_ResourceManager.GetString("frmTransact.RejectedSuccessful"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                            Me.Dispose()
+                            Me.Close()
                         End If
                     End If
                 End If  ' Check Override level / CHKID / OFFID

@@ -36,7 +36,7 @@ Partial Public Class frmTransact
                             MsgBox(v_strErrMsg, vbInformation, Me.Text)
                         Else
                             MessageBox.Show(mv_ResourceManager.GetString("frmTransact.RefusedSuccessful"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                            Me.Dispose()
+                            Me.Close()
                         End If
                     End If
                 End If

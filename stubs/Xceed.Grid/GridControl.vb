@@ -103,6 +103,19 @@ Public Class GridControl
 #End Region
 
 #Region "Initialization"
+    ''' <summary>
+    ''' A grid filling a tab page takes the display area of the page's TabControl: .NET gives a page
+    ''' that area as it is added, Mono only once the TabControl is shown.
+    ''' </summary>
+    Protected Overrides Sub SetBoundsCore(ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal specified As BoundsSpecified)
+        Dim v_tabControl As TabControl = If(TypeOf Parent Is TabPage, TryCast(Parent.Parent, TabControl), Nothing)
+        If Dock = DockStyle.Fill AndAlso v_tabControl IsNot Nothing AndAlso Not v_tabControl.IsHandleCreated Then
+            width = v_tabControl.DisplayRectangle.Width
+            height = v_tabControl.DisplayRectangle.Height
+        End If
+        MyBase.SetBoundsCore(x, y, width, height, specified)
+    End Sub
+
     Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         mv_dgvView.SuspendLayout()
     End Sub

@@ -22,29 +22,31 @@ Public Class ApprovalTests
     End Function
 
     ''' <summary>
-    ''' Starts the screen with the arguments as Sub Main does and runs it until it closes; each
-    ''' frmTransact it opens goes to pv_view, an InputBox gets the reason. Returns the boxes' texts.
+    ''' Starts the screen with the arguments as Sub Main does and runs it until it closes, which it
+    ''' must do by itself; each frmTransact it opens goes to pv_view, an InputBox gets the reason.
+    ''' Returns the boxes' texts.
     ''' </summary>
     Private Function Run(ByVal pv_view As Action(Of Form), ByVal pv_strReason As String, ByVal ParamArray pv_arrArgs() As String) As List(Of String)
         StartServer()
         Dim v_frm As Form = AppCore.modMain.CreateForm(pv_arrArgs)
         Dim v_datEnd As Date = Now.AddSeconds(30)
-        Return Answering(Sub()
-                             v_frm.Show()
-                             Do While Not v_frm.IsDisposed AndAlso Now < v_datEnd
-                                 Application.DoEvents()
-                                 If pv_arrArgs(1) = "view" Then pv_view(v_frm) : Find(Of Button)(v_frm, "btnCANCEL").PerformClick()
-                             Loop
-                         End Sub,
-                         Sub(dlg)
-                             If TypeOf dlg Is AppCore.frmTransact Then
-                                 pv_view(dlg)
-                                 If Not dlg.IsDisposed Then Find(Of Button)(dlg, "btnCANCEL").PerformClick()
-                             Else
-                                 dlg.Controls.OfType(Of TextBox)().First().Text = pv_strReason
-                                 dlg.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
-                             End If
-                         End Sub)
+        Dim v_lstTexts As List(Of String) = Answering(Sub()
+                                                          v_frm.Show()
+                                                          Do While Not v_frm.IsDisposed AndAlso Now < v_datEnd
+                                                              Application.DoEvents()
+                                                              If pv_arrArgs(1) = "view" Then pv_view(v_frm)
+                                                          Loop
+                                                      End Sub,
+                                                      Sub(dlg)
+                                                          If TypeOf dlg Is AppCore.frmTransact Then
+                                                              pv_view(dlg)
+                                                          Else
+                                                              dlg.Controls.OfType(Of TextBox)().First().Text = pv_strReason
+                                                              dlg.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                                                          End If
+                                                      End Sub)
+        Assert.True(v_frm.IsDisposed, "the screen did not close")
+        Return v_lstTexts
     End Function
 
     ''' <summary>What the view shows: code, fields 03 and 10, postings, fees, and the visible buttons.</summary>
@@ -55,12 +57,12 @@ Public Class ApprovalTests
                            String.Join(",", {"btnOK", "btnApprove", "btnReject", "btnRefuse"}.Where(Function(b) Find(Of Button)(pv_frm, b).Visible)))
     End Function
 
-    ''' <summary>Clicks the button on the view (when given) and records what the view showed.</summary>
+    ''' <summary>Records what the view showed and clicks the button on it, Cancel when none is given.</summary>
     Private Function Act(ByVal pv_strButton As String, ByVal pv_lstShown As List(Of String)) As Action(Of Form)
         Return Sub(v)
                    Try
                        pv_lstShown.Add(Shown(v))
-                       If pv_strButton <> String.Empty Then Find(Of Button)(v, pv_strButton).PerformClick()
+                       Find(Of Button)(v, If(pv_strButton = String.Empty, "btnCANCEL", pv_strButton)).PerformClick()
                    Catch ex As Exception
                        pv_lstShown.Add(ex.ToString())
                    End Try

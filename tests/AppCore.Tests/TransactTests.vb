@@ -56,9 +56,14 @@ Public Class TransactTests
             v_txtCode.Focus()
             v_txtCode.Text = "9999"
             Assert.Equal({"The transaction code does not exist."}, Answering(Sub() KeyDown(v_frm, Keys.Enter)))
+            v_txtCode.Focus()
             v_txtCode.Text = "1120"
             Assert.Empty(Answering(Sub() KeyDown(v_frm, Keys.Enter)))
             Assert.Equal("Cash deposit to an account", Find(Of Label)(v_frm, "lblTransCaption").Text)
+            ' Enter moves on to the first field, and from a field to the next one.
+            Assert.Equal("mskDataBUSDATE", v_frm.ActiveControl.Name)
+            Answering(Sub() KeyDown(v_frm, Keys.Enter))
+            Assert.Equal("mskData03", v_frm.ActiveControl.Name)
             Assert.Equal({"14/12/2026", "14/12/2026", "0001", "VND", "Cash deposit to an account"}, _
                          {"BUSDATE", "11", "88", "05", "30"}.Select(Function(f) Fld(v_frm, f).Text))
             Assert.Equal("C", CType(Fld(v_frm, "06"), ComboBoxEx).SelectedValue)
@@ -71,7 +76,6 @@ Public Class TransactTests
             Answering(Sub() KeyUp(v_frm, Keys.F5), Sub(dlg) v_lstRows = Pick(dlg, "withdrawal"))
             Assert.Equal({"1120|Cash deposit to an account", "1121|Cash withdrawal from an account", "1122|Custody code of an account", "1123|Cash deposit with a voucher", "1130|Manual entries", "1171|Account inquiry", "1172|Account history", "8873|Clearing schedule"}, v_lstRows)
             Assert.Equal("1121", Find(Of Control)(v_frm, "mskTransCode").Text)
-            Answering(Sub() KeyDown(v_frm, Keys.Enter))
             Assert.Equal("Cash withdrawal from an account", Find(Of Label)(v_frm, "lblTransCaption").Text)
         End Using
     End Sub
@@ -155,8 +159,18 @@ Public Class TransactTests
         Assert.Equal({"False", "True", "False"}, {v_frm.IsDisposed.ToString(), Find(Of Control)(v_frm, "mskTransCode").Enabled.ToString(), Find(Of Panel)(v_frm, "pnTransDetail").Visible.ToString()})
         Click(v_frm, "btnCANCEL")
         Assert.True(v_frm.IsDisposed)
+        ' A click on Cancel from the empty account field: the press moves the focus, then the release clicks.
         v_frm = Open("1120")
-        Type(v_frm, "03", "0001000091")
+        Fld(v_frm, "10").Focus()
+        Fld(v_frm, "03").Focus()
+        Assert.Empty(Answering(Sub()
+                                   Find(Of Button)(v_frm, "btnCANCEL").Focus()
+                                   Application.DoEvents()
+                                   If Not v_frm.IsDisposed Then Find(Of Button)(v_frm, "btnCANCEL").PerformClick()
+                               End Sub))
+        Assert.True(v_frm.IsDisposed)
+        v_frm = Open("1120")
+        Fld(v_frm, "03").Focus()
         Assert.Empty(Answering(Sub() KeyUp(v_frm, Keys.Escape)))
         Assert.True(v_frm.IsDisposed)
     End Sub

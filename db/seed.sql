@@ -293,7 +293,7 @@ INSERT INTO TLTX (TLTXCD, TXDESC, EN_TXDESC, MODCODE, DIRECT, CHAIN, MSG_ACCT, C
   ('1171', 'Tra cuu tai khoan', 'Account inquiry', 'TL', 'Y', 'N', '03', '##', 'N',
    'SELECT A.ACCTNO, C.FULLNAME CUSTNAME, A.CCYCD, A.BALANCE, ''1124'' TLTXCD FROM CUSTACCTX A, CUSTOMERX C WHERE C.CUSTID = A.CUSTID AND A.ACCTNO = @F03'),
   ('1172', 'Lich su giao dich tai khoan', 'Account history', 'TL', 'Y', 'N', '03', '##', 'N',
-   'SELECT TXNUM, TXDATE, DORC, CCYCD, AMT FROM GLTRAN WHERE ACCTNO = @F03 ORDER BY TXDATE, TXNUM'),
+   'SELECT TXNUM, TXDATE, DORC, CCYCD, AMT FROM GLTRAN G WHERE ACCTNO = @F03 AND NOT EXISTS (SELECT 1 FROM TLLOG L WHERE L.TXNUM = G.TXNUM AND L.TXDATE = G.TXDATE AND L.TXSTATUS = ''4'') ORDER BY TXDATE, TXNUM'),
   ('8873', 'Lich thanh toan bu tru', 'Clearing schedule', 'TL', 'Y', 'N', NULL, '##', 'N',
    'SELECT AUTOID, DUETYPE, ACCTNO, AMT, DUEDATE FROM CLRSCHD WHERE DUEDATE <= TO_DATE(@F11, ''dd/MM/yyyy'') AND STATUS = ''P'' ORDER BY AUTOID'),
   ('1124', 'Rut tien mat theo uy quyen', 'Cash withdrawal by a holder or linked person', 'TL', 'N', 'Y', '03', '##', 'N', NULL),

@@ -16,6 +16,7 @@ Partial Class frmPostmap
     Protected WithEvents grdAccounts As System.Windows.Forms.DataGridView
     Protected WithEvents grdMISEntry As System.Windows.Forms.DataGridView
     Protected WithEvents grdVATVoucher As System.Windows.Forms.DataGridView
+    Protected WithEvents btnAdd As System.Windows.Forms.Button
     Protected WithEvents btnOK As System.Windows.Forms.Button
     Protected WithEvents btnCancel As System.Windows.Forms.Button
     'Required by the Windows Form Designer
@@ -31,6 +32,7 @@ Partial Class frmPostmap
         Me.grdAccounts = New System.Windows.Forms.DataGridView
         Me.grdMISEntry = New System.Windows.Forms.DataGridView
         Me.grdVATVoucher = New System.Windows.Forms.DataGridView
+        Me.btnAdd = New System.Windows.Forms.Button
         Me.btnOK = New System.Windows.Forms.Button
         Me.btnCancel = New System.Windows.Forms.Button
         Me.tabEntries.SuspendLayout()
@@ -75,6 +77,15 @@ Partial Class frmPostmap
         Me.grdVATVoucher.Dock = System.Windows.Forms.DockStyle.Fill
         Me.grdVATVoucher.Name = "grdVATVoucher"
         '
+        'btnAdd: a new row in the grid shown
+        '
+        Me.btnAdd.Anchor = CType(System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left, System.Windows.Forms.AnchorStyles)
+        Me.btnAdd.Location = New System.Drawing.Point(8, 378)
+        Me.btnAdd.Name = "btnAdd"
+        Me.btnAdd.Size = New System.Drawing.Size(75, 23)
+        Me.btnAdd.TabIndex = 3
+        Me.btnAdd.Text = "Add"
+        '
         'btnOK
         '
         Me.btnOK.Anchor = CType(System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
@@ -99,6 +110,7 @@ Partial Class frmPostmap
         Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(720, 410)
         Me.Controls.Add(Me.tabEntries)
+        Me.Controls.Add(Me.btnAdd)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.lblCaption)

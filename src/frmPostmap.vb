@@ -3,9 +3,9 @@ Imports System.Linq
 
 ''' <summary>
 ''' The entries of a transaction (the Entries button): its postings, MI entries and VAT vouchers,
-''' one grid each. The grids hold copies; OK hands the edited rows back in the three arrays (Nothing
-''' for an empty list), Cancel leaves the arrays as they were. With mv_blnGridReadOnly nothing can be
-''' edited.
+''' one grid each. The grids hold copies; Add puts a new row in the grid shown, Delete removes the
+''' selected ones; OK hands the filled rows back in the three arrays (Nothing for none), Cancel leaves
+''' the arrays as they were. With mv_blnGridReadOnly nothing can be edited.
 ''' </summary>
 Public Class frmPostmap
     Private mv_strLanguage As String
@@ -42,9 +42,12 @@ Public Class frmPostmap
         Return v_lstRows
     End Function
 
-    Private Shared Function ToArrayOrNothing(Of T)(ByVal pv_grdData As DataGridView) As T()
-        Dim v_lstRows As BindingList(Of T) = CType(pv_grdData.DataSource, BindingList(Of T))
-        Return IIf(v_lstRows.Count = 0, Nothing, v_lstRows.ToArray())
+    ''' <summary>The grid's rows that hold a value (a row left as Add made it is dropped), or Nothing for none.</summary>
+    Private Shared Function ToArrayOrNothing(Of T As New)(ByVal pv_grdData As DataGridView) As T()
+        Dim v_objBlank As New T
+        Dim v_arrRows() As T = CType(pv_grdData.DataSource, BindingList(Of T)).Where(Function(r) GetType(T).GetProperties().Any( _
+            Function(p) Convert.ToString(p.GetValue(r, Nothing)) <> Convert.ToString(p.GetValue(v_objBlank, Nothing)))).ToArray()
+        Return IIf(v_arrRows.Length = 0, Nothing, v_arrRows)
     End Function
 
     Private Sub frmPostmap_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -55,10 +58,26 @@ Public Class frmPostmap
             grdVATVoucher.DataSource = CopyRows(mv_arrObjVATVoucher)
             For Each v_grdData As DataGridView In New DataGridView() {grdAccounts, grdMISEntry, grdVATVoucher}
                 v_grdData.ReadOnly = mv_blnGridReadOnly
-                v_grdData.AllowUserToAddRows = Not mv_blnGridReadOnly
+                ' Rows come from Add: Mono's grid fails on its own new-row line.
+                v_grdData.AllowUserToAddRows = False
                 v_grdData.AllowUserToDeleteRows = Not mv_blnGridReadOnly
             Next
             btnOK.Enabled = Not mv_blnGridReadOnly
+            btnAdd.Enabled = Not mv_blnGridReadOnly
+        Catch ex As Exception
+            LogError.Write(ex.Message + vbNewLine + ex.StackTrace, EventLogEntryType.Error)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")
+        End Try
+    End Sub
+
+    ''' <summary>Adds an empty row to the grid shown and starts editing its first cell.</summary>
+    Private Sub btnAdd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAdd.Click
+        Try
+            Dim v_grdData As DataGridView = CType(tabEntries.SelectedTab.Controls(0), DataGridView)
+            v_grdData.EndEdit()
+            CType(v_grdData.DataSource, IBindingList).AddNew()
+            v_grdData.CurrentCell = v_grdData.Rows(v_grdData.Rows.Count - 1).Cells(0)
+            v_grdData.BeginEdit(True)
         Catch ex As Exception
             LogError.Write(ex.Message + vbNewLine + ex.StackTrace, EventLogEntryType.Error)
             MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")

@@ -359,6 +359,7 @@ Partial Public Class frmTransact
                     AddHandler pnTransDetail.Controls.Item(1).Validating, AddressOf v_ctl_Validating
                 End If
             Next
+            DisplayButton()
 
             Dim Wwidth, Hheight As Integer
             Wwidth = Me.Width

@@ -114,7 +114,6 @@ Partial Public Class frmTransact
         Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.pnTransDetail)
         Me.Controls.Add(Me.tabTransact)
-        Me.Controls.Add(Me.lblHelper)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.btnCANCEL)
         Me.Controls.Add(Me.btnAdjust)
@@ -123,6 +122,8 @@ Partial Public Class frmTransact
         Me.Controls.Add(Me.btnApprove)
         Me.Controls.Add(Me.btnRefuse)
         Me.Controls.Add(Me.btnVoucher)
+        ' Added after the buttons, so it is drawn behind them.
+        Me.Controls.Add(Me.lblHelper)
         Me.Controls.Add(Me.stbMain)
         Me.Controls.Add(Me.dtpValidateField)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle

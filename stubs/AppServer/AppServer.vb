@@ -295,6 +295,8 @@ Public Module AppServer
     ''' Keeps the transaction, under the next TXNUM of the branch (BRID and six digits). One whose
     ''' amount (the field named AMT) is over the teller's limit (TLPROFILES.TLLIMIT) waits for an
     ''' officer's approval: TXSTATUS 4, OVRRQD @00, and REASON says so; any other is complete (1).
+    ''' A waiting one's postings are kept too, where the approver's view reads them (GLTRAN); the
+    ''' account history leaves them out until it is approved.
     ''' </summary>
     Private Sub Commit(ByVal pv_xmlRoot As XmlElement)
         Dim v_datTxDate As Date = Date.ParseExact(pv_xmlRoot.GetAttribute("TXDATE"), "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
@@ -349,7 +351,8 @@ Public Module AppServer
     ''' RejectMessage and RefuseMessage take one waiting for approval (4) to complete (1), rejected
     ''' (7) or refused (8), with the reason (RESERVER) in RJDESC; ApproveDeleteMessage deletes a
     ''' rejected one (DELTD Y). The approver (TLID) closes the open sign-off: OFFID for an
-    ''' officer's (@00), else CHKID. Any other transaction is an error.
+    ''' officer's (@00), else CHKID. A rejected or refused transaction's postings, kept for the
+    ''' approver to see, are removed. Any other transaction is an error.
     ''' </summary>
     Private Sub Authorize(ByVal pv_xmlRoot As XmlElement)
         Dim v_strAction As String = pv_xmlRoot.GetAttribute("FUNCNAME")
@@ -367,6 +370,11 @@ Public Module AppServer
             Throw New InvalidOperationException("Transaction " & pv_xmlRoot.GetAttribute("REFERENCE") & " has status " & pv_xmlRoot.GetAttribute("STATUS") & _
                                                 If(pv_xmlRoot.GetAttribute("DELTD") = "Y", " (deleted)", String.Empty) & ": " & v_strAction & " does not apply")
         End If
+        If v_strTo = "1" Then Exit Sub
+        For Each v_strTable As String In {"GLTRAN", "VATTRAN", "MITRAN"}
+            Execute("DELETE FROM " & v_strTable & " WHERE TXNUM = @TXNUM AND TXDATE = @TXDATE", New MySqlParameter("@TXNUM", pv_xmlRoot.GetAttribute("REFERENCE")), _
+                    New MySqlParameter("@TXDATE", DateValueOf(pv_xmlRoot.GetAttribute("TXDATE"))))
+        Next
     End Sub
 
     ''' <summary>

@@ -128,6 +128,8 @@ Public Class ApprovalTests
         Assert.Equal("0", Authorize("RejectMessage", v_arrTxNum(1), "Wrong account").GetAttribute("ERRCODE"))
         Assert.Equal("0", Authorize("RefuseMessage", v_arrTxNum(2), "No voucher").GetAttribute("ERRCODE"))
         Assert.Equal({"1 N 0002 -", "7 N 0002 Wrong account", "8 N 0002 No voucher"}, v_arrTxNum.Select(Function(t) Status(t)))
+        ' The approved one keeps its postings, the rejected and the refused ones none.
+        Assert.Equal({"2", "0", "0"}, v_arrTxNum.Select(Function(t) Logged("SELECT COUNT(*) FROM GLTRAN WHERE TXNUM = '" & t & "'")))
         Assert.Equal("0", Authorize("ApproveDeleteMessage", v_arrTxNum(1)).GetAttribute("ERRCODE"))
         Assert.Equal("7 Y 0002 Wrong account", Status(v_arrTxNum(1)))
         ' What the client shows of an error (GetErrorFromMessage).

@@ -38,7 +38,7 @@ INSERT INTO TLGRPUSERS (GRPID, BRID, TLID) VALUES ('0001', '0001', '0001');
 -- frmMaster: SA.CUSTOMERX (customer) with a detail tab listing its accounts (SA.CUSTACCTX).
 -- ---------------------------------------------------------------------------------------------
 INSERT INTO OBJMASTER (MODCODE, OBJNAME, OBJTITLE, EN_OBJTITLE, OBJBUTTONS, CAREBYCHK, USEAUTOID) VALUES
-  ('SA', 'SA.CUSTOMERX', 'Khach hang', 'Customer', 'NNNYYYY', 'N', 'N'),
+  ('SA', 'SA.CUSTOMERX', 'Khach hang', 'Customer', 'NNYYYYY', 'N', 'N'),
   ('SA', 'SA.CUSTACCTX', 'Tai khoan khach hang', 'Customer account', 'NNNYYYY', 'N', 'N');
 
 INSERT INTO GRMASTER (MODCODE, OBJNAME, GRNAME, ODRNUM, GRTYPE, GRCAPTION, EN_GRCAPTION, SEARCHCODE, CAREBYCHK, GRBUTTONS) VALUES
@@ -144,17 +144,22 @@ INSERT INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, IDDATE, IDPLACE, ADDR
   ('0001000002', 'Tran Thi Binh', 'I', '023456789012', DATE '2018-07-20', 'TP Ho Chi Minh', '45 Le Loi, TP Ho Chi Minh', 'VND',
    60000000, 5000000, '0001000001', DATE '2026-06-10', 'A'),
   ('0001000003', 'Cong ty TNHH Minh Phat', 'C', '0101234567', DATE '2020-02-02', 'Ha Noi', '8 Tran Hung Dao, Ha Noi', 'USD',
-   240000, 20000, NULL, DATE '2026-09-01', 'A');
+   240000, 20000, NULL, DATE '2026-09-01', 'A'),
+  ('0001000004', 'Hoang Van Dung', 'I', '045678901234', DATE '2019-05-05', 'Da Nang', '3 Bach Dang, Da Nang', 'VND',
+   30000000, 3000000, NULL, DATE '2026-11-02', 'A');
 
--- A change to 0001000002 waits for approval (approve mode shows it; edit of that record is refused).
+-- Changes to 0001000002 and 0001000004 wait for approval (approve mode shows them, Approve or Reject
+-- decides them; edit of those records is refused).
 INSERT INTO CUSTOMERXMEMO (CUSTID, FULLNAME, CUSTTYPE, IDCODE, IDDATE, IDPLACE, ADDRESS, CCYCD, CREDITLMT, MTHLMT, REFCUSTID, OPNDATE, STATUS) VALUES
   ('0001000002', 'Tran Thi Binh', 'I', '023456789012', DATE '2018-07-20', 'TP Ho Chi Minh', '99 Nguyen Hue, TP Ho Chi Minh', 'VND',
-   90000000, 7500000, '0001000001', DATE '2026-06-10', 'A');
+   90000000, 7500000, '0001000001', DATE '2026-06-10', 'A'),
+  ('0001000004', 'Hoang Van Dung', 'I', '045678901234', DATE '2019-05-05', 'Da Nang', '3 Bach Dang, Da Nang', 'VND',
+   80000000, 8000000, NULL, DATE '2026-11-02', 'A');
 INSERT INTO APPRVEXEC (TABLE_NAME, RECORD_KEY, ACTION_FLAG, STATUS) VALUES
-  ('CUSTOMERX', 'CUSTID = ''0001000002''', 'EDIT', 'N');
+  ('CUSTOMERX', 'CUSTID = ''0001000002''', 'EDIT', 'N'), ('CUSTOMERX', 'CUSTID = ''0001000004''', 'EDIT', 'N');
 
--- The "@" button on CUSTID gives <$BRID> + the next number: 0001000004 after these three.
-INSERT INTO INVENTORY (INVNAME, LASTNUM) VALUES ('CUSTOMERX.CUSTID', 3);
+-- The "@" button on CUSTID gives <$BRID> + the next number: 0001000005 after these four.
+INSERT INTO INVENTORY (INVNAME, LASTNUM) VALUES ('CUSTOMERX.CUSTID', 4);
 
 INSERT INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, OPNDATE, STATUS) VALUES
   ('0001000011', '0001000001', 'VND', 25000000, DATE '2026-01-05', 'A'),

@@ -589,9 +589,11 @@ Partial Public Class frmMaster
     End Sub
     '-----------------------------------------------------------------------------------------------------
     Public Overridable Sub OnReject()
+        OnDecide("REJECT", "RejectSuccess")
     End Sub
     '-----------------------------------------------------------------------------------------------------
     Public Overridable Sub OnApprove()
+        OnDecide("APPROVE", "ApproveSuccess")
     End Sub
     '-----------------------------------------------------------------------------------------------------
     Public Overridable Sub OnNavigate()

@@ -16,6 +16,8 @@ Partial Public Class frmMaster
     Private mv_dblWindowSizeRatio_Y As Double
     Private mv_strXMLFldMaster As String
     Private mv_xmlDocumentMater As XmlDocument
+    ''' <summary>The key clause of the record shown, as GetLogMaster looks up its pending change.</summary>
+    Private mv_strRecordKey As String
 #End Region
 
 #Region "Constructors"
@@ -188,6 +190,30 @@ Partial Public Class frmMaster
             GetErrorFromMessage(v_strMsg, v_strSource, v_lngErrorCode, v_strErrorMessage, UserLanguage)
             MsgBox(v_strErrorMessage, MsgBoxStyle.Information, Me.Text)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Sends the decision (APPROVE or REJECT) on the pending change of the record shown. As OnSave
+    ''' does, the server's error is shown and the screen stays; on success the resource's message
+    ''' (@ the screen's title) is shown and the screen closes.
+    ''' </summary>
+    Private Sub OnDecide(ByVal pv_strAction As String, ByVal pv_strSuccessKey As String)
+        Dim v_strMsg As String = BuildXMLObjMsg("", BranchId, "", TellerId, LocalObject, "O", ObjectName, pv_strAction, "", mv_strRecordKey, "", "", "", "", "", "", "T", _
+                                                ParentObject, ParentClause, "VN")
+        Dim v_strSource As String = String.Empty, v_strErrorMessage As String = String.Empty
+        Try
+            Dim v_lngErrorCode As Long = New BDSDeliveryManagement().Message(v_strMsg)
+            If v_lngErrorCode <> 0 Then
+                GetErrorFromMessage(v_strMsg, v_strSource, v_lngErrorCode, v_strErrorMessage, UserLanguage)
+                MsgBox(v_strErrorMessage, vbInformation + vbOKOnly, Me.Text)
+            Else
+                MsgBox(Replace(ResourceManager.GetString(pv_strSuccessKey), "@", Me.Text), MsgBoxStyle.Information + vbOKOnly, "FlexCustodian")
+                OnClose()
+            End If
+        Catch ex As Exception
+            LogError.Write("Error source: AppCore.frmMaster." & ObjectName & ".OnDecide" & vbNewLine & "Error message: " & ex.Message, EventLogEntryType.Error)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")
+        End Try
     End Sub
 
     ''' <summary>Writes the grid's visible columns and rows, tab separated, to a file the user picks.</summary>

@@ -198,6 +198,7 @@ Partial Public Class frmMaster
         ObjClass = New BDSDeliveryManagement()
 
         Try
+            mv_strRecordKey = v_strRecordKey
             mv_arrMemoHash = New Hashtable()
             '1. Goi ham DM de lay loai Action neu con KS
             strSQL = "SELECT DISTINCT ACTION_FLAG FROM APPRVEXEC WHERE STATUS='N' AND TABLE_NAME='" & v_strTableName & "' AND RECORD_KEY='" & v_strRecordKey.Replace("'", "''") & "'"

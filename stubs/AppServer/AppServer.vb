@@ -68,6 +68,8 @@ Public Module AppServer
                                                                v_xmlRoot.GetAttribute("CLAUSE") & ") FROM DUAL"))
                 Case "ADD:", "EDIT:", "DELETE:"
                     WriteData(v_xmlRoot)
+                Case "APPROVE:", "REJECT:"
+                    Decide(v_xmlRoot)
                 Case "ADHOC:RefreshCode"
                     For Each v_xmlEntry As XmlElement In v_xmlRoot.SelectNodes("fields/entry")
                         Record("RefreshCode " & v_xmlRoot.GetAttribute("BRID") & " " & v_xmlEntry.GetAttribute("MODCODE") & "." & _
@@ -180,6 +182,31 @@ Public Module AppServer
             Case "DELETE"
                 Execute("DELETE FROM " & v_strTable & " WHERE " & String.Join(" AND ", v_arrPairs), v_arrParameters)
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' APPROVE or REJECT of the change waiting in APPRVEXEC for the object's record (the key clause).
+    ''' Approving applies it by its ACTION_FLAG: ADD and EDIT write the memo row (table OBJMEMO) to
+    ''' the table, DELETE removes the record. Either way the memo row goes and the APPRVEXEC row is
+    ''' no longer pending (A approved, R rejected). A record with no pending change is an error.
+    ''' </summary>
+    Private Sub Decide(ByVal pv_xmlRoot As XmlElement)
+        Dim v_strTable As String = TableOf(pv_xmlRoot)
+        Dim v_strClause As String = pv_xmlRoot.GetAttribute("CLAUSE")
+        Dim v_strFlag As String = Scalar("SELECT MAX(ACTION_FLAG) FROM APPRVEXEC WHERE TABLE_NAME = @TABLE_NAME AND RECORD_KEY = @RECORD_KEY AND STATUS = 'N'", _
+                                         New MySqlParameter("@TABLE_NAME", v_strTable), New MySqlParameter("@RECORD_KEY", v_strClause))
+        If v_strFlag = String.Empty Then Throw New InvalidOperationException("No change of " & v_strTable & " " & v_strClause & " waits for approval")
+        If pv_xmlRoot.GetAttribute("ACTFLAG") = "APPROVE" Then
+            If v_strFlag = "DELETE" Then
+                Execute("DELETE FROM " & v_strTable & " WHERE " & v_strClause)
+            Else
+                Execute("REPLACE INTO " & v_strTable & " SELECT * FROM " & v_strTable & "MEMO WHERE " & v_strClause)
+            End If
+        End If
+        Execute("DELETE FROM " & v_strTable & "MEMO WHERE " & v_strClause)
+        Execute("UPDATE APPRVEXEC SET STATUS = @STATUS WHERE TABLE_NAME = @TABLE_NAME AND RECORD_KEY = @RECORD_KEY AND STATUS = 'N'", _
+                New MySqlParameter("@STATUS", If(pv_xmlRoot.GetAttribute("ACTFLAG") = "APPROVE", "A", "R")), New MySqlParameter("@TABLE_NAME", v_strTable), _
+                New MySqlParameter("@RECORD_KEY", v_strClause))
     End Sub
 
     ''' <summary>The value of a data entry by its fldtype: D is dd/MM/yyyy, N a number, empty is NULL.</summary>

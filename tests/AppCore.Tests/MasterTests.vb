@@ -106,6 +106,41 @@ Public Class MasterTests
         End Using
     End Sub
 
+    ''' <summary>A customer of the test's own whose change of address waits for approval.</summary>
+    Private Sub PendingChange(ByVal pv_strCustId As String)
+        Execute("INSERT INTO CUSTOMERX (CUSTID, FULLNAME, ADDRESS, STATUS) VALUES ('" & pv_strCustId & "', 'Vu Thi Hoa', '1 Hang Ngang, Ha Noi', 'A')")
+        Execute("INSERT INTO CUSTOMERXMEMO (CUSTID, FULLNAME, ADDRESS, STATUS) VALUES ('" & pv_strCustId & "', 'Vu Thi Hoa', '2 Hang Dao, Ha Noi', 'A')")
+        Execute("INSERT INTO APPRVEXEC (TABLE_NAME, RECORD_KEY, ACTION_FLAG, STATUS) VALUES ('CUSTOMERX', 'CUSTID = ''" & pv_strCustId & "''', 'EDIT', 'N')")
+    End Sub
+
+    ''' <summary>The customer's address, how many memo rows it has, and the status of its APPRVEXEC row.</summary>
+    Private Function Decided(ByVal pv_strCustId As String) As Object
+        Return Execute("SELECT C.ADDRESS || '|' || (SELECT COUNT(*) FROM CUSTOMERXMEMO M WHERE M.CUSTID = C.CUSTID) || '|' || " & _
+                       "(SELECT STATUS FROM APPRVEXEC WHERE RECORD_KEY = 'CUSTID = ''" & pv_strCustId & "''') FROM CUSTOMERX C WHERE C.CUSTID = '" & pv_strCustId & "'")
+    End Function
+
+    <Fact>
+    Public Sub Approve_AppliesThePendingChangeAndCloses()
+        PendingChange("0001000081")
+        Dim v_frm = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000081")
+        Assert.Equal({"Customer: the change was approved."}, Click(v_frm, "btnApprove"))
+        Assert.True(v_frm.IsDisposed)
+        Assert.Equal("2 Hang Dao, Ha Noi|0|A", Decided("0001000081"))
+    End Sub
+
+    <Fact>
+    Public Sub Reject_DropsThePendingChange_WithNothingPendingTheServerSaysSo()
+        PendingChange("0001000082")
+        Dim v_frm = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000082")
+        Assert.Equal({"Customer: the change was rejected."}, Click(v_frm, "btnReject"))
+        Assert.Equal("1 Hang Ngang, Ha Noi|0|R", Decided("0001000082"))
+        Using v_frm
+            v_frm = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000003")
+            Assert.Equal({"No change of CUSTOMERX CUSTID = '0001000003' waits for approval"}, Click(v_frm, "btnReject"))
+            Assert.False(v_frm.IsDisposed)
+        End Using
+    End Sub
+
     Private Function Grid(ByVal pv_frm As Form) As GridEx
         Return CType(Find(Of Panel)(pv_frm, "pnACCOUNTS").Controls(0), GridEx)
     End Function

@@ -134,10 +134,9 @@ Public Class MasterTests
         Dim v_frm = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000082")
         Assert.Equal({"Customer: the change was rejected."}, Click(v_frm, "btnReject"))
         Assert.Equal("1 Hang Ngang, Ha Noi|0|R", Decided("0001000082"))
-        Using v_frm
-            v_frm = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000003")
-            Assert.Equal({"No change of CUSTOMERX CUSTID = '0001000003' waits for approval"}, Click(v_frm, "btnReject"))
-            Assert.False(v_frm.IsDisposed)
+        Using v_frmNothingPending = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000003")
+            Assert.Equal({"No change of CUSTOMERX CUSTID = '0001000003' waits for approval"}, Click(v_frmNothingPending, "btnReject"))
+            Assert.False(v_frmNothingPending.IsDisposed)
         End Using
     End Sub
 

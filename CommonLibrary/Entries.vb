@@ -1,10 +1,10 @@
 ''' <summary>
-''' One posting of a transaction: sub-transaction number, debit or credit, currency, account and
-''' amount.
+''' One posting of a transaction: sub-transaction number, debit or credit (blank, never Nothing,
+''' for credit), currency, account and amount.
 ''' </summary>
 Public Class CAccountEntry
     Public Property SUBTXNO As String
-    Public Property DORC As String
+    Public Property DORC As String = String.Empty
     Public Property CCYCD As String
     Public Property ACCTNO As String
     Public Property AMOUNT As Double

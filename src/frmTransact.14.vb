@@ -346,12 +346,12 @@ Partial Public Class frmTransact
                         LoadScreen(Trim(mskTransCode.Text), False, False, Nothing)
                         ' After loading, focus moves on to the next control as Tab would move it.
                         Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
-                        e.Handled = True
+                        e.SuppressKeyPress = True
 
                     End If
                 ElseIf InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
                     Me.SelectNextControl(Me.ActiveControl, True, True, True, True)
-                    e.Handled = True
+                    e.SuppressKeyPress = True
                 End If
 
 

@@ -85,11 +85,12 @@ Public Class DialogTests
         End Using
     End Sub
 
-    ''' <summary>Adds a row with the dialog's Add button and types the values into its cells in turn.</summary>
+    ''' <summary>Adds a row with the dialog's Add button and types the values into its cells in turn (Nothing leaves a cell untouched).</summary>
     Private Sub AddRow(ByVal pv_dlg As Form, ByVal ParamArray pv_arrValues() As String)
         Find(Of Button)(pv_dlg, "btnAdd").PerformClick()
         Dim v_grdAccounts = Find(Of DataGridView)(pv_dlg, "grdAccounts")
         For i As Integer = 0 To pv_arrValues.Length - 1
+            If pv_arrValues(i) Is Nothing Then Continue For
             v_grdAccounts.CurrentCell = v_grdAccounts.CurrentRow.Cells(i)
             v_grdAccounts.BeginEdit(True)
             v_grdAccounts.EditingControl.Text = pv_arrValues(i)
@@ -99,17 +100,19 @@ Public Class DialogTests
     <Fact>
     Public Sub Entries_TheTellersPostingsComeBackAndAreSent()
         Using v_frm = OpenScreen("transact", "1130")
-            ' Two rows typed in, the last cell still being edited, and a third row added and left empty.
+            ' Two rows typed in, a third with D/C left blank, the last cell still being edited, and a fourth row added and left empty.
             Answering(Sub() Find(Of Button)(v_frm, "btnEntries").PerformClick(),
                       Sub(v_dlg)
                           AddRow(v_dlg, "1", "D", "VND", "1011000001", "75000")
                           AddRow(v_dlg, "1", "C", "VND", "0001000011", "75000")
+                          AddRow(v_dlg, "2", Nothing, "VND", "0001000011", "1000")
                           Find(Of Button)(v_dlg, "btnAdd").PerformClick()
                           Find(Of Button)(v_dlg, "btnOK").PerformClick()
                       End Sub)
             Assert.Equal("75,000", CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), CommonLibrary.GridEx).DataRows(1).Cells("CRAMT").Value)
+            Assert.Equal("1,000", CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), CommonLibrary.GridEx).DataRows(2).Cells("CRAMT").Value)
             Assert.Empty(Answering(Sub() Find(Of Button)(v_frm, "btnOK").PerformClick()))
-            Assert.Equal("D1011000001 75000 C0001000011 75000", Convert.ToString(Execute("SELECT GROUP_CONCAT(G.DORC || G.ACCTNO || ' ' || FLOOR(G.AMT) ORDER BY G.DORC DESC SEPARATOR ' ') FROM GLTRAN G " & _
+            Assert.Equal("D1011000001 75000 C0001000011 75000 0001000011 1000", Convert.ToString(Execute("SELECT GROUP_CONCAT(G.DORC || G.ACCTNO || ' ' || FLOOR(G.AMT) ORDER BY G.DORC DESC SEPARATOR ' ') FROM GLTRAN G " & _
                                                                            "WHERE G.TXNUM = (SELECT TXNUM FROM TLLOG WHERE AUTOID = (SELECT MAX(AUTOID) FROM TLLOG WHERE TLTXCD = '1130'))")))
         End Using
     End Sub

@@ -64,6 +64,13 @@ Public Module TestSupport
         Return v_lstRows
     End Function
 
+    ''' <summary>Presses a real Enter on the display (xdotool, the pointer over the form) and lets the form take it.</summary>
+    Public Sub PressEnter(ByVal pv_frm As Form)
+        Dim v_ptOver As Drawing.Point = pv_frm.PointToScreen(New Drawing.Point(pv_frm.ClientSize.Width \ 2, 5))
+        Process.Start("xdotool", String.Format("mousemove {0} {1} key Return", v_ptOver.X, v_ptOver.Y)).WaitForExit()
+        For i As Integer = 1 To 25 : Application.DoEvents() : Threading.Thread.Sleep(20) : Next
+    End Sub
+
     ''' <summary>Raises the form's KeyUp as a key released on it.</summary>
     Public Sub KeyUp(ByVal pv_frm As Form, ByVal pv_key As Keys)
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})

@@ -109,8 +109,8 @@ Public Class DialogTests
                           Find(Of Button)(v_dlg, "btnAdd").PerformClick()
                           Find(Of Button)(v_dlg, "btnOK").PerformClick()
                       End Sub)
-            Assert.Equal("75,000", CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), CommonLibrary.GridEx).DataRows(1).Cells("CRAMT").Value)
-            Assert.Equal("1,000", CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), CommonLibrary.GridEx).DataRows(2).Cells("CRAMT").Value)
+            Dim v_grdPostings = CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), CommonLibrary.GridEx)
+            Assert.Equal({"75,000", "1,000"}, {v_grdPostings.DataRows(1).Cells("CRAMT").Value, v_grdPostings.DataRows(2).Cells("CRAMT").Value})
             Assert.Empty(Answering(Sub() Find(Of Button)(v_frm, "btnOK").PerformClick()))
             Assert.Equal("D1011000001 75000 C0001000011 75000 0001000011 1000", Convert.ToString(Execute("SELECT GROUP_CONCAT(G.DORC || G.ACCTNO || ' ' || FLOOR(G.AMT) ORDER BY G.DORC DESC SEPARATOR ' ') FROM GLTRAN G " & _
                                                                            "WHERE G.TXNUM = (SELECT TXNUM FROM TLLOG WHERE AUTOID = (SELECT MAX(AUTOID) FROM TLLOG WHERE TLTXCD = '1130'))")))

@@ -39,6 +39,19 @@ Public Module TestSupport
         Return v_frm
     End Function
 
+    ''' <summary>The transaction tests' own customer and account (0001000091), which no other test changes.</summary>
+    Public Sub AddTransactAccount()
+        Execute("INSERT IGNORE INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, ADDRESS, CCYCD, STATUS) VALUES ('0001000009', 'Pham Thi Dung', 'I', '034567890123', '7 Hang Bac, Ha Noi', 'VND', 'A')")
+        Execute("INSERT IGNORE INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, STATUS) VALUES ('0001000091', '0001000009', 'VND', 9000000, 'A')")
+    End Sub
+
+    ''' <summary>Opens "transact [args]", the messages of its start answered.</summary>
+    Public Function OpenTransact(ByVal ParamArray pv_arrArgs() As String) As Form
+        Dim v_frm As Form = Nothing
+        Answering(Sub() v_frm = OpenScreen(New String() {"transact"}.Concat(pv_arrArgs).ToArray()))
+        Return v_frm
+    End Function
+
     Public Function Find(Of T As Control)(ByVal pv_frm As Form, ByVal pv_strName As String) As T
         Return CType(pv_frm.Controls.Find(pv_strName, True)(0), T)
     End Function

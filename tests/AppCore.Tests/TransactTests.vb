@@ -3,17 +3,9 @@ Imports CommonLibrary
 
 ''' <summary>The transaction screen as "transact [CODE]" starts it: 1120 (deposit, with a fee) and 1121 (withdrawal, confirmed).</summary>
 Public Class TransactTests
-    ''' <summary>The tests' own customer and account (0001000091), which no other test changes.</summary>
     Public Sub New()
-        Execute("INSERT IGNORE INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, ADDRESS, CCYCD, STATUS) VALUES ('0001000009', 'Pham Thi Dung', 'I', '034567890123', '7 Hang Bac, Ha Noi', 'VND', 'A')")
-        Execute("INSERT IGNORE INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, STATUS) VALUES ('0001000091', '0001000009', 'VND', 9000000, 'A')")
+        AddTransactAccount()
     End Sub
-
-    Private Function Open(ByVal ParamArray pv_arrArgs() As String) As Form
-        Dim v_frm As Form = Nothing
-        Answering(Sub() v_frm = OpenScreen(New String() {"transact"}.Concat(pv_arrArgs).ToArray()))
-        Return v_frm
-    End Function
 
     Private Function Fld(ByVal pv_frm As Form, ByVal pv_strField As String) As Control
         Return Find(Of Control)(pv_frm, "mskData" & pv_strField)
@@ -51,7 +43,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Job1_ACodeAndEnterBuildTheScreenFromTheMetadata()
-        Using v_frm = Open()
+        Using v_frm = OpenTransact()
             Dim v_txtCode = Find(Of Control)(v_frm, "mskTransCode")
             v_txtCode.Focus()
             v_txtCode.Text = "9999"
@@ -75,7 +67,7 @@ Public Class TransactTests
             Assert.Equal({"Account number", "Red"}, {Find(Of Label)(v_frm, "lblCaption03").Text, Find(Of Label)(v_frm, "lblCaption03").ForeColor.Name})
             Assert.False(Fld(v_frm, "12").Enabled)
         End Using
-        Using v_frm = Open()
+        Using v_frm = OpenTransact()
             Dim v_lstRows As List(Of String) = Nothing
             Find(Of Control)(v_frm, "mskTransCode").Focus()
             Answering(Sub() KeyUp(v_frm, Keys.F5), Sub(dlg) v_lstRows = Pick(dlg, "withdrawal"))
@@ -87,7 +79,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Job2_LeavingAFieldChecksItAndFillsDescriptionsAndFormulas()
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Assert.Equal({"This field is required."}, Type(v_frm, "03", ""))
             Assert.Empty(Type(v_frm, "03", "0001000091"))
             Assert.Equal("Pham Thi Dung", Find(Of Label)(v_frm, "lblDesc03").Text)
@@ -101,7 +93,7 @@ Public Class TransactTests
             Assert.Empty(Type(v_frm, "11", "11/12/2026"))
             Assert.Equal({"The posting date must be a working day."}, Type(v_frm, "BUSDATE", "13/12/2026"))
         End Using
-        Using v_frm = Open("1122")
+        Using v_frm = OpenTransact("1122")
             Assert.Equal("022C", Fld(v_frm, "02").Text)
             Assert.Equal({"This field is required."}, Type(v_frm, "02", "022C"))
             Assert.Equal({"The 4th character of the custody code must be C, P, F, E or M."}, Type(v_frm, "02", "001X12"))
@@ -112,7 +104,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Job3_OKSendsTheTransactionWithItsFee_AMistakeIsRefusedAndNothingSent()
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
             Fill(v_frm, "03", "0001000091", "10", "2000000", "11", "13/12/2026")
             Assert.Equal({"The value date is a holiday"}, Click(v_frm, "btnOK"))
@@ -128,7 +120,7 @@ Public Class TransactTests
                                 "WHERE FLDCD IN ('03','10','11','12','13') AND TXNUM = (SELECT MAX(TXNUM) FROM TLLOG WHERE TLTXCD = '1120')"))
             Assert.True(Find(Of Control)(v_frm, "mskTransCode").Enabled)
         End Using
-        Using v_frm = Open("1121")
+        Using v_frm = OpenTransact("1121")
             Fill(v_frm, "03", "0001000091", "10", "12a")
             Assert.Equal({"The value is not a valid number."}, Click(v_frm, "btnOK"))
         End Using
@@ -136,7 +128,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Job4_AConfirmedTransactionShowsTheServersValues_OKCommits_AdjustReturnsToEntry()
-        Using v_frm = Open("1121")
+        Using v_frm = OpenTransact("1121")
             Type(v_frm, "03", "0001000091", "10", "500000")
             Fld(v_frm, "32").Text = String.Empty
             Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
@@ -157,7 +149,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub Job5_CancelResetsAConfirmationAndClosesAnEntry_EscapeCloses()
-        Dim v_frm = Open("1121")
+        Dim v_frm = OpenTransact("1121")
         Type(v_frm, "03", "0001000091", "10", "500000")
         Click(v_frm, "btnOK")
         Click(v_frm, "btnCANCEL")
@@ -165,7 +157,7 @@ Public Class TransactTests
         Click(v_frm, "btnCANCEL")
         Assert.True(v_frm.IsDisposed)
         ' A click on Cancel from the empty account field: the press moves the focus, then the release clicks.
-        v_frm = Open("1120")
+        v_frm = OpenTransact("1120")
         Fld(v_frm, "10").Focus()
         Fld(v_frm, "03").Focus()
         Assert.Empty(Answering(Sub()
@@ -174,7 +166,7 @@ Public Class TransactTests
                                    If Not v_frm.IsDisposed Then Find(Of Button)(v_frm, "btnCANCEL").PerformClick()
                                End Sub))
         Assert.True(v_frm.IsDisposed)
-        v_frm = Open("1120")
+        v_frm = OpenTransact("1120")
         Fld(v_frm, "03").Focus()
         Assert.Empty(Answering(Sub() KeyUp(v_frm, Keys.Escape)))
         Assert.True(v_frm.IsDisposed)
@@ -213,7 +205,7 @@ Public Class TransactTests
     <InlineData("30", "B", "IN", "ABC", True), InlineData("30", "B", "NI", "ABC", False), InlineData("30", "Cash", "==", "@Cash", True)>
     <InlineData("11", "15/12/2026", "<=", "BD", False), InlineData("11", "12/12/2026", "==", "<$WORKDATE>", False), InlineData("11", "11/12/2026", ">=", "@10/12/2026", True)>
     Public Sub VerifyRules_ChecksEachOperatorAgainstItsExpression(ByVal pv_strField As String, ByVal pv_strValue As String, ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_blnPasses As Boolean)
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Fill(v_frm, "03", "0001000091", "10", "500", pv_strField, pv_strValue)
             SetRule(v_frm, pv_strField, "V", pv_strOperator, pv_strExp)
             Assert.Equal(pv_blnPasses, Verify(v_frm, Nothing))
@@ -224,7 +216,7 @@ Public Class TransactTests
     <InlineData("EX", "10++10", "", "1,000"), InlineData("MA", "10", "@700", "700"), InlineData("MI", "10", "@700", "500")>
     <InlineData("IP", "@0", "10", "500"), InlineData("FM", "@7.9", "@9", "7"), InlineData("ES", "@10M3", "", "4")>
     Public Sub ExecFldval_ComputesTheFormulaField(ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_strExp2 As String, ByVal pv_strResult As String)
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Fill(v_frm, "10", "500")
             SetRule(v_frm, "13", "E", pv_strOperator, pv_strExp, pv_strExp2)
             Run(v_frm, "ExecFldval", New XmlDocument, 0)
@@ -234,7 +226,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub BuildAMTEXPAndBuildFUNCPARA_TurnTokensIntoArithmeticAndSqlParameters()
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Fill(v_frm, "03", "0001000091", "10", "2,000,000")
             Dim v_xmlDocument As New XmlDocument
             v_xmlDocument.LoadXml("<TransactMessage FEEAMT=""10000"" VATAMT=""1000"" />")
@@ -247,7 +239,7 @@ Public Class TransactTests
     <Theory>
     <InlineData("2,000,000", "10000", "1000"), InlineData("50,000,000", "50000", "5000"), InlineData("2,000,000,000", "1000000", "100000")>
     Public Sub CreateFeemap_TakesTheRateWithinItsBoundsAndItsVAT(ByVal pv_strAmount As String, ByVal pv_strFee As String, ByVal pv_strVAT As String)
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Fill(v_frm, "10", pv_strAmount)
             Dim v_xmlDocument As New XmlDocument
             v_xmlDocument.LoadXml("<TransactMessage TLTXCD=""1120"" FEEAMT="""" VATAMT="""" />")
@@ -261,7 +253,7 @@ Public Class TransactTests
 
     <Fact>
     Public Sub TheMessage_CarriesTheHeaderTheFieldsAndTheFees()
-        Using v_frm = Open("1120")
+        Using v_frm = OpenTransact("1120")
             Fill(v_frm, "03", "0001000091", "05", "USD", "10", "2,000,000")
             Dim v_strMessage As String = Nothing
             Assert.True(Verify(v_frm, v_strMessage))

@@ -3,17 +3,9 @@ Imports CommonLibrary
 
 ''' <summary>The voucher of a transaction (TLTX.VOUCHERID, a form in REPORTS) and the amount in words it shows.</summary>
 Public Class VoucherTests
-    ''' <summary>The transaction tests' own customer and account (0001000091), which no test changes.</summary>
     Public Sub New()
-        Execute("INSERT IGNORE INTO CUSTOMERX (CUSTID, FULLNAME, CUSTTYPE, IDCODE, ADDRESS, CCYCD, STATUS) VALUES ('0001000009', 'Pham Thi Dung', 'I', '034567890123', '7 Hang Bac, Ha Noi', 'VND', 'A')")
-        Execute("INSERT IGNORE INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, STATUS) VALUES ('0001000091', '0001000009', 'VND', 9000000, 'A')")
+        AddTransactAccount()
     End Sub
-
-    Private Function Open(ByVal ParamArray pv_arrArgs() As String) As Form
-        Dim v_frm As Form = Nothing
-        Answering(Sub() v_frm = OpenScreen(New String() {"transact"}.Concat(pv_arrArgs).ToArray()))
-        Return v_frm
-    End Function
 
     Private Function Click(ByVal pv_frm As Form, ByVal pv_strButton As String, Optional ByVal pv_dialog As Action(Of Form) = Nothing) As List(Of String)
         Return Answering(Sub() Find(Of Button)(pv_frm, pv_strButton).PerformClick(), pv_dialog)
@@ -31,13 +23,13 @@ Public Class VoucherTests
         Dim v_strDir As String = Path.Combine(Path.GetDirectoryName(GetType(AppCore.frmTransact).Assembly.Location), "REPORTS")
         Execute("INSERT INTO SYSVAR (GRNAME, VARNAME, VARVALUE) VALUES ('SYSTEM', 'DIRRPTFILES', '" & v_strDir.Replace("'", "''") & "')")
         Try
-            Using v_frm = Open("1123")
+            Using v_frm = OpenTransact("1123")
                 Fill(v_frm, "03", "0001000091", "10", "2500000", "30", "Nop tien hoc phi")
                 Assert.Empty(Click(v_frm, "btnOK"))
             End Using
             Dim v_strTxNum As String = CStr(Execute("SELECT MAX(TXNUM) FROM TLLOG WHERE TLTXCD = '1123'"))
             Dim v_strReport As String = Nothing
-            Using v_frm = Open("view", "14/12/2026", v_strTxNum)
+            Using v_frm = OpenTransact("view", "14/12/2026", v_strTxNum)
                 Assert.Empty(Click(v_frm, "btnVoucher", Sub(dlg)
                                                             v_strReport = Find(Of TextBox)(dlg, "crvReport").Text
                                                             dlg.Close()
@@ -49,7 +41,7 @@ Public Class VoucherTests
                                              "Ngày 14 tháng 12 năm 2026", "Teller: Nguyen Van An (0001)"}
                 Assert.Contains(v_strLine, v_strReport)
             Next
-            Using v_frm = Open("1121")
+            Using v_frm = OpenTransact("1121")
                 Fill(v_frm, "03", "0001000091", "10", "500000")
                 Assert.Empty(Click(v_frm, "btnOK"))
                 Assert.Equal({"The voucher form does not exist."}, Click(v_frm, "btnVoucher"))

@@ -18,6 +18,8 @@ Partial Public Class frmTransact
             ResetScreen(True)
             If TxDate.Length > 0 AndAlso TxNum.Length > 0 Then
                 ViewMessage(TxDate, TxNum)
+                ' The code box, made active by ResetScreen, is now disabled: keys go to Cancel.
+                Me.ActiveControl = btnCANCEL
                 ' A viewed transaction is not entered: it has no entry rules (FLDVAL), and its
                 ' fields, checked again as the form closes, meet none.
                 mv_arrObjFldVals = New CFieldVal() {}

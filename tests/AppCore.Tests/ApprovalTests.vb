@@ -57,12 +57,12 @@ Public Class ApprovalTests
                            String.Join(",", {"btnOK", "btnApprove", "btnReject", "btnRefuse"}.Where(Function(b) Find(Of Button)(pv_frm, b).Visible)))
     End Function
 
-    ''' <summary>Records what the view showed and clicks the button on it, Cancel when none is given.</summary>
+    ''' <summary>Records what the view showed and clicks the button on it, Cancel when none is given, or presses a real Escape.</summary>
     Private Function Act(ByVal pv_strButton As String, ByVal pv_lstShown As List(Of String)) As Action(Of Form)
         Return Sub(v)
                    Try
                        pv_lstShown.Add(Shown(v))
-                       Find(Of Button)(v, If(pv_strButton = String.Empty, "btnCANCEL", pv_strButton)).PerformClick()
+                       If pv_strButton = "Escape" Then PressKey(v, "Escape") Else Find(Of Button)(v, If(pv_strButton = String.Empty, "btnCANCEL", pv_strButton)).PerformClick()
                    Catch ex As Exception
                        pv_lstShown.Add(ex.ToString())
                    End Try
@@ -94,11 +94,11 @@ Public Class ApprovalTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ViewShowsACompletedOneWithoutApproval_NextWithNothingPendingSaysSo()
+    Public Sub Job3_ViewShowsACompletedOneWithoutApprovalAndEscapeClosesIt_NextWithNothingPendingSaysSo()
         Dim v_lstShown As New List(Of String)
         Assert.Empty(Run(Act("", v_lstShown), "", "transact", "view", "11/12/2026", "0001000900"))
         Dim v_strTxNum As String = Submit("1000000")
-        Assert.Empty(Run(Act("", v_lstShown), "", "transact", "view", "14/12/2026", v_strTxNum))
+        Assert.Empty(Run(Act("Escape", v_lstShown), "", "transact", "view", "14/12/2026", v_strTxNum))
         Assert.Equal({"1120 0001000001 250000000 False 2 CASHDEP ", "1120 0001000001 1000000 False 2 CASHDEP "}, v_lstShown)
         For Each v_strPending As String In Logged("SELECT GROUP_CONCAT(TXNUM) FROM TLLOG WHERE TXSTATUS = '4'").Split({","c}, StringSplitOptions.RemoveEmptyEntries)
             Assert.Equal("0", Authorize("RefuseMessage", v_strPending, "cleared").GetAttribute("ERRCODE"))

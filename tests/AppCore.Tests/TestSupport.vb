@@ -77,10 +77,10 @@ Public Module TestSupport
         Return v_lstRows
     End Function
 
-    ''' <summary>Presses a real Enter on the display (xdotool, the pointer over the form) and lets the form take it.</summary>
-    Public Sub PressEnter(ByVal pv_frm As Form)
+    ''' <summary>Presses a real key (xdotool's name for it) on the display, the pointer over the form, and lets the form take it.</summary>
+    Public Sub PressKey(ByVal pv_frm As Form, ByVal pv_strKey As String)
         Dim v_ptOver As Drawing.Point = pv_frm.PointToScreen(New Drawing.Point(pv_frm.ClientSize.Width \ 2, 5))
-        Process.Start("xdotool", String.Format("mousemove {0} {1} key Return", v_ptOver.X, v_ptOver.Y)).WaitForExit()
+        Process.Start("xdotool", String.Format("mousemove {0} {1} key {2}", v_ptOver.X, v_ptOver.Y, pv_strKey)).WaitForExit()
         For i As Integer = 1 To 25 : Application.DoEvents() : Threading.Thread.Sleep(20) : Next
     End Sub
 

@@ -59,7 +59,7 @@ Public Class TransactTests
             ' A real Enter on the drop-down moves on and keeps its choice.
             Type(v_frm, "03", "0001000091")
             Fld(v_frm, "06").Focus()
-            PressEnter(v_frm)
+            PressKey(v_frm, "Return")
             Assert.Equal("mskData10", v_frm.ActiveControl.Name)
             Assert.Equal({"14/12/2026", "14/12/2026", "0001", "VND", "Cash deposit to an account"}, _
                          {"BUSDATE", "11", "88", "05", "30"}.Select(Function(f) Fld(v_frm, f).Text))

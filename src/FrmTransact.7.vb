@@ -106,7 +106,7 @@ Partial Public Class frmTransact
                 Me.CreateFeemap(xTXMSG)
                 Me.ShowFEEDetails(Me.mskTransCode.Text)
             Else
-                Me.TabFEEDetails.Dispose()
+                Me.tabTransact.TabPages.Remove(Me.TabFEEDetails)
             End If
             intFldCnt = mv_arrObjFldVals.GetLength(0)
             If intFldCnt > 0 Then
@@ -186,7 +186,7 @@ Partial Public Class frmTransact
                                                 blnFlag = False
                                                 strValExp = mv_arrObjFldVals(i).VALEXP.Substring(0, 2)
 
-                                                For l = 0 To intFldCnt - 1
+                                                For l = 0 To mv_arrObjFields.GetLength(0) - 1
                                                     If Not (mv_arrObjFields(l) Is Nothing) AndAlso String.Compare(mv_arrObjFields(l).FieldName, strValExp) = 0 Then
                                                         m = l
                                                     End If

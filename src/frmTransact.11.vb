@@ -627,7 +627,7 @@ Partial Public Class frmTransact
             If TypeOf sender Is FlexMaskEditBox Then
                 Dim myMaskEdit As FlexMaskEditBox = CType(sender, FlexMaskEditBox)
                 ' Only the length of "022C", which is 4, is used. A mask box holding at least 4
-                ' characters gets everything selected.
+                ' characters gets everything selected; a shorter one gets the caret at its end.
                 If mv_arrObjFields(v_iFmtCodeindex).ColumnName = "CUSTODYCD" Then
                     ' Validate Adding the Custody Code ( Code + Suf ) or Only Code. 
                     If (Len(myMaskEdit.Text) >= "022C".Length) Then
@@ -635,7 +635,7 @@ Partial Public Class frmTransact
                         myMaskEdit.SelectionLength = Len(myMaskEdit.Text)
                     Else
                         myMaskEdit.SelectionStart = "022C".Length
-                        myMaskEdit.SelectionLength = Len(myMaskEdit.Text) - "022C".Length
+                        myMaskEdit.SelectionLength = Math.Max(Len(myMaskEdit.Text) - "022C".Length, 0)
                     End If
                 Else
                     myMaskEdit.SelectionStart = 0

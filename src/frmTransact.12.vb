@@ -232,7 +232,8 @@ Partial Public Class frmTransact
             lngResult = ExecFldval(xmlDocFldval, iIndex)
             If lngResult = CInt(-1) Then
                 If Not ShowValMsg(mv_arrObjFldVals(iIndex), UserLanguage) Then
-                    pnTransDetail.Controls(iIndex).Focus()  'validate fail then set focus
+                    CType(sender, Control).Focus()  'validate fail then keep the focus on the field
+                    e.Cancel = True
                 Else
                     Exit Sub
 
@@ -270,6 +271,7 @@ Partial Public Class frmTransact
             If xmlNLData.Count >= CInt(1) Then
                 MessageBox.Show(mv_ResourceManager.GetString("ERR_POSTING_DATE_MUST_BE_WORK_DATE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 pnTransDetail.Controls(1).Focus()
+                e.Cancel = True
                 Exit Sub
             End If
         Catch oExp As Exception

@@ -92,7 +92,7 @@ Partial Public Class frmTransact
                             sTemp = Trim(txt.Text)
                             sCustodycd = Mid(sTemp, 1, "022C".Length)
                             sAddNo = Mid(sTemp, 5)
-                            sTemp = sCustodycd & Mid("000000", 1, 6 - sAddNo.Length) & sAddNo
+                            sTemp = sCustodycd & Mid("000000", 1, Math.Max(6 - sAddNo.Length, 0)) & sAddNo
 
                             strTemp = sTemp
                             CType(sender, Control).Text = sTemp.ToUpper()
@@ -325,7 +325,8 @@ Partial Public Class frmTransact
             lng = ExecFldval(xmlDocExecfld, iArrayIndex)
             If lng = -1 Then
                 If Not ShowValMsg(mv_arrObjFldVals(iArrayIndex), UserLanguage) Then
-                    Me.pnTransDetail.Controls(iArrayIndex).Focus()
+                    CType(sender, Control).Focus()
+                    e.Cancel = True
                 End If
                 Exit Sub
             End If

@@ -148,10 +148,10 @@ Partial Public Class frmTransact
                                             ' Ceiling division on an "XMY" expression. For "10M3"
                                             ' the remainder 1 is above zero, so the field shows 10
                                             ' \ 3 + 1 = 4. For "9M3" it shows 9 / 3 = 3. A zero Y
-                                            ' sets the remainder to 0.
+                                            ' sets the remainder to 0 and shows 0.
                                             mv_dFMI = IIf(mv_dFMY <> 0, mv_dFMX Mod mv_dFMY, 0)
 
-                                            pnTransDetail.Controls(i).Text = IIf(mv_dFMI > 0, mv_dFMX \ mv_dFMY + 1, IIf(mv_dFMY > 0, mv_dFMX / mv_dFMY, 0)).ToString
+                                            pnTransDetail.Controls(i).Text = If(mv_dFMI > 0, mv_dFMX \ mv_dFMY + 1, If(mv_dFMY > 0, mv_dFMX / mv_dFMY, 0)).ToString
                                         End If
 
                                     Case "FX"
@@ -204,7 +204,7 @@ Partial Public Class frmTransact
                                                 pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", mv_strAvail)
                                             ElseIf mv_strTemp2 = "BALANCE" Then
 
-                                                mv_strBalance = mv_dAccruedBonus.ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
+                                                mv_strBalance = CDbl(mv_arrResults(0)).ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
                                                 pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", mv_strBalance)
                                             ElseIf mv_strTemp2 = "MINBAL" Then
 

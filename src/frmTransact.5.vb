@@ -223,7 +223,7 @@ Partial Public Class frmTransact
                                 cboData.Width = lstLen
                                 cboData.Tag = i
                                 cboData.Enabled = mv_arrObjFields(i).Enabled
-                                mskData.ReadOnly = CBool(mv_arrObjFields(i).OnlyRead)
+                                CType(cboData, ComboBoxEx).ReadOnly = CBool(mv_arrObjFields(i).OnlyRead)
                                 cboData.Name = PREFIXED_MSKDATA & Trim(mv_arrObjFields(i).FieldName)
                                 cboData.DropDownStyle = ComboBoxStyle.DropDown
                                 AddHandler cboData.Validating, AddressOf v_cboData_Validating

@@ -107,6 +107,8 @@ Partial Public Class frmTransact
 
                             'Values of the entered fields
                         Case Else
+                            ' A code that matches no control adds nothing.
+                            strControlValue = Nothing
                             For Each objControl In pnTransDetail.Controls
                                 ' The first control whose name contains the prefix plus the code
                                 ' is used. A code can therefore match a longer field name, and
@@ -197,7 +199,8 @@ Partial Public Class frmTransact
                         If (strVar.StartsWith("@")) Then
                             strControlValue = strVar.Substring(1)
                         Else
-                            'Get value from control
+                            'Get value from control; a code that matches no control adds nothing
+                            strControlValue = Nothing
                             For Each objControl In pnTransDetail.Controls
                                 If InStr(objControl.Name, PREFIXED_MSKDATA + strVar) > 0 Then
                                     If TypeOf objControl Is ComboBoxEx Then
@@ -219,11 +222,14 @@ Partial Public Class frmTransact
 
                                     'Convert control value according to DB field type
                                     lngIndex = CType(objControl.Tag, Int64)
-                                    ' A field without metadata skips the type conversion, and its
-                                    ' value is added as read.
-                                    If mv_arrObjFields(lngIndex) Is Nothing Then Exit For
+                                    ' A field without metadata is quoted as text, with inner quotes
+                                    ' doubled.
+                                    If mv_arrObjFields(lngIndex) Is Nothing Then
+                                        strControlValue = "'" & strControlValue.Replace("'", "''") & "'"
+                                        Exit For
+                                    End If
 
-                                    ' Character and date values are quoted with inner quotes
+                                    ' Character, date and other values are quoted with inner quotes
                                     ' doubled. Numeric values are parsed as Double, and text that
                                     ' is not a number makes the conversion throw, which is logged
                                     ' and rethrown.
@@ -233,6 +239,8 @@ Partial Public Class frmTransact
                                         strControlValue = "'" & strControlValue.Replace("'", "''") & "'"
                                     ElseIf mv_arrObjFields(lngIndex).DataType = "N" Then
                                         strControlValue = CType(strControlValue, Double).ToString
+                                    Else
+                                        strControlValue = "'" & strControlValue.Replace("'", "''") & "'"
                                     End If
                                     Exit For
 
@@ -276,7 +284,8 @@ Partial Public Class frmTransact
 
                         'All others
                     Case Else
-                        'Get value from control
+                        'Get value from control; a code that matches no control adds nothing
+                        strControlValue = Nothing
                         For Each objControl In pnTransDetail.Controls
                             If InStr(objControl.Name, PREFIXED_MSKDATA + strVar) > 0 Then
                                 If TypeOf objControl Is ComboBoxEx Then

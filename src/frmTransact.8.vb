@@ -30,6 +30,7 @@ Partial Public Class frmTransact
     ''' </summary>
     Private Function ShowFEEDetails(ByVal pv_tltxcd As String)
         ' The tab is rebuilt from scratch on each call, so grids from earlier codes are dropped.
+        If Not tabTransact.TabPages.Contains(TabFEEDetails) Then tabTransact.TabPages.Add(TabFEEDetails)
         TabFEEDetails.Controls.Clear()
         Dim mv_Gridex As New GridEx()
         With mv_Gridex
@@ -83,10 +84,10 @@ Partial Public Class frmTransact
             v_bizBDS.Message(v_strMsgAccInfoQuery)
             FillDataGrid(mv_Gridex, v_strMsgAccInfoQuery, "", "", "", 0, 0, 0)
             TabFEEDetails.Controls.Add(mv_Gridex)
-            ' With no active fee for the code, the page is disposed, which also takes it out of
-            ' tabTransact.
+            ' With no active fee for the code, the page is taken out of tabTransact until a
+            ' code with fees puts it back.
             If mv_Gridex.DataRows.Count = 0 Then
-                TabFEEDetails.Dispose()
+                tabTransact.TabPages.Remove(TabFEEDetails)
             End If
         End With
     End Function
@@ -120,6 +121,7 @@ Partial Public Class frmTransact
                     i_Index = CInt(oCtl.Tag)
                     v_strFielName = Trim(mv_arrObjFields(i_Index).FieldName)
                     v_strColName = Trim(mv_arrObjFields(i_Index).ColumnName)
+                    v_strFielType = Trim(mv_arrObjFields(i_Index).DataType)
                     v_strPrintInfo = Replace(mv_arrObjFields(i_Index).PrintInfo, "#", String.Empty) 'replace all # mark
 
                     If Len(v_strPrintInfo) > 0 Then

@@ -75,6 +75,19 @@ Public Class TransactTests
             Assert.Equal("1121", Find(Of Control)(v_frm, "mskTransCode").Text)
             Assert.Equal("Cash withdrawal from an account", Find(Of Label)(v_frm, "lblTransCaption").Text)
         End Using
+        ' A read-only drop-down (DISABLE R) keeps its choice; the posting date stays editable.
+        Execute("UPDATE FLDMASTER SET DISABLE = 'R' WHERE OBJNAME = '1120' AND FLDNAME = '06'")
+        Try
+            Using v_frm = OpenTransact("1120")
+                Assert.False(CType(Fld(v_frm, "BUSDATE"), TextBox).ReadOnly)
+                Fld(v_frm, "06").Focus()
+                PressKey(v_frm, "Down")
+                PressKey(v_frm, "q")
+                Assert.Equal({"C", "Cash"}, {CType(Fld(v_frm, "06"), ComboBoxEx).SelectedValue, Fld(v_frm, "06").Text})
+            End Using
+        Finally
+            Execute("UPDATE FLDMASTER SET DISABLE = 'N' WHERE OBJNAME = '1120' AND FLDNAME = '06'")
+        End Try
     End Sub
 
     <Fact>
@@ -99,12 +112,22 @@ Public Class TransactTests
             Assert.Equal({"The 4th character of the custody code must be C, P, F, E or M."}, Type(v_frm, "02", "001X12"))
             Assert.Empty(Type(v_frm, "02", "022c12"))
             Assert.Equal("022C000012", Fld(v_frm, "02").Text)
+            Assert.Equal({"A custody code has 10 characters."}, Type(v_frm, "02", "022C1234567"))
+            ' The same field in a mask box, entered while it holds less than "022C".
+            Dim v_mskCode As New AppCore.FlexMaskEditBox With {.Tag = Fld(v_frm, "02").Tag, .Text = "02"}
+            Assert.Empty(Answering(Sub() CType(v_frm, AppCore.frmTransact).mskData_GotFocus(v_mskCode, EventArgs.Empty)))
         End Using
     End Sub
 
     <Fact>
     Public Sub Job3_OKSendsTheTransactionWithItsFee_AMistakeIsRefusedAndNothingSent()
-        Using v_frm = OpenTransact("1120")
+        Using v_frm = OpenTransact("1123")
+            ' A code without fees is sent first; 1120 follows on the same screen.
+            Fill(v_frm, "03", "0001000091", "10", "1000")
+            Assert.Empty(Click(v_frm, "btnOK"))
+            Find(Of Control)(v_frm, "mskTransCode").Focus()
+            Find(Of Control)(v_frm, "mskTransCode").Text = "1120"
+            Assert.Empty(Answering(Sub() KeyDown(v_frm, Keys.Enter)))
             Dim v_strCount = Logged("SELECT COUNT(*) FROM TLLOG")
             Fill(v_frm, "03", "0001000091", "10", "2000000", "11", "13/12/2026")
             Assert.Equal({"The value date is a holiday"}, Click(v_frm, "btnOK"))
@@ -135,6 +158,9 @@ Public Class TransactTests
             Assert.Empty(Click(v_frm, "btnOK"))
             Assert.False(Find(Of Control)(v_frm, "mskTransCode").Enabled)
             Assert.Equal("7 Hang Bac, Ha Noi", Fld(v_frm, "32").Text)
+            Dim v_xmlConfirm As New XmlDocument
+            v_xmlConfirm.LoadXml(CType(v_frm, AppCore.frmTransact).MessageData)
+            Assert.Equal("C", v_xmlConfirm.SelectSingleNode("//fields/entry[@fldname='32']/@fldtype").Value)
             Assert.Equal(2, CType(Find(Of TabPage)(v_frm, "tabAccountEntry").Controls(0), GridEx).DataRows.Count)
             Assert.Equal(v_strCount, Logged("SELECT COUNT(*) FROM TLLOG"))
             Assert.Empty(Click(v_frm, "btnAdjust"))
@@ -213,11 +239,33 @@ Public Class TransactTests
     End Sub
 
     <Theory>
+    <InlineData("10", "-500"), InlineData("06", "C")>
+    Public Sub ALookupRuleThatRefusesKeepsTheFocusOnItsField(ByVal pv_strField As String, ByVal pv_strValue As String)
+        Using v_frm = OpenTransact("1120")
+            Fill(v_frm, "10", "-500")
+            SetRule(v_frm, pv_strField, "I", "FX", "SIGN", "10")
+            Assert.Equal({"refused"}, Type(v_frm, pv_strField, pv_strValue))
+            Assert.Equal("mskData" & pv_strField, v_frm.ActiveControl.Name)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VerifyRules_IFSetsTheFieldWhenItsConditionHolds()
+        Using v_frm = OpenTransact("1120")
+            Fill(v_frm, "03", "0001000091", "10", "500")
+            SetRule(v_frm, "13", "E", "IF", "10==10**@1", "@7")
+            Assert.True(Verify(v_frm, Nothing))
+            Assert.Equal("7", Fld(v_frm, "13").Text)
+        End Using
+    End Sub
+
+    <Theory>
     <InlineData("EX", "10++10", "", "1,000"), InlineData("MA", "10", "@700", "700"), InlineData("MI", "10", "@700", "500")>
-    <InlineData("IP", "@0", "10", "500"), InlineData("FM", "@7.9", "@9", "7"), InlineData("ES", "@10M3", "", "4")>
+    <InlineData("IP", "@0", "10", "500"), InlineData("FM", "@7.9", "@9", "7"), InlineData("ES", "@10M3", "", "4"), InlineData("ES", "@10M0", "", "0")>
+    <InlineData("RM", "03", "BALANCE", "9,000,000")>
     Public Sub ExecFldval_ComputesTheFormulaField(ByVal pv_strOperator As String, ByVal pv_strExp As String, ByVal pv_strExp2 As String, ByVal pv_strResult As String)
         Using v_frm = OpenTransact("1120")
-            Fill(v_frm, "10", "500")
+            Fill(v_frm, "03", "0001000091", "10", "500")
             SetRule(v_frm, "13", "E", pv_strOperator, pv_strExp, pv_strExp2)
             Run(v_frm, "ExecFldval", New XmlDocument, 0)
             Assert.Equal(pv_strResult, Fld(v_frm, "13").Text)
@@ -225,14 +273,19 @@ Public Class TransactTests
     End Sub
 
     <Fact>
-    Public Sub BuildAMTEXPAndBuildFUNCPARA_TurnTokensIntoArithmeticAndSqlParameters()
+    Public Sub BuildAMTEXPBuildFUNCPARAAndBuildCONCAT_TurnTokensIntoArithmeticSqlParametersAndText()
         Using v_frm = OpenTransact("1120")
-            Fill(v_frm, "03", "0001000091", "10", "2,000,000")
+            Fill(v_frm, "03", "0001000091", "10", "2,000,000", "30", "Cash")
             Dim v_xmlDocument As New XmlDocument
             v_xmlDocument.LoadXml("<TransactMessage FEEAMT=""10000"" VATAMT=""1000"" />")
-            Assert.Equal({"2000000+10000-1000*(1)", "12", "14/12/2026"}, _
-                         {"10++FF--VV**((@1))", "@12", "BD"}.Select(Function(e) CStr(Run(v_frm, "BuildAMTEXP", v_xmlDocument, e))))
-            Assert.Equal("'0001000091',TO_DATE('14/12/2026','dd/MM/yyyy'),'0001',x,2000000,'C'", Run(v_frm, "BuildFUNCPARA", "03##BD##BR##@x##10##06"))
+            ' A code that matches no field (ZZ) adds nothing.
+            Assert.Equal({"2000000+10000-1000*(1)", "12", "14/12/2026", "2000000+"}, _
+                         {"10++FF--VV**((@1))", "@12", "BD", "10++ZZ"}.Select(Function(e) CStr(Run(v_frm, "BuildAMTEXP", v_xmlDocument, e))))
+            Assert.Equal("'0001000091',TO_DATE('14/12/2026','dd/MM/yyyy'),'0001',x,2000000,'C',", Run(v_frm, "BuildFUNCPARA", "03##BD##BR##@x##10##06##ZZ"))
+            Assert.Equal("0001000091Cash", Run(v_frm, "BuildCONCAT", "03&&ZZ&&30"))
+            ' A field of another type (a password) is quoted as text.
+            CType(Member(v_frm, "mv_arrObjFields"), CFieldMaster())(CInt(Fld(v_frm, "30").Tag)).DataType = "P"
+            Assert.Equal("'Cash'", Run(v_frm, "BuildFUNCPARA", "30"))
         End Using
     End Sub
 

@@ -153,7 +153,7 @@ Public Class frmReplicate
                     pp_DATA = BuildXMLObjMsg("", BranchId, "", "", "Y", "O", "SA.SYNCODE", "ADHOC", "", "", _
                                   "RefreshCode", "", "", "", "", "", "T", "", "", "VN")
                     pp_Document.LoadXml(pp_DATA)
-                    pp_NodeRoot = pp_Document.CreateElement(1, "fields", "")
+                    pp_NodeRoot = pp_Document.CreateElement("fields")
 
                     Dim i As Integer
                     For i = 0 To lstDATA.Items.Count - 1
@@ -416,9 +416,10 @@ Public Class frmReplicate
         Call DoResizeForm()
     End Sub
     ''' <summary>
-    ''' KeyPreview is on, so Enter anywhere on the form submits and Escape closes.
+    ''' KeyPreview is on, so Enter anywhere on the form submits and Escape closes. They act on
+    ''' the key's press, so the release of a key that answered a message box starts nothing.
     ''' </summary>
-    Private Sub frmRefreshCode_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyUp
+    Private Sub frmRefreshCode_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode
             Case Keys.Escape
                 Call OnClose()

@@ -39,8 +39,10 @@ Public Class ReplicateTests
     Public Sub SelectAllAndEnter_SendsEverySet_NoSendsNothing()
         Using v_frm = OpenScreen("replicate")
             Find(Of CheckBox)(v_frm, "chkSelectAll").Checked = True
-            Assert.Empty(Sent(Sub() Answering(Sub() KeyUp(v_frm, Keys.Enter), DialogResult.No)))
-            Assert.Equal(3, Sent(Sub() Answering(Sub() KeyUp(v_frm, Keys.Enter), DialogResult.Yes)).Count)
+            Assert.Empty(Sent(Sub() Answering(Sub() KeyDown(v_frm, Keys.Enter), DialogResult.No)))
+            Assert.Equal(3, Sent(Sub() Answering(Sub() KeyDown(v_frm, Keys.Enter), DialogResult.Yes)).Count)
+            ' The release of the Enter that answered the last box comes to the form: it starts nothing.
+            Assert.Empty(Answering(Sub() KeyUp(v_frm, Keys.Enter)))
         End Using
     End Sub
 
@@ -78,7 +80,7 @@ Public Class ReplicateTests
         Find(Of Button)(v_frm, "btnCancel").PerformClick()
         Assert.True(v_frm.IsDisposed)
         v_frm = OpenScreen("replicate")
-        KeyUp(v_frm, Keys.Escape)
+        KeyDown(v_frm, Keys.Escape)
         Assert.True(v_frm.IsDisposed)
     End Sub
 End Class

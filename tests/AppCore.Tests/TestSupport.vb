@@ -84,6 +84,11 @@ Public Module TestSupport
         For i As Integer = 1 To 25 : Application.DoEvents() : Threading.Thread.Sleep(20) : Next
     End Sub
 
+    ''' <summary>Raises the form's KeyDown as a key pressed on it.</summary>
+    Public Sub KeyDown(ByVal pv_frm As Form, ByVal pv_key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})
+    End Sub
+
     ''' <summary>Raises the form's KeyUp as a key released on it.</summary>
     Public Sub KeyUp(ByVal pv_frm As Form, ByVal pv_key As Keys)
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})

@@ -33,10 +33,6 @@ Public Class TransactTests
         Return Answering(Sub() Find(Of Button)(pv_frm, pv_strButton).PerformClick())
     End Function
 
-    Private Sub KeyDown(ByVal pv_frm As Form, ByVal pv_key As Keys)
-        GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, {New KeyEventArgs(pv_key)})
-    End Sub
-
     Private Function Logged(ByVal pv_strSQL As String) As String
         Return Convert.ToString(Execute(pv_strSQL))
     End Function

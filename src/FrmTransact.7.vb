@@ -516,7 +516,7 @@ Partial Public Class frmTransact
                                                     objSBCLDR = New BDSDeliveryManagement()
                                                     xmlSBCLDR = New XmlDocument
 
-                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & datLoopDate & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
+                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & datLoopDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
                                                     strSBCLDRSSOBJMSG = CommonLibrary.modCommond.BuildXMLObjMsg("", Me.BranchId, "", Me.TellerId, "N", "O", "SA.FLDVAL", "INQUIRY", strSBCLDRSSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
                                                     objSBCLDR.Message(strSBCLDRSSOBJMSG)
                                                     xmlSBCLDR.LoadXml(strSBCLDRSSOBJMSG)
@@ -587,7 +587,7 @@ Partial Public Class frmTransact
                     xmlnodList1 = xmlHOLIDAYS.SelectNodes("/ObjectMessage/ObjData")
                     If xmlnodList1.Count >= 1 Then
                         MessageBox.Show(mv_ResourceManager.GetString("ERR_POSTING_DATE_MUST_BE_WORK_DATE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                        Me.pnTransDetail.Controls.Item(k).Focus()
+                        Me.pnTransDetail.Controls.Item("mskDataBUSDATE").Focus()
                         Return False
                     End If
 

@@ -301,7 +301,10 @@ Partial Public Class frmTransact
                                 End If
                             Next
                         End If
-                    Catch
+                    Catch exp As Exception
+                        LogError.Write("Error source: " & exp.Source & ControlChars.CrLf & _
+                                    "Error code: System error!" & ControlChars.CrLf & _
+                                    "Error message: " & exp.Message, EventLogEntryType.Error)
                     End Try
                 Next
 

@@ -164,9 +164,9 @@ Partial Public Class frmTransact
                                         l_strLabel = Mid(Me.ActiveControl.Name, Len(PREFIXED_MSKDATA) + 1)
                                         FillLookupData(l_strLabel, Mid(l_frmLookup.RETURNDATA, 1, l_ReturnValue - 1), l_frmLookup.FULLDATA, "VALUE")
                                     End If
-                                    l_frmLookup.Dispose()
-                                    l_frmLookup = Nothing
                                 End If
+                                l_frmLookup.Dispose()
+                                l_frmLookup = Nothing
                             End If
                         End If
                     End If
@@ -191,6 +191,7 @@ Partial Public Class frmTransact
                                 l_frmContractInfo.BusDate = Me.BusDate
                                 l_frmContractInfo.TLTXCD = mv_strObjectName
                                 l_frmContractInfo.ShowDialog()
+                                l_frmContractInfo.Dispose()
                                 Exit For
                             End If
                         Next
@@ -276,6 +277,7 @@ Partial Public Class frmTransact
                                     mv_retIDPLACE = System.String.Empty
                                     mv_retADDRESS = System.String.Empty
                                 End If
+                                l_frmContractInfo.Dispose()
                             End If
                         End If
                     End If

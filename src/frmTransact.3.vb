@@ -115,7 +115,7 @@ Partial Public Class frmTransact
                             ' REFCODE in one form. Empty or non-numeric text throws here.
                             strRefValue = Convert.ToDouble(ctl.Text).ToString()
                         End If
-                        If strRefValue Is Nothing Or Len(strValue) = 0 Then
+                        If strRefValue Is Nothing Or Len(strRefValue) = 0 Then
                             strRefValue = "0"
                         End If
                         Exit For

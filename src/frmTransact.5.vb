@@ -507,6 +507,7 @@ Partial Public Class frmTransact
                                 xmlNodes = objXMLDoc.SelectNodes("/ObjectMessage/ObjData")
 
                                 xmlNodes = objXMLDoc.SelectNodes("/ObjectMessage/ObjData")
+                                v_Label = String.Empty
                                 For j = 0 To xmlNodes.Count - 1
                                     For k = 0 To xmlNodes.Item(j).ChildNodes.Count - 1
                                         objXMLNode = xmlNodes.Item(j).ChildNodes(k)
@@ -531,7 +532,7 @@ Partial Public Class frmTransact
                 End If
             Next
         Catch ex As Exception
-
+            LogError.Write(ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Error)
         Finally
             objXMLDoc = Nothing
             bc = Nothing

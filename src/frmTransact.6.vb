@@ -103,7 +103,7 @@ Partial Public Class frmTransact
 
                             'BD is taken as current business date
                         Case Is = "BD"
-                            strOperator = BusDate
+                            strOperator = strOperator & BusDate
 
                             'Values of the entered fields
                         Case Else

@@ -333,7 +333,7 @@ Partial Public Class frmTransact
                                 'Edit data into current display
                                 HoldamtNode = v_xmlDocument.SelectSingleNode("TransactMessage/fields/entry[@defname='HOLDAMT']")
                                 v_strData = entryNode.Attributes("holdamt").Value
-                                mv_strBankQue = v_strData
+                                mv_strHoldAmt = v_strData
 
                                 'Edit Xml message
                                 Dim NewNode As System.Xml.XmlNode

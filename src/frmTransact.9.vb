@@ -515,6 +515,7 @@ Partial Public Class frmTransact
                     btnEntries.Top = lblHelper.Top
                     btnReject.Top = lblHelper.Top
                     btnApprove.Top = lblHelper.Top
+                    btnRefuse.Top = lblHelper.Top
                 End With
             Else
 

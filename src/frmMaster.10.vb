@@ -33,6 +33,8 @@ Partial Public Class frmMaster
                             ' Controls bind to columns by Tag, compared case-insensitively with
                             ' the column name.
                             If UCase(v_dtcFieldInTable.ColumnName) = UCase(CType(v_ctrlControl, System.Windows.Forms.TextBox).Tag) Then
+                                v_strFieldType = String.Empty
+                                v_DataType = String.Empty
                                 For v_iCount = 0 To UBound(mv_arrObjFields) - 1
                                     If UCase(CType(v_ctrlControl, System.Windows.Forms.TextBox).Tag) = mv_arrObjFields(v_iCount).FieldName Then
                                         v_strFieldType = mv_arrObjFields(v_iCount).FieldType
@@ -93,9 +95,9 @@ Partial Public Class frmMaster
                 End If
             Next
         Catch ex As Exception
-            ' Errors are logged and swallowed, so the caller may receive a partly filled row with
-            ' no sign of failure.
+            ' Errors are logged and rethrown, so the caller does not take a partly filled row.
             CommonLibrary.LogError.Write("Error source: " & v_strERROR_SOURCE & "-" & pv_ctrl.Name & vbNewLine & "Error code: " & v_lngErrCode.ToString & vbNewLine & "Error message: " & ex.Message, EventLogEntryType.Error)
+            Throw ex
         End Try
     End Sub
 
@@ -204,7 +206,7 @@ Partial Public Class frmMaster
                             Else
                                 v_strColName = mv_arrObjFields(i).FieldName
                             End If
-                            If mv_arrObjFields(i).Mandatory And TypeOf v_ctrlControl Is ComboBox And mv_arrObjFields(i).Visible And v_strFieldValue Is Nothing Then
+                            If mv_arrObjFields(i).Mandatory And TypeOf v_ctrlControl Is ComboBox And mv_arrObjFields(i).Visible And v_strFieldValue.Trim.Length = 0 Then
                                 If UserLanguage = "EN" Then
                                     MsgBox(Replace(ResourceManager.GetString("ERR_COMBOBOX_SELECTVALUE"), "@", mv_arrObjFields(i).EnCaption), MsgBoxStyle.Information, "FlexCustodian")
                                 Else
@@ -351,7 +353,10 @@ Partial Public Class frmMaster
 
             Next v_i
         Catch ex As Exception
-            ' On any failure the list is shown with whatever rows were loaded before the error.
+            ' On any failure the list is shown with whatever rows were loaded before the error,
+            ' and the error is logged and shown.
+            CommonLibrary.LogError.Write("Error source: AppCore.frmMaster." & ObjectName & ".DoFillReturnValue" & vbNewLine & "Error message: " & ex.Message, EventLogEntryType.Error)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")
             v_ctrlAccountEntries.Visible = True
             Exit Sub
         End Try

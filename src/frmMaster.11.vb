@@ -262,7 +262,7 @@ Partial Public Class frmMaster
                                 ' match. A field absent from the message reads as an empty string,
                                 ' so two absent fields also match.
                                 If strType = "1" And (UCase(Trim(strCFCUSTID)) <> UCase(Trim(strCUSTID)) Or UCase(Trim(strIDCODE)) <> UCase(Trim(strACNIDCODE)) Or UCase(Trim(strIDDATE)) <> UCase(Trim(strACNIDDATE))) Then
-                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_DIFFERENCE_INFO"), vbOKCancel + vbCritical + vbQuestion, "FlexCustodian") = vbCancel Then
+                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_DIFFERENCE_INFO"), vbOKCancel + vbCritical, "FlexCustodian") = vbCancel Then
                                         Exit Sub
                                     End If
                                 End If
@@ -299,7 +299,7 @@ Partial Public Class frmMaster
                                 ' Here a missing COUNT leaves dblCount at 0, so the not-linked
                                 ' warning is shown when TYPE is 1.
                                 If strType = "1" And dblCount = 0 Then
-                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_BANKACC_NOT_LINK"), vbOKCancel + vbCritical + vbQuestion, "FlexCustodian") = vbCancel Then
+                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_BANKACC_NOT_LINK"), vbOKCancel + vbCritical, "FlexCustodian") = vbCancel Then
                                         Exit Sub
                                     End If
                                 End If
@@ -512,7 +512,7 @@ Partial Public Class frmMaster
                                 ' Same identity comparison as on add: trimmed, upper-cased, and
                                 ' only for TYPE 1.
                                 If strType = "1" And (UCase(Trim(strCFCUSTID)) <> UCase(Trim(strCUSTID)) Or UCase(Trim(strIDCODE)) <> UCase(Trim(strACNIDCODE)) Or UCase(Trim(strIDDATE)) <> UCase(Trim(strACNIDDATE))) Then
-                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_DIFFERENCE_INFO"), vbOKCancel + vbCritical + vbQuestion, "FlexCustodian") = vbCancel Then
+                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_DIFFERENCE_INFO"), vbOKCancel + vbCritical, "FlexCustodian") = vbCancel Then
                                         Exit Sub
                                     End If
                                 End If
@@ -546,7 +546,7 @@ Partial Public Class frmMaster
                                 ' As on add, a missing COUNT reads as 0 and shows the not-linked
                                 ' warning for TYPE 1.
                                 If strType = "1" And dblCount = 0 Then
-                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_BANKACC_NOT_LINK"), vbOKCancel + vbCritical + vbQuestion, "FlexCustodian") = vbCancel Then
+                                    If MsgBox(mv_resourceManager.GetString("ERR_CFOTHERACC_BANKACC_NOT_LINK"), vbOKCancel + vbCritical, "FlexCustodian") = vbCancel Then
                                         Exit Sub
                                     End If
                                 End If

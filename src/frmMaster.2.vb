@@ -69,7 +69,7 @@ Partial Public Class frmMaster
                     Next
                     'build the query command to get data from database
                     strSQL = "SELECT *  FROM  (" & strSearchCmd & ") WHERE REPLACE(" & strLeftLookupName & ",'.','')='" & Replace(strKeyNam, "'", "''") & "'"
-                    strSQL = strSQL.Replace("<$BRID>", "0001")
+                    strSQL = strSQL.Replace("<$BRID>", BranchId)
                     strSQL = strSQL.Replace("<$HO_BRID>", "0001")
                     strSQL = strSQL.Replace("<$BUSDATE>", BusDate)
                     strSQL = strSQL.Replace("<$TLID>", TellerId)
@@ -210,7 +210,7 @@ Partial Public Class frmMaster
                     Dim i As Integer
                     'Add Process for Parameter Return
                     Dim intTotalParam As Integer = modCommond.CharCount(mv_arrObjFields(v_intIDXFIELD).DefParam, ",")
-                    If intTotalParam > 0 Then
+                    If intTotalParam >= 0 Then
                         objArrParam = mv_arrObjFields(v_intIDXFIELD).DefParam.Split(",")
                         For i = 0 To intTotalParam
                             If Not objArrParam(i) Is Nothing Then
@@ -236,7 +236,8 @@ Partial Public Class frmMaster
             End If
             Return strResult
         Catch ex As Exception
-
+            LogError.Write("Error source: AppCore.frmMaster." & ObjectName & ".FillDefinitionDescription" & vbCrLf & "Error code: " & vbCrLf & "Error message: " & ex.Message, EventLogEntryType.Error)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")
         Finally
         End Try
     End Function
@@ -310,6 +311,7 @@ Partial Public Class frmMaster
                         nod = Nothing
                     Next
                 Next
+                strFieldName = v_strFLDNAME
                 If strFieldName = "GLGRP" Then
                     mv_strGLGRP = v_strVALUE
                 ElseIf strFieldName = "CCYCD" Then
@@ -511,6 +513,8 @@ Partial Public Class frmMaster
                 End If
             End If
         Catch objError As Exception
+            ' A failed refill of a dependent combo does not leave the loading flag set.
+            mv_blnIsLoading = False
             Throw objError
         Finally
             xmlDString = Nothing

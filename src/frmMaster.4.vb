@@ -345,6 +345,7 @@ NextField:
             For I = 0 To l_intUBOUND - 1
                 If String.Compare(mv_arrObjFields(I).FieldName, pv_strFLDNAME) = 0 Then
                     l_ctrl = GetControlByName(mv_arrObjFields(I).FieldName)
+                    l_intTABIDX = mv_arrObjFields(I).TabIndex
                     tabMaster.TabPages(l_intTABIDX).Focus()
                     l_ctrl.Focus()
                 End If

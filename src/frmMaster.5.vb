@@ -241,9 +241,8 @@ Partial Public Class frmMaster
                     "AND SE.SEARCHCODE=SEARCHFLD.SEARCHCODE" & " AND SE.SEARCHCODE='" & Replace(l_strSearchCode, "'", "''") _
                     & "' AND SEFLD.REFVALUE='Y' AND SEARCHFLD.KEY='Y'"
 
-                ' Both branch placeholders are always replaced with "0001"; only the business date
-                ' varies.
-                l_predefinedSQL = l_predefinedSQL.Replace("<$BRID>", "0001")
+                ' The branch placeholder takes the teller's branch and the head-office one "0001".
+                l_predefinedSQL = l_predefinedSQL.Replace("<$BRID>", BranchId)
                 l_predefinedSQL = l_predefinedSQL.Replace("<$HO_BRID>", "0001")
                 l_predefinedSQL = l_predefinedSQL.Replace("<$BUSDATE>", BusDate)
 
@@ -282,7 +281,7 @@ Partial Public Class frmMaster
                     ' and key name are inserted as returned, without quoting.
                     l_predefinedSQL = "SELECT " & l_strFieldCode & " FROM  (" & l_StoredSql & ") WHERE " & _
                                                 "REPLACE(" & l_strKeyName & ",'.','')='" & l_strFieldValue.Replace("'", "''") & "'"
-                    l_predefinedSQL = l_predefinedSQL.Replace("<$BRID>", "0001")
+                    l_predefinedSQL = l_predefinedSQL.Replace("<$BRID>", BranchId)
                     l_predefinedSQL = l_predefinedSQL.Replace("<$HO_BRID>", "0001")
                     l_predefinedSQL = l_predefinedSQL.Replace("<$BUSDATE>", BusDate)
 
@@ -384,7 +383,7 @@ Partial Public Class frmMaster
             If l_strFldVal.Length > 0 Then
                 l_strSql = mv_arrObjFields(v_intIndex).LookupList
 
-                l_strSql = l_strSql.Replace("<$BRID>", "0001")
+                l_strSql = l_strSql.Replace("<$BRID>", BranchId)
                 l_strSql = l_strSql.Replace("<$HO_BRID>", "0001")
                 l_strSql = l_strSql.Replace("<$BUSDATE>", BusDate)
                 ' Single quotes in the tag value are doubled, since it is placed inside a quoted
@@ -520,6 +519,7 @@ Partial Public Class frmMaster
                     l_nodeTemp = Nothing
                 Next
                 Dim k As Integer
+                l_intIndex = -1
                 For k = 0 To mv_arrObjFields.GetLength(0) - 1
                     ' Field names are compared after trimming, and empty slots in mv_arrObjFields
                     ' are skipped.
@@ -551,12 +551,13 @@ Partial Public Class frmMaster
             ReDim Preserve mv_arrObjFldVals(l_nodelstTemp.Count)
         Catch ex As Exception
 
-            ' Errors are logged, not rethrown. Rules read before the failure stay in the array.
+            ' Errors are logged and rethrown, so the screen is not used with missing rules.
             LogError.Write("Error source: " & c_ProcName _
                              & vbNewLine & "Error code: " & lc_error.ToString _
                              & vbNewLine & "Error message: " & ex.Message _
                              & vbNewLine & l_strResponseXml _
                              , EventLogEntryType.Error)
+            Throw ex
         Finally
             l_xmlDomStream = Nothing
             l_bizXML = Nothing

@@ -110,18 +110,10 @@ Partial Public Class frmMaster
 
 		Try
 
-			iWidth = Me.Width
-			iHeight = Me.Height
-
 			objScreen = Screen.PrimaryScreen
 
 			iScreenHeight = objScreen.Bounds.Height
 			iScreenWidth = objScreen.Bounds.Width
-
-			' Centres the form on the primary screen. The "/" result is a Double and is rounded
-			' when stored, so a 1024-wide screen and a 640-wide form give Left = 192.
-			Me.Left = (iScreenWidth - iWidth) / 2
-			Me.Top = (iScreenHeight - iHeight) / 2
 
 			' Horizontal scale is capped at 1.5 and vertical scale is not. A 1920x1080 screen
 			' gives X = 2.4, capped to 1.5, and Y = 1.8, so tabMaster becomes 924 x 648.
@@ -137,6 +129,15 @@ Partial Public Class frmMaster
 			Me.Height = lblCaption.Height + tabMaster.Top + tabMaster.Height + btnOK.Height + 20 + 5
 
 			Me.Width = tabMaster.Width + 2 * tabMaster.Left
+
+			iWidth = Me.Width
+			iHeight = Me.Height
+
+			' Centres the form, at the size just set, on the primary screen. The "/" result is a
+			' Double and is rounded when stored, so a 1024-wide screen and a 640-wide form give
+			' Left = 192.
+			Me.Left = (iScreenWidth - iWidth) / 2
+			Me.Top = (iScreenHeight - iHeight) / 2
 
 			' Design-time pages are removed so that only metadata groups appear as tabs.
 			tabMaster.TabPages.Clear()
@@ -343,7 +344,7 @@ Partial Public Class frmMaster
 					.GRNAME = strGRNAME
 					.GRTYPE = strGRTYPE
 					.SEARCHCODE = txtSEARCHCODE
-					.GRBUTTONS = strOBJBUTTONS
+					.GRBUTTONS = strGRBUTTONS
 					.CAREBYCHK = strCareByChk
 					.GRIDIDX = iGridIDx
 					.PANELIDX = iPNIdx
@@ -569,6 +570,7 @@ Partial Public Class frmMaster
 					strDEFVAL = Replace(strDEFVAL, "<$BRID>", Replace(Me.BranchId, "'", "''"))
 					strDEFVAL = Replace(strDEFVAL, "<$TLID>", Replace(Me.TellerId, "'", "''"))
 					strDEFVAL = Replace(strDEFVAL, "<$BUSDATE>", Replace(Me.BusDate, "'", "''"))
+					strDEFVAL = Replace(strDEFVAL, "<$NEXTDATE>", Replace(Me.NextDate, "'", "''"))
 					strDEFVAL = Replace(strDEFVAL, "<$PARENTID>", Replace(Me.ParentValue, "'", "''"))
 					strDEFVAL = Replace(strDEFVAL, "<$PARENTOBJ>", Replace(Me.ParentObject, "'", "''"))
 					strDEFVAL = Replace(strDEFVAL, "<$PARENTMOD>", Replace(Me.ParentModule, "'", "''"))

@@ -114,7 +114,9 @@ Partial Public Class frmMaster
                         Else
                             strFieldValue = ""
                         End If
-
+                    Else
+                        ' With no single pending row, the loaded value is shown.
+                        strFieldValue = mv_arrObjFields(i).FieldValue.Trim()
                     End If
 
                 Else
@@ -289,7 +291,7 @@ Partial Public Class frmMaster
                                         mv_DataRow(strFieldName) = strFieldValue.Trim()
                                     End If
                                     If ExeFlag = 9 Then
-                                        mv_arrObjFields(i).FieldType = strFieldValue
+                                        mv_arrObjFields(i).FieldValue = strFieldValue
                                         mv_arrObjFields(i).DefaultValue = strFieldValue
                                     End If
                                     ' The first field matching a column wins.
@@ -312,7 +314,7 @@ Partial Public Class frmMaster
                                         mv_DataRow(strFieldName) = strFieldValue.Trim()
                                     End If
                                     If ExeFlag = 9 Then
-                                        mv_arrObjFields(i).FieldType = strFieldValue
+                                        mv_arrObjFields(i).FieldValue = strFieldValue
                                         mv_arrObjFields(i).DefaultValue = strFieldValue
                                     End If
                                     Exit For
@@ -336,7 +338,7 @@ Partial Public Class frmMaster
                 mv_dsMemoInput = Nothing
             End If
         Catch ex As Exception
-
+            Throw ex
         Finally
             ObjClass = Nothing
             xmlDocument = Nothing

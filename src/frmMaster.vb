@@ -263,7 +263,9 @@ Partial Public Class frmMaster
             ExecFldval()
 
         Catch ex As Exception
-            ' Errors are shown to the user and not rethrown, so the form stays usable.
+            ' Errors are shown to the user and not rethrown, so the form stays usable; a failed
+            ' refill of a dependent combo does not leave the loading flag set.
+            mv_blnIsLoading = False
             MsgBox(ex.Message, MsgBoxStyle.Critical, "FlexCustodian")
         End Try
     End Sub
@@ -511,6 +513,14 @@ Partial Public Class frmMaster
                     xmlDOMChild = Nothing
                 Next i
             Next j
+            ' The combo shows DISPLAY, and its SelectedValue is the row's VALUE.
+            Dim v_lstItems As New ArrayList
+            For j = 1 To intLen
+                v_lstItems.Add(New DictionaryEntry(arrValue(j), arrDisplay(j)))
+            Next j
+            pv_cbo.DataSource = v_lstItems
+            pv_cbo.DisplayMember = "Value"
+            pv_cbo.ValueMember = "Key"
         Catch exc As Exception
             Throw exc
         Finally

@@ -11,6 +11,11 @@ Public Class MasterTests
         Return Answering(Sub() Find(Of Button)(pv_frm, pv_strButton).PerformClick(), pv_arrAnswers)
     End Function
 
+    ''' <summary>A private member of the screen, as the screen's own code reads it.</summary>
+    Private Function Member(ByVal pv_frm As Form, ByVal pv_strName As String) As Object
+        Return GetType(AppCore.frmMaster).GetField(pv_strName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(pv_frm)
+    End Function
+
     <Fact>
     Public Sub Add_BuildsTheScreenFromTheMetadataWithDefaultsAndCombos()
         Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "add")
@@ -21,6 +26,15 @@ Public Class MasterTests
             Assert.True(v_cbo.Items.Count > 1)
             Assert.NotNull(v_cbo.SelectedValue)
             Assert.IsAssignableFrom(Of GridEx)(v_tab.TabPages(1).Controls.Find("pnACCOUNTS", False)(0).Controls(0))
+            Assert.Equal("EEEENNNNNE", CType(Member(v_frm, "mv_arrObjGroups"), CGrpMaster())(1).GRBUTTONS)
+            ' FillDataCombo fills the combo it is given from a lookup reply.
+            Dim v_strReply = BuildXMLObjMsg("", "0001", "", "0001", "Y", "O", "SA.LOOKUP", "INQUIRY", "SELECT CDVAL VALUE, EN_CDCONTENT DISPLAY FROM ALLCODE WHERE CDNAME = 'CUSTTYPE' ORDER BY LSTODR", _
+                                            "", "", "", "", "", "", "", "T", "", "", "VN")
+            Call New BDSDeliveryManagement().Message(v_strReply)
+            Dim v_cboFilled As ComboBox = New ComboBoxEx()
+            CType(v_frm, AppCore.frmMaster).FillDataCombo(v_strReply, v_cboFilled)
+            Assert.Equal({"Individual", "Corporate"}, v_cboFilled.Items.Cast(Of Object)().Select(Function(i) v_cboFilled.GetItemText(i)))
+            Assert.Equal("I", v_cboFilled.SelectedValue)
         End Using
     End Sub
 
@@ -57,15 +71,32 @@ Public Class MasterTests
 
     <Fact>
     Public Sub LeavingALookupOrSearchCodeField_ShowsItsDescriptionOrRefusesAnUnknownValue()
-        Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "add")
-            Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0001000003", Field(Of TextBox)(v_frm, "ADDRESS"))
-            Assert.Equal("Cong ty TNHH Minh Phat", Find(Of Label)(v_frm, "lblDescREFCUSTID").Text)
-            Enter(Field(Of TextBox)(v_frm, "CCYCD"), "USD", Field(Of TextBox)(v_frm, "ADDRESS"))
-            Assert.Equal("Do la My", Find(Of Label)(v_frm, "lblDescCCYCD").Text)
-            Assert.Equal({"The value of Introduced by is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0009999999", Field(Of TextBox)(v_frm, "ADDRESS"))))
-            Field(Of TextBox)(v_frm, "REFCUSTID").Text = ""
-            Assert.Equal({"The value of Currency is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "CCYCD"), "XYZ", Field(Of TextBox)(v_frm, "ADDRESS"))))
-        End Using
+        ' For this test the address is described from the issue place, and the introducer is one
+        ' of the customers of the teller's branch.
+        Execute("UPDATE FLDMASTER SET DEFDESC = '{0}, Viet Nam', DEFPARAM = '$REF_IDPLACE' WHERE OBJNAME = 'SA.CUSTOMERX' AND FLDNAME = 'ADDRESS'")
+        Execute("UPDATE SEARCH SET SEARCHCMDSQL = SEARCHCMDSQL || ' WHERE CUSTID LIKE ''<$BRID>%''' WHERE SEARCHCODE = 'CUSTOMERX'")
+        Execute("INSERT INTO CUSTOMERX (CUSTID, FULLNAME, STATUS) VALUES ('0002000001', 'Do Thi Lan', 'A')")
+        Try
+            Using v_frm = OpenScreen("master", "SA.CUSTOMERX", "add")
+                Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0001000003", Field(Of TextBox)(v_frm, "ADDRESS"))
+                Assert.Equal("Cong ty TNHH Minh Phat", Find(Of Label)(v_frm, "lblDescREFCUSTID").Text)
+                Enter(Field(Of TextBox)(v_frm, "CCYCD"), "USD", Field(Of TextBox)(v_frm, "ADDRESS"))
+                Assert.Equal("Do la My", Find(Of Label)(v_frm, "lblDescCCYCD").Text)
+                Assert.Equal("USD", Member(v_frm, "mv_strCCYCD"))
+                Enter(Field(Of TextBox)(v_frm, "IDPLACE"), "Ha Noi", Field(Of TextBox)(v_frm, "ADDRESS"))
+                Assert.Equal("Ha Noi, Viet Nam", Field(Of TextBox)(v_frm, "ADDRESS").Text)
+                CType(v_frm, AppCore.frmMaster).BranchId = "0002"
+                Assert.Empty(Answering(Sub() Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0002000001", Field(Of TextBox)(v_frm, "ADDRESS"))))
+                Assert.Equal("Do Thi Lan", Find(Of Label)(v_frm, "lblDescREFCUSTID").Text)
+                Assert.Equal({"The value of Introduced by is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "REFCUSTID"), "0009999999", Field(Of TextBox)(v_frm, "ADDRESS"))))
+                Field(Of TextBox)(v_frm, "REFCUSTID").Text = ""
+                Assert.Equal({"The value of Currency is not in its list."}, Answering(Sub() Enter(Field(Of TextBox)(v_frm, "CCYCD"), "XYZ", Field(Of TextBox)(v_frm, "ADDRESS"))))
+            End Using
+        Finally
+            Execute("UPDATE FLDMASTER SET DEFDESC = NULL, DEFPARAM = NULL WHERE OBJNAME = 'SA.CUSTOMERX' AND FLDNAME = 'ADDRESS'")
+            Execute("UPDATE SEARCH SET SEARCHCMDSQL = REPLACE(SEARCHCMDSQL, ' WHERE CUSTID LIKE ''<$BRID>%''', '') WHERE SEARCHCODE = 'CUSTOMERX'")
+            Execute("DELETE FROM CUSTOMERX WHERE CUSTID = '0002000001'")
+        End Try
     End Sub
 
     <Theory>
@@ -137,6 +168,9 @@ Public Class MasterTests
         Using v_frmNothingPending = OpenScreen("master", "SA.CUSTOMERX", "approve", "0001000003")
             Assert.Equal({"No change of CUSTOMERX CUSTID = '0001000003' waits for approval"}, Click(v_frmNothingPending, "btnReject"))
             Assert.False(v_frmNothingPending.IsDisposed)
+            ' Shown again from its fields, the record keeps its loaded values.
+            Assert.Empty(Answering(Sub() GetType(AppCore.frmMaster).GetMethod("DoDataExchange", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(v_frmNothingPending, {False})))
+            Assert.Equal("Cong ty TNHH Minh Phat", Field(Of TextBox)(v_frmNothingPending, "FULLNAME").Text)
         End Using
     End Sub
 

@@ -106,7 +106,7 @@ Partial Public Class frmTransact
                                     Next
                                 Next
                                 strQuerySearchFldList = "SELECT *  FROM  (" & strOutMapRecSrcFldList & ") WHERE REPLACE(" & strKeyField & ",'.','')='" & strKeyValue & "'"
-                                strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", "0001")
+                                strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", Me.BranchId)
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$HO_BRID>", "0001")
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$BUSDATE>", BusDate)
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$TELLERID>", TellerId)
@@ -122,7 +122,7 @@ Partial Public Class frmTransact
                                 strQuerySearchFldList = "SELECT SEARCHCMDSQL,SE.SEARCHCODE,SEFLD.FIELDCODE, SEARCHFLD.FIELDCODE KEYNAME FROM SEARCH SE,SEARCHFLD SEFLD,SEARCHFLD WHERE SE.SEARCHCODE=SEFLD.SEARCHCODE" & vbCrLf &
                                 "AND SE.SEARCHCODE=SEARCHFLD.SEARCHCODE AND SE.SEARCHCODE='" & strCode & "' AND SEFLD.REFVALUE='Y' AND SEARCHFLD.KEY='Y'"
 
-                                strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", "0001")
+                                strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", Me.BranchId)
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$HO_BRID>", "0001")
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$BUSDATE>", BusDate)
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$BUSDATE>", BusDate)
@@ -161,7 +161,7 @@ Partial Public Class frmTransact
 
                                     strQuerySearchFldList = "SELECT " & strOutMapRecSrcValueList & " FROM  (" & strOutMapRecSrcFldList & ") WHERE REPLACE(" & strKeyField & ",'.','')='" & strKeyValue & "'"
 
-                                    strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", "0001")
+                                    strQuerySearchFldList = strQuerySearchFldList.Replace("<$BRID>", Me.BranchId)
                                     strQuerySearchFldList = strQuerySearchFldList.Replace("<$HO_BRID>", "0001")
                                     strQuerySearchFldList = strQuerySearchFldList.Replace("<$BUSDATE>", BusDate)
                                     strQuerySearchFldList = strQuerySearchFldList.Replace("<$TELLERID>", TellerId)

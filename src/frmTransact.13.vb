@@ -156,7 +156,7 @@ Partial Public Class frmTransact
                                     Next k
                                 Next iArrayIndex
                                 strBuf = "SELECT *  FROM  (" & strVals & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
-                                strBuf = strBuf.Replace("<$BRID>", "0001")
+                                strBuf = strBuf.Replace("<$BRID>", Me.BranchId)
                                 strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                 strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
@@ -173,7 +173,7 @@ Partial Public Class frmTransact
                                 strBuf = "SELECT SEARCHCMDSQL,SE.SEARCHCODE,SEFLD.FIELDCODE, SEARCHFLD.FIELDCODE KEYNAME" & _
                                 " FROM SEARCH SE,SEARCHFLD SEFLD,SEARCHFLD WHERE SE.SEARCHCODE=SEFLD.SEARCHCODE" & vbCrLf & _
                                          "AND SE.SEARCHCODE=SEARCHFLD.SEARCHCODE AND SE.SEARCHCODE='" & Replace(strSeccode, "'", "''") & "' AND SEFLD.REFVALUE='Y' AND SEARCHFLD.KEY='Y'"
-                                strBuf = strBuf.Replace("<$BRID>", "0001")
+                                strBuf = strBuf.Replace("<$BRID>", Me.BranchId)
                                 strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                 strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
@@ -199,7 +199,7 @@ Partial Public Class frmTransact
                                         Next l
                                     Next intI
                                     strBuf = "SELECT " & strValueField1 & " FROM  (" & strVals & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
-                                    strBuf = strBuf.Replace("<$BRID>", "0001")
+                                    strBuf = strBuf.Replace("<$BRID>", Me.BranchId)
                                     strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                     strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
@@ -246,7 +246,7 @@ Partial Public Class frmTransact
                     ElseIf mv_arrObjFields(intFieldCtlIndex).LookUp = "Y" Then
                         If Not (Not mv_arrObjFields(intFieldCtlIndex).Mandatory And CType(Me.pnTransDetail.Controls(Me.mv_arrObjFields(intFieldCtlIndex).ControlIndex), Control).Text.Trim.Length = 0) Then
                             strLookUpList = mv_arrObjFields(intFieldCtlIndex).LookupList
-                            strLookUpList = strLookUpList.Replace("<$BRID>", "0001")
+                            strLookUpList = strLookUpList.Replace("<$BRID>", Me.BranchId)
                             strLookUpList = strLookUpList.Replace("<$HO_BRID>", "0001")
 
                             strLookUpList = strLookUpList.Replace("<$BUSDATE>", Me.BusDate)

@@ -102,6 +102,19 @@ Public Class TransactTests
             Assert.Empty(Type(v_frm, "11", "11/12/2026"))
             Assert.Equal({"The posting date must be a working day."}, Type(v_frm, "BUSDATE", "13/12/2026"))
         End Using
+        ' A teller of branch 0002 whose account search keeps to the teller's branch.
+        Execute("UPDATE SEARCH SET SEARCHCMDSQL = SEARCHCMDSQL || ' AND A.ACCTNO LIKE ''<$BRID>%''' WHERE SEARCHCODE = 'ACCTX'")
+        Execute("INSERT INTO CUSTACCTX (ACCTNO, CUSTID, CCYCD, BALANCE, STATUS) VALUES ('0002000091', '0001000009', 'VND', 0, 'A')")
+        Try
+            Using v_frm = OpenTransact("1120")
+                CType(v_frm, AppCore.frmTransact).BranchId = "0002"
+                Assert.Empty(Type(v_frm, "03", "0002000091"))
+                Assert.Equal("Pham Thi Dung", Find(Of Label)(v_frm, "lblDesc03").Text)
+            End Using
+        Finally
+            Execute("UPDATE SEARCH SET SEARCHCMDSQL = REPLACE(SEARCHCMDSQL, ' AND A.ACCTNO LIKE ''<$BRID>%''', '') WHERE SEARCHCODE = 'ACCTX'")
+            Execute("DELETE FROM CUSTACCTX WHERE ACCTNO = '0002000091'")
+        End Try
         Using v_frm = OpenTransact("1122")
             Assert.Equal("022C", Fld(v_frm, "02").Text)
             Assert.Equal({"This field is required."}, Type(v_frm, "02", "022C"))

@@ -374,7 +374,7 @@ CREATE TABLE AFTYPE (
   CAREBY VARCHAR(10)
 );
 
--- issue 6 (and 7: a voucher names the branch and teller, BRNAME and TLFULLNAME)
+-- A voucher names the branch and teller (BRNAME and TLFULLNAME).
 -- The approval of a kept transaction: the sign-offs it needs (OVRRQD, "@00" an officer's) and
 -- the reason of a reject or refuse.
 ALTER TABLE TLLOG ADD (OVRRQD VARCHAR(20) DEFAULT '' NOT NULL, CHKID VARCHAR(4), RJDESC VARCHAR(500));
@@ -395,7 +395,6 @@ CREATE TABLE BRGRP (
   BRNAME VARCHAR(250)
 );
 
--- issue 5
 -- An inquiry, history or schedule transaction answers with the rows of its query (parameters
 -- @F<field code> take the message's field values).
 ALTER TABLE TLTX ADD INQSQL VARCHAR(2000);

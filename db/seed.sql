@@ -267,8 +267,7 @@ INSERT INTO AFTYPE (ACTYPE, TYPENAME, EN_TYPENAME, CAREBY) VALUES
   ('0001', 'Tai khoan thuong', 'Normal account', NULL),
   ('0002', 'Tai khoan ky quy', 'Margin account', '0001');
 
--- issue 7
--- The voucher: the branch's report settings (its branch and teller are those of issue 6 below) (no DIRRPTFILES:
+-- The voucher: the branch's report settings (its branch and teller are those below) (no DIRRPTFILES:
 -- the forms are in REPORTS beside the program), and 1123, a cash deposit whose form is
 -- REPORTS/V1123.rpt (formula fields named by PDEFNAME). 1121's form C1121 is not shipped.
 INSERT INTO SYSVAR (GRNAME, VARNAME, VARVALUE, VARDESC, EN_VARDESC) VALUES
@@ -291,7 +290,6 @@ INSERT INTO POSTMAP (TLTXCD, SUBTXNO, DORC, ACCTNO, CCYCD, AMTEXP) VALUES
   ('1123', '1', 'D', '@1011000001', '@VND', '10'),
   ('1123', '1', 'C', '03', '@VND', '10');
 
--- issue 5
 -- 1130 manual entries (Entries button), 1171 account inquiry (its row offers 1124), 1172 account history, 8873 clearing schedule (its
 -- rows open 8821-8824 by DUETYPE); 1124 withdrawal by the holder or a linked person (F9 on 03).
 INSERT INTO TLTX (TLTXCD, TXDESC, EN_TXDESC, MODCODE, DIRECT, CHAIN, MSG_ACCT, CCYCD, CONFIRM, INQSQL) VALUES
@@ -333,7 +331,6 @@ INSERT INTO CLRSCHD (AUTOID, DUETYPE, ACCTNO, AMT, DUEDATE, STATUS) VALUES
 INSERT INTO GLTRAN (TXNUM, TXDATE, SUBTXNO, DORC, CCYCD, ACCTNO, AMT) VALUES
   ('0001000901', DATE '2026-12-10', '1', 'C', 'USD', '0001000012', 700), ('0001000902', DATE '2026-12-11', '1', 'D', 'USD', '0001000012', 250);
 
--- issue 6
 -- Teller 0001 may post up to 100,000,000 alone; a larger amount waits for an officer's approval.
 INSERT INTO TLPROFILES (TLID, TLNAME, TLFULLNAME, BRID, TLLIMIT) VALUES
   ('0001', 'an.nv', 'Nguyen Van An', '0001', 100000000),

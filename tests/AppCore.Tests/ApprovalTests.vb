@@ -70,7 +70,7 @@ Public Class ApprovalTests
     End Function
 
     <Fact>
-    Public Sub Job1_ATransactionOverTheLimitWaits_NextOpensItReadOnlyWithTheApprovalButtons()
+    Public Sub ATransactionOverTheLimitWaits_NextOpensItReadOnlyWithTheApprovalButtons()
         Dim v_strTxNum As String = Submit("150,000,000")
         Assert.Equal("4 @00", Logged("SELECT TXSTATUS || ' ' || OVRRQD FROM TLLOG WHERE TXNUM = '" & v_strTxNum & "'"))
         Dim v_lstShown As New List(Of String)
@@ -79,7 +79,7 @@ Public Class ApprovalTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ApproveRejectAndRefuseEachLeaveTheirStatus()
+    Public Sub ApproveRejectAndRefuseEachLeaveTheirStatus()
         Dim v_lstShown As New List(Of String)
         Dim v_strTxNum As String = Submit("200000000")
         Assert.Equal({"The transaction was approved."}, Run(Act("btnApprove", v_lstShown), "", "transact", "next"))
@@ -94,7 +94,7 @@ Public Class ApprovalTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ViewShowsACompletedOneWithoutApprovalAndEscapeClosesIt_NextWithNothingPendingSaysSo()
+    Public Sub ViewShowsACompletedOneWithoutApprovalAndEscapeClosesIt_NextWithNothingPendingSaysSo()
         Dim v_lstShown As New List(Of String)
         Assert.Empty(Run(Act("", v_lstShown), "", "transact", "view", "11/12/2026", "0001000900"))
         Dim v_strTxNum As String = Submit("1000000")

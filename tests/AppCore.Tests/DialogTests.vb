@@ -24,7 +24,7 @@ Public Class DialogTests
                      AppCore.frmSearch.ReplaceSearchParams(v_strSQL, "0002", "0001", "", "SA", Nothing))
     End Sub
 
-    ' ---- The dialogs of the transaction screen (issue 5).
+    ' ---- The dialogs of the transaction screen.
     Private Function Fld(ByVal pv_frm As Form, ByVal pv_strField As String) As Control
         Return Find(Of Control)(pv_frm, "mskData" & pv_strField)
     End Function

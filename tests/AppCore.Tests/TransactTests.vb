@@ -38,7 +38,7 @@ Public Class TransactTests
     End Function
 
     <Fact>
-    Public Sub Job1_ACodeAndEnterBuildTheScreenFromTheMetadata()
+    Public Sub ACodeAndEnterBuildTheScreenFromTheMetadata()
         Using v_frm = OpenTransact()
             Dim v_txtCode = Find(Of Control)(v_frm, "mskTransCode")
             v_txtCode.Focus()
@@ -87,7 +87,7 @@ Public Class TransactTests
     End Sub
 
     <Fact>
-    Public Sub Job2_LeavingAFieldChecksItAndFillsDescriptionsAndFormulas()
+    Public Sub LeavingAFieldChecksItAndFillsDescriptionsAndFormulas()
         Using v_frm = OpenTransact("1120")
             Assert.Equal({"This field is required."}, Type(v_frm, "03", ""))
             Assert.Empty(Type(v_frm, "03", "0001000091"))
@@ -129,7 +129,7 @@ Public Class TransactTests
     End Sub
 
     <Fact>
-    Public Sub Job3_OKSendsTheTransactionWithItsFee_AMistakeIsRefusedAndNothingSent()
+    Public Sub OKSendsTheTransactionWithItsFee_AMistakeIsRefusedAndNothingSent()
         Using v_frm = OpenTransact("1123")
             ' A code without fees is sent first; 1120 follows on the same screen.
             Fill(v_frm, "03", "0001000091", "10", "1000")
@@ -159,7 +159,7 @@ Public Class TransactTests
     End Sub
 
     <Fact>
-    Public Sub Job4_AConfirmedTransactionShowsTheServersValues_OKCommits_AdjustReturnsToEntry()
+    Public Sub AConfirmedTransactionShowsTheServersValues_OKCommits_AdjustReturnsToEntry()
         Using v_frm = OpenTransact("1121")
             Type(v_frm, "03", "0001000091", "10", "500000")
             Fld(v_frm, "32").Text = String.Empty
@@ -183,7 +183,7 @@ Public Class TransactTests
     End Sub
 
     <Fact>
-    Public Sub Job5_CancelResetsAConfirmationAndClosesAnEntry_EscapeCloses()
+    Public Sub CancelResetsAConfirmationAndClosesAnEntry_EscapeCloses()
         Dim v_frm = OpenTransact("1121")
         Type(v_frm, "03", "0001000091", "10", "500000")
         Click(v_frm, "btnOK")
@@ -207,7 +207,7 @@ Public Class TransactTests
         Assert.True(v_frm.IsDisposed)
     End Sub
 
-    ' ---- The rules the jobs rest on, on the 1120 screen: a rule put in place of FLDVAL's, the private members called as the screen calls them.
+    ' ---- The rules the screen rests on, on the 1120 screen: a rule put in place of FLDVAL's, the private members called as the screen calls them.
     Private Function Run(ByVal pv_frm As Form, ByVal pv_strMethod As String, ByVal ParamArray pv_arrArgs() As Object) As Object
         Return GetType(AppCore.frmTransact).GetMethod(pv_strMethod, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pv_frm, pv_arrArgs)
     End Function

@@ -206,8 +206,8 @@ Public Module modCommond
 
 #Region "Text"
     ''' <summary>How many times the character occurs in the text.</summary>
-    Public Function CharCount(ByVal pv_strText As String, ByVal pv_strChar As Char) As Integer
-        Return pv_strText.Split(pv_strChar).Length - 1
+    Public Function CharCount(ByVal pv_strText As String, ByVal pv_chrChar As Char) As Integer
+        Return pv_strText.Split(pv_chrChar).Length - 1
     End Function
 
     Private ReadOnly mv_arrDigitWords() As String = {"không", "một", "hai", "ba", "bốn", "năm", "sáu", "bảy", "tám", "chín"}

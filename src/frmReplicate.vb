@@ -26,7 +26,7 @@ Public Class frmReplicate
     Private mv_strModuleCode As String
     Private mv_strObjectName As String
     Private mv_strTableName As String
-    Private mv_strRecoveryMod As Boolean = False
+    Private mv_blnRecoveryMod As Boolean = False
     Private mv_arrObjFields() As CommonLibrary.CFieldMaster
     ''' <summary>
     ''' Maps "MOD.OBJ: DESC" to that row's SYNCMD, which is sent as CMDINQUIRY.
@@ -46,10 +46,10 @@ Public Class frmReplicate
     End Property
     Public Property RecoveryMod() As Boolean
         Get
-            Return mv_strRecoveryMod
+            Return mv_blnRecoveryMod
         End Get
         Set(ByVal Value As Boolean)
-            mv_strRecoveryMod = Value
+            mv_blnRecoveryMod = Value
         End Set
     End Property
     Public Property ObjectName() As String
@@ -124,7 +124,7 @@ Public Class frmReplicate
     ' DateTime  : 12/02/2005 18:05
     Private Sub OnSubmit()
         Try
-            Dim pp_strReponse As String
+            Dim pp_strErrSource As String
             ' DefaultButton2 makes No the default, so an accidental Enter does not start
             ' replication.
             If MsgBox(mv_resourceManager.GetString("frmReplicate.ConfirmReplicate"), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, Me.Text) = MsgBoxResult.Yes Then
@@ -133,8 +133,8 @@ Public Class frmReplicate
                 If lstDATA.CheckedItems.Count > 0 Then
                     Dim pp_DATA As String
                     Dim pp_Document As XmlDocument
-                    Dim pp_NodeRoot As XmlElement
-                    Dim pp_Relements As XmlNode
+                    Dim pp_xmlFields As XmlElement
+                    Dim pp_xmlEntry As XmlNode
 
                     Dim pp_errCode As Long
                     Dim pp_errDesc As String
@@ -145,15 +145,15 @@ Public Class frmReplicate
                     Dim pp_strCMDInquiry As String
                     Dim pp_ComObj As New BDSDeliveryManagement
 
-                    Dim pp_slash As Integer
+                    Dim pp_intDot As Integer
 
-                    Dim pp_autDaily As XmlAttribute
+                    Dim pp_xmlAttribute As XmlAttribute
 
                     pp_Document = New XmlDocument()
                     pp_DATA = BuildXMLObjMsg("", BranchId, "", "", "Y", "O", "SA.SYNCODE", "ADHOC", "", "", _
                                   "RefreshCode", "", "", "", "", "", "T", "", "", "VN")
                     pp_Document.LoadXml(pp_DATA)
-                    pp_NodeRoot = pp_Document.CreateElement("fields")
+                    pp_xmlFields = pp_Document.CreateElement("fields")
 
                     Dim i As Integer
                     For i = 0 To lstDATA.Items.Count - 1
@@ -163,35 +163,35 @@ Public Class frmReplicate
                             ' to "::" leaves exactly the key stored in mv_hSYNCMD. For example,
                             ' "3::SA.BRANCH: Branch list" becomes "SA.BRANCH: Branch list".
                             pp_strValue = Mid(pp_strValue, InStr(pp_strValue, "::") + 2)
-                            pp_slash = InStr(pp_strValue, ".")
-                            pp_strModCode = Mid(pp_strValue, 1, pp_slash - 1)
+                            pp_intDot = InStr(pp_strValue, ".")
+                            pp_strModCode = Mid(pp_strValue, 1, pp_intDot - 1)
                             ' The first "." and the first ":" split the key, so a module code
                             ' cannot contain "." and an object name cannot contain ":". For
-                            ' "SA.BRANCH: Branch list", pp_slash = 3 and ":" is at 10, so the
+                            ' "SA.BRANCH: Branch list", pp_intDot = 3 and ":" is at 10, so the
                             ' module is "SA" and the object is Mid(value, 4, 10 - 3 - 1) =
                             ' "BRANCH".
-                            pp_strObjName = Mid(pp_strValue, pp_slash + 1, InStr(pp_strValue, ":") - pp_slash - 1)
+                            pp_strObjName = Mid(pp_strValue, pp_intDot + 1, InStr(pp_strValue, ":") - pp_intDot - 1)
                             ' The key must match one added in LoadSynCode. A missing key gives
                             ' Nothing, and ToString then throws into the handler below.
                             pp_strCMDInquiry = mv_hSYNCMD.Item(pp_strValue).ToString()
 
-                            pp_Relements = pp_Document.CreateNode(XmlNodeType.Element, "entry", "")
+                            pp_xmlEntry = pp_Document.CreateNode(XmlNodeType.Element, "entry", "")
 
-                            pp_autDaily = pp_Document.CreateAttribute("MODCODE")
-                            pp_autDaily.Value = pp_strModCode
-                            pp_Relements.Attributes.Append(pp_autDaily)
+                            pp_xmlAttribute = pp_Document.CreateAttribute("MODCODE")
+                            pp_xmlAttribute.Value = pp_strModCode
+                            pp_xmlEntry.Attributes.Append(pp_xmlAttribute)
 
-                            pp_autDaily = pp_Document.CreateAttribute("CMDINQUIRY")
-                            pp_autDaily.Value = pp_strCMDInquiry
-                            pp_Relements.Attributes.Append(pp_autDaily)
+                            pp_xmlAttribute = pp_Document.CreateAttribute("CMDINQUIRY")
+                            pp_xmlAttribute.Value = pp_strCMDInquiry
+                            pp_xmlEntry.Attributes.Append(pp_xmlAttribute)
 
-                            pp_Relements.InnerText = pp_strObjName
+                            pp_xmlEntry.InnerText = pp_strObjName
 
-                            pp_NodeRoot.AppendChild(pp_Relements)
+                            pp_xmlFields.AppendChild(pp_xmlEntry)
                             ' Appending a node that is already in the document moves it, so only
                             ' one "fields" element holds all entries and it ends up last under the
                             ' root.
-                            pp_Document.DocumentElement.AppendChild(pp_NodeRoot)
+                            pp_Document.DocumentElement.AppendChild(pp_xmlFields)
                         End If
                     Next
 
@@ -200,7 +200,7 @@ Public Class frmReplicate
                     ' DO REPLICATE
                     pp_ComObj.Message(pp_DATA)
                     ' The reply is read back from pp_DATA, the same variable passed to Message.
-                    GetErrorFromMessage(pp_DATA, pp_strReponse, pp_errCode, pp_errDesc, UserLanguage)
+                    GetErrorFromMessage(pp_DATA, pp_strErrSource, pp_errCode, pp_errDesc, UserLanguage)
                     ' On a non-zero code the server's description is shown and the dialog stays
                     ' open.
                     If pp_errCode <> 0 Then
@@ -222,7 +222,7 @@ Public Class frmReplicate
         Try
             Dim pp_xmlDocument As XmlDocument
             Dim pp_xmlNodeList As XmlNodeList
-            Dim pp_xmlRecordList As XmlNode
+            Dim pp_xmlField As XmlNode
             Dim i, j As Integer
 
             Dim pp_strFieldName, pp_strFieldValue As String
@@ -240,14 +240,14 @@ Public Class frmReplicate
             ' If several records come back, the last VARVALUE read wins.
             For i = 0 To pp_xmlNodeList.Count - 1
                 For j = 0 To pp_xmlNodeList.Item(i).ChildNodes.Count - 1
-                    pp_xmlRecordList = pp_xmlNodeList.Item(i).ChildNodes.Item(j)
-                    pp_strFieldValue = Trim(pp_xmlRecordList.InnerText.ToString())
-                    pp_strFieldName = pp_xmlRecordList.Attributes.GetNamedItem("fldname").Value
+                    pp_xmlField = pp_xmlNodeList.Item(i).ChildNodes.Item(j)
+                    pp_strFieldValue = Trim(pp_xmlField.InnerText)
+                    pp_strFieldName = pp_xmlField.Attributes.GetNamedItem("fldname").Value
                     Select Case Trim(pp_strFieldName)
                         Case "VARVALUE"
                             pp_BranchStatus = pp_strFieldValue
                     End Select
-                    pp_xmlRecordList = Nothing
+                    pp_xmlField = Nothing
                 Next
             Next
             ' Only "1" counts as active. Any other value, including no row at all, goes on to the
@@ -258,13 +258,13 @@ Public Class frmReplicate
             End If
             If MsgBox(mv_resourceManager.GetString("frmReplicate.ConfirmRecovery"), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, Me.Text) = MsgBoxResult.Yes Then
                 Cursor.Current = Cursors.WaitCursor
-                Dim Resp As String
+                Dim errSource As String
                 Dim errCode As Long
                 Dim errDesc As String
                 ' Recovery is sent only after a separate Yes, with No as the default.
                 pp_DATA = BuildXMLObjMsg("", BranchId, "", "", "Y", "O", "SA.SYNCODE", "ADHOC", "", "", "RecoveryBranch", "", "", "", "", "", "T", "", "", "VN")
                 pp_ComObj.Message(pp_DATA)
-                GetErrorFromMessage(pp_DATA, Resp, errCode, errDesc, UserLanguage)
+                GetErrorFromMessage(pp_DATA, errSource, errCode, errDesc, UserLanguage)
                 If errCode <> 0 Then
                     Cursor.Current = Cursors.Default
                     MsgBox(errDesc, MsgBoxStyle.Information, Me.Text)
@@ -310,7 +310,7 @@ Public Class frmReplicate
             pp_Document = New XmlDocument()
             pp_ComObj = New BDSDeliveryManagement()
             Dim pp_xmlNodeList As XmlNodeList
-            Dim pp_xmlRecordList As XmlNode
+            Dim pp_xmlField As XmlNode
             Dim i, j As Integer
             Dim pp_strFieldName, pp_strFieldValue As String
             Dim pp_DescObj, pp_ObjName, pp_ModCode, pp_strID, pp_strSYNCMD As String
@@ -333,9 +333,9 @@ Public Class frmReplicate
             ' the previous record's value for it.
             For i = 0 To pp_xmlNodeList.Count - 1
                 For j = 0 To pp_xmlNodeList.Item(i).ChildNodes.Count - 1
-                    pp_xmlRecordList = pp_xmlNodeList.Item(i).ChildNodes.Item(j)
-                    pp_strFieldValue = Trim(pp_xmlRecordList.InnerText.ToString())
-                    pp_strFieldName = pp_xmlRecordList.Attributes.GetNamedItem("fldname").Value
+                    pp_xmlField = pp_xmlNodeList.Item(i).ChildNodes.Item(j)
+                    pp_strFieldValue = Trim(pp_xmlField.InnerText)
+                    pp_strFieldName = pp_xmlField.Attributes.GetNamedItem("fldname").Value
                     Select Case Trim(pp_strFieldName)
                         Case "MODCODE"
                             pp_ModCode = pp_strFieldValue
@@ -357,7 +357,7 @@ Public Class frmReplicate
                         Case "ID"
                             pp_strID = pp_strFieldValue.Trim()
                     End Select
-                    pp_xmlRecordList = Nothing
+                    pp_xmlField = Nothing
                 Next
                 lstDATA.Items.Add(pp_strID & "::" & pp_ModCode & "." & pp_ObjName & ": " & pp_DescObj)
                 ' The key omits the ID so OnSubmit can find it by stripping the "ID::" prefix.

@@ -149,8 +149,7 @@ Public Module AppServer
 
     ''' <summary>The next number of the inventory the clause names, counted in INVENTORY.</summary>
     Private Function NextInventory(ByVal pv_strClause As String) As String
-        Dim v_param As New MySqlParameter("@INVNAME", pv_strClause)
-        Execute("INSERT INTO INVENTORY (INVNAME, LASTNUM) VALUES (@INVNAME, 1) ON DUPLICATE KEY UPDATE LASTNUM = LASTNUM + 1", v_param)
+        Execute("INSERT INTO INVENTORY (INVNAME, LASTNUM) VALUES (@INVNAME, 1) ON DUPLICATE KEY UPDATE LASTNUM = LASTNUM + 1", New MySqlParameter("@INVNAME", pv_strClause))
         Return Scalar("SELECT LASTNUM FROM INVENTORY WHERE INVNAME = @INVNAME", New MySqlParameter("@INVNAME", pv_strClause))
     End Function
 

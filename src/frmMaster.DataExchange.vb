@@ -261,8 +261,8 @@ Partial Public Class frmMaster
 
     ''Dùng để nạp danh sách tài khoản GL của phân hệ vào ListView
     Private Sub DoFillReturnValue(ByVal v_strGLGRP As String, ByVal v_strModCode As String, ByVal v_ctrlAccountEntries As ListView, Optional ByVal v_strCurrency As String = "")
-        Dim v_columnAccoutNum As ColumnHeader
-        Dim v_columnAccountDesc As ColumnHeader
+        Dim v_columnAccountName As ColumnHeader
+        Dim v_columnAccountNo As ColumnHeader
         Dim v_subItems() As String
         Dim v_item As ListViewItem
         Dim xmlNodeList As Xml.XmlNodeList
@@ -272,9 +272,8 @@ Partial Public Class frmMaster
         Dim v_strValueName As String
         Dim v_strSQLstr As String
         Dim v_request As String
-        Dim BDSDeliveryManagementManager As BDSDeliveryManagement
+        Dim v_objDelivery As BDSDeliveryManagement
         Dim xmlDoc As System.Xml.XmlDocument
-        Dim ReturnValue As String
         Dim v_i As Integer
         Dim v_j As Integer
 
@@ -286,24 +285,23 @@ Partial Public Class frmMaster
             ' "O''B".
             v_strSQLstr = "SELECT ACNAME ,ACCTNO FROM GLREF WHERE APPTYPE='" & Replace(v_strModCode, "'", "''") & "' AND GLGRP ='" & Replace(v_strGLGRP, "'", "''") & "' ORDER BY ACNAME "
             v_request = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", v_strSQLstr, "", "", "", "", "", "", "", "T", "", "", "VN")
-            ReturnValue = v_request
 
-            BDSDeliveryManagementManager = New BDSDeliveryManagement
-            BDSDeliveryManagementManager.Message(v_request)
+            v_objDelivery = New BDSDeliveryManagement
+            v_objDelivery.Message(v_request)
             xmlDoc = New System.Xml.XmlDocument
             xmlDoc.LoadXml(v_request)
 
             ' Clear removes both columns and items, so the headers are rebuilt on every call.
             v_ctrlAccountEntries.Clear()
-            v_columnAccoutNum = New ColumnHeader
-            v_columnAccoutNum.Text = "ACNAME"
-            v_columnAccoutNum.Width = BTN_WIDTH
-            v_ctrlAccountEntries.Columns.Add(v_columnAccoutNum)
+            v_columnAccountName = New ColumnHeader
+            v_columnAccountName.Text = "ACNAME"
+            v_columnAccountName.Width = BTN_WIDTH
+            v_ctrlAccountEntries.Columns.Add(v_columnAccountName)
 
-            v_columnAccountDesc = New ColumnHeader
-            v_columnAccountDesc.Text = "ACCTNO"
-            v_columnAccountDesc.Width = 120
-            v_ctrlAccountEntries.Columns.Add(v_columnAccountDesc)
+            v_columnAccountNo = New ColumnHeader
+            v_columnAccountNo.Text = "ACCTNO"
+            v_columnAccountNo.Width = 120
+            v_ctrlAccountEntries.Columns.Add(v_columnAccountNo)
 
             ' Three slots (0 to 2) are allocated and only the first two are filled. The same array
             ' is reused for every row.
@@ -318,7 +316,7 @@ Partial Public Class frmMaster
                 v_strKeyName = Nothing
                 For v_j = 0 To xmlNodeList.Item(v_i).ChildNodes.Count - 1
                     With xmlNodeList.Item(v_i).ChildNodes.Item(v_j)
-                        v_strValueName = Trim(.InnerText.ToString) 'Value
+                        v_strValueName = Trim(.InnerText) 'Value
                         ' A child node without a "fldname" attribute throws here, which ends the
                         ' whole load through the handler below.
                         v_strKeyName = CType(.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value 'Key value

@@ -49,7 +49,7 @@ Partial Public Class frmMaster
             For l_intLoop = 0 To l_intUBound - 1
                 If String.Compare(mv_arrObjFields(l_intLoop).FieldName, pv_strFLDNAME) = 0 Then
                     l_intPageIndex = mv_arrObjFields(l_intLoop).TabIndex
-                    l_intGroupIndex = CType(mv_arrObjFields(l_intLoop).GroupIndex, Integer)
+                    l_intGroupIndex = mv_arrObjFields(l_intLoop).GroupIndex
 
                     Dim l_grpControl As Panel
                     ' The control at GroupIndex must be a Panel, and the field's ControlIndex must
@@ -393,9 +393,7 @@ Partial Public Class frmMaster
                 l_strBizXml = BuildXMLObjMsg("", Me.BranchId, "", Me.TellerId, "Y", "O", _
                                       "SA.LOOKUP", "INQUIRY", l_strSql, "", "", "", "", "", "", "", "T", _
                                       "", "", "VN")
-                Dim l_strRespone As String
                 l_bizXML.Message(l_strBizXml)
-                l_strRespone = l_strBizXml
                 l_xmlDomStream.LoadXml(l_strBizXml)
 
                 l_nodelstTemp = l_xmlDomStream.SelectNodes("/ObjectMessage/ObjData")
@@ -462,7 +460,7 @@ Partial Public Class frmMaster
         Dim l_xmlDomStream As New XmlDocument
         Dim l_nodeTemp As Xml.XmlNode
         Dim l_nodelstTemp As XmlNodeList
-        Dim l_strFldVal As CFieldVal
+        Dim l_objFldVal As CFieldVal
         Dim i, j As Integer
         Dim ERROR_LEVEL, FLDNAME, [OPERATOR], VALTYPE, VALEXP, ERRMSG, VALEXP2, EN_ERRMSG, TAGFIELD, TAGVALUE As String
         lc_error = 0
@@ -530,9 +528,9 @@ Partial Public Class frmMaster
                     End If
                 Next
 
-                l_strFldVal = New CFieldVal
+                l_objFldVal = New CFieldVal
 
-                With l_strFldVal
+                With l_objFldVal
                     .OBJNAME = ObjectName
                     .FLDNAME = FLDNAME
                     .VALTYPE = VALTYPE
@@ -546,7 +544,7 @@ Partial Public Class frmMaster
                     .TAGVALUE = TAGVALUE
                     .IDXFLD = l_intIndex   '-- Chi so cua field
                 End With
-                mv_arrObjFldVals(i) = l_strFldVal
+                mv_arrObjFldVals(i) = l_objFldVal
             Next
             ReDim Preserve mv_arrObjFldVals(l_nodelstTemp.Count)
         Catch ex As Exception

@@ -23,7 +23,7 @@ Partial Public Class frmMaster
         Dim tblTBL As DataTable
         Dim BdsDeliMng As BDSDeliveryManagement
         Dim dsTmp As DataSet
-        Dim strMess, strKeyNam, strVAL, strSearchCode, strXMLKey, strXMLVal, strSearchCmd, strLeftLookupName, strFieldName, strObjName As String
+        Dim strMess, strKeyValue, strVAL, strSearchCode, strXMLKey, strXMLVal, strSearchCmd, strLeftLookupName, strFieldName, strObjName As String
         Dim blnflag As Boolean
         Dim oXmlDomKey As XmlDocument
         Dim objCtrl As System.Windows.Forms.Control
@@ -36,10 +36,10 @@ Partial Public Class frmMaster
             intRow = v_ctrl.Tag
             pnl = CType(v_ctrl.Parent, Panel)
             If pnl Is Nothing Then Exit Try
-            ctrl = CType(pnl.Controls.Item(mv_arrObjFields(intRow).ControlIndex), Control)
+            ctrl = pnl.Controls.Item(mv_arrObjFields(intRow).ControlIndex)
             If Not (mv_arrObjFields(intRow).Mandatory = False And ctrl.Text.Trim.Length = 0) Then
                 strSearchCode = mv_arrObjFields(intRow).SearchCode
-                strKeyNam = (Replace(v_strFieldValue, ".", ""))
+                strKeyValue = (Replace(v_strFieldValue, ".", ""))
                 strSQL = "SELECT SEARCH.OBJNAME, SEARCHFLD.FIELDCODE KEYNAME, SEARCH.SEARCHCMDSQL, SEFLD.FIELDCODE FROM SEARCHFLD,SEARCH, SEARCHFLD SEFLD " & vbCrLf & _
                 " WHERE SEARCH.SEARCHCODE = SEARCHFLD.SEARCHCODE " & vbCrLf & _
                 " AND SEARCHFLD.KEY ='Y' AND SEARCHFLD.SEARCHCODE ='" & strSearchCode & "' " & vbCrLf & _
@@ -68,7 +68,7 @@ Partial Public Class frmMaster
                         Next
                     Next
                     'build the query command to get data from database
-                    strSQL = "SELECT *  FROM  (" & strSearchCmd & ") WHERE REPLACE(" & strLeftLookupName & ",'.','')='" & Replace(strKeyNam, "'", "''") & "'"
+                    strSQL = "SELECT *  FROM  (" & strSearchCmd & ") WHERE REPLACE(" & strLeftLookupName & ",'.','')='" & Replace(strKeyValue, "'", "''") & "'"
                     strSQL = strSQL.Replace("<$BRID>", BranchId)
                     strSQL = strSQL.Replace("<$HO_BRID>", "0001")
                     strSQL = strSQL.Replace("<$BUSDATE>", BusDate)
@@ -98,7 +98,7 @@ Partial Public Class frmMaster
                             Next
                         Next
                         'Search value of descrition with search condition
-                        objCtrl = CType(pnl.Controls.Item(mv_arrObjFields(intRow).LabelIndex), Control)
+                        objCtrl = pnl.Controls.Item(mv_arrObjFields(intRow).LabelIndex)
                         objCtrl.Top = ctrl.Top
                         objCtrl.Text = strVAL
                         objCtrl.Visible = True
@@ -130,7 +130,6 @@ Partial Public Class frmMaster
         Dim strMess, strKeyNam, strVAL, strDisplay, strXMLVal, strLookupCmd, strLeftLookupName, strTagFieldValue As String
         Dim blnflag As Boolean
         Dim oXmlDomKey As XmlDocument
-        Dim strXMLConn As String
         Dim objCtrl As System.Windows.Forms.Control
         Dim pnl As Panel
         Dim i, j, k As Integer
@@ -140,7 +139,7 @@ Partial Public Class frmMaster
             intIndex = v_ctrl.Tag
             pnl = CType(v_ctrl.Parent, Panel)
             If pnl Is Nothing Then Exit Try
-            ctrl = CType(pnl.Controls.Item(mv_arrObjFields(intIndex).ControlIndex), Control)
+            ctrl = pnl.Controls.Item(mv_arrObjFields(intIndex).ControlIndex)
             If mv_arrObjFields(intIndex).TagField.Trim.Length > 0 Then
                 strTagFieldValue = GetControlValueByName(mv_arrObjFields(intIndex).TagField, "V")
             Else
@@ -161,7 +160,6 @@ Partial Public Class frmMaster
                 strLookupCmd = strLookupCmd.Replace("<$HO_BRID>", "0001")
                 strMess = BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strLookupCmd, "", "", "", "", "", "", "", "T", "", "", "VN")
                 BdsDeliMng.Message(strMess)
-                strXMLConn = strMess
                 oXmlDomKey.LoadXml(strMess)
                 nodList = oXmlDomKey.SelectNodes("/ObjectMessage/ObjData")
                 For i = 0 To nodList.Count - 1
@@ -178,11 +176,11 @@ Partial Public Class frmMaster
                                     nod = Nothing
                                 Next
                                 'Search value of descrition with search condition
-                                objCtrl = CType(pnl.Controls.Item(mv_arrObjFields(intIndex).LabelIndex), Control)
+                                objCtrl = pnl.Controls.Item(mv_arrObjFields(intIndex).LabelIndex)
                                 objCtrl.Top = v_ctrl.Top
                                 objCtrl.Text = strDisplay
                                 objCtrl.Visible = True
-                                Call FillLookupData(strFLDNAME, v_strFieldValue, strXMLConn)
+                                Call FillLookupData(strFLDNAME, v_strFieldValue, strMess)
                                 Return True
                             End If
                         End If
@@ -250,7 +248,7 @@ Partial Public Class frmMaster
     ''' <param name="v_strFULLDATA">List result of return</param>
     ''' <param name="v_strFieldKey">Field name to find data field row. This field name constains v_strVALUE. Default value is VALUE</param>
     Private Sub FillLookupData(ByVal v_strFLDNAME As String, ByVal v_strVALUE As String, ByVal v_strFULLDATA As String, Optional ByVal v_strFieldKey As String = "VALUE")
-        Dim xmlDString As New XmlDocument
+        Dim xmlDocData As New XmlDocument
         Dim Index As Integer
         Dim j, c As Integer
         Dim Index2 As Integer
@@ -281,7 +279,7 @@ Partial Public Class frmMaster
         Dim FL_index As Integer
         Dim V_index As Integer
         Dim VL_VALUE, VL_DISPVALUE As String
-        Dim strTagFieldValue, strFieldName, strFieldValue, strSearchCode, lop As String
+        Dim strTagFieldValue, strFieldName, strFieldValue, strSearchCode, strTagValueColumn As String
         Dim strVAL, strMess, strXMLKey As String
         Dim dr As DataRow
         Dim strSearchCmd As String
@@ -289,18 +287,18 @@ Partial Public Class frmMaster
         Dim BdsDeliMng As BDSDeliveryManagement
         Dim dsSearch As DataSet
         strTagFieldValue = String.Empty
-        lop = String.Empty
+        strTagValueColumn = String.Empty
         BdsDeliMng = New BDSDeliveryManagement
         Try
             're-fill value with defined combo codemaster
-            xmlDString.LoadXml(v_strFULLDATA)
+            xmlDocData.LoadXml(v_strFULLDATA)
             intIndexS = mv_arrObjFields.GetLength(0)
             Dim intCValIndex As Integer = -1
             Dim intNValIndex As Integer = -1
             If intIndexS > 0 Then
                 Dim nodList As XmlNodeList
                 Dim nod As XmlNode
-                nodList = xmlDString.SelectNodes("/ObjectMessage/ObjData")
+                nodList = xmlDocData.SelectNodes("/ObjectMessage/ObjData")
                 For Index = 0 To nodList.Count - 1
                     For c = 0 To nodList.Item(Index).ChildNodes.Count - 1
                         nod = nodList(Index).ChildNodes(c)
@@ -340,16 +338,16 @@ Partial Public Class frmMaster
                             strTagFieldValue = String.Empty
                             c = Trim(mv_arrObjFields(Index).TagValue).IndexOf("[")
                             If c > 0 Then
-                                lop = Trim(mv_arrObjFields(Index).TagValue).Substring(0, c)
+                                strTagValueColumn = Trim(mv_arrObjFields(Index).TagValue).Substring(0, c)
                                 For j = 0 To nodList.Item(intFoundRow).ChildNodes.Count - 1
                                     nod = nodList(intFoundRow).ChildNodes(j)
-                                    If lop = CType(nod.Attributes.GetNamedItem("fldname"), XmlAttribute).Value Then
+                                    If strTagValueColumn = CType(nod.Attributes.GetNamedItem("fldname"), XmlAttribute).Value Then
                                         strTagFieldValue = Trim(nod.InnerText.ToString)
                                     End If
                                     nod = Nothing
                                 Next
                             ElseIf Not mv_arrObjFields Is Nothing Then
-                                For j = 0 To CInt(UBound(mv_arrObjFields) - 1)
+                                For j = 0 To UBound(mv_arrObjFields) - 1
                                     If String.Compare(mv_arrObjFields(j).FieldName, mv_arrObjFields(Index).TagField) = 0 Then
                                         strFieldValue = mv_arrObjFields(j).FieldValue
                                         If mv_arrObjFields(j).ControlType = "C" Then
@@ -397,7 +395,7 @@ Partial Public Class frmMaster
                             If (String.Compare(mv_arrObjFields(Index).TagField, v_strFLDNAME) = 0) _
                                AndAlso mv_arrObjFields(Index).ControlType = "C" Then
 
-                                strVAL = CStr(mv_arrObjFields(Index).TagList)
+                                strVAL = mv_arrObjFields(Index).TagList
                                 strVAL = strVAL.Replace("<$TAGFIELD>", Replace(v_strVALUE, "'", "''"))
 
                                 strMess = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "SA.LOOKUP", "INQUIRY", strVAL, "", "", "", "", "", "", "", "T", "", "", "VN")
@@ -405,10 +403,7 @@ Partial Public Class frmMaster
                                 BdsDeliMng.Message(strMess)
 
                                 mv_blnIsLoading = True
-                                Dim ObjctlSelect As ComboBoxEx
-                                ObjctlSelect = CType(Ctlselect, ComboBoxEx)
-                                modCoreLib.FillComboEx(strMess, ObjctlSelect, , UserLanguage)
-                                Ctlselect = ObjctlSelect
+                                modCoreLib.FillComboEx(strMess, CType(Ctlselect, ComboBoxEx), , UserLanguage)
                                 If Trim(mv_arrObjFields(Index).DefaultValue).Length > 0 Then
                                     CType(Ctlselect, ComboBoxEx).SelectedValue = mv_arrObjFields(Index).DefaultValue
                                 End If
@@ -463,7 +458,7 @@ Partial Public Class frmMaster
                         IndexTmp = mv_arrObjFields(intNValIndex).TabIndex
                         Index2 = mv_arrObjFields(intNValIndex).GroupIndex
                         objCtrl = tabMaster.TabPages(IndexTmp).Controls(Index2)
-                        Ctlselect = objCtrl.Controls(CInt(mv_arrObjFields(intNValIndex).ControlIndex))
+                        Ctlselect = objCtrl.Controls(mv_arrObjFields(intNValIndex).ControlIndex)
                         Ctlselect.Enabled = True
                         If IsNumeric(strDefVal) Then
                             Ctlselect.Text = strDefVal
@@ -475,7 +470,7 @@ Partial Public Class frmMaster
                         IndexTmp = mv_arrObjFields(intCValIndex).TabIndex
                         Index2 = mv_arrObjFields(intCValIndex).GroupIndex
                         objCtrl = tabMaster.TabPages(IndexTmp).Controls(Index2)
-                        Ctlselect = objCtrl.Controls(CInt(mv_arrObjFields(intCValIndex).ControlIndex))
+                        Ctlselect = objCtrl.Controls(mv_arrObjFields(intCValIndex).ControlIndex)
                         Ctlselect.Enabled = False
                         Ctlselect.Text = String.Empty
                         Ctlselect.BackColor = Color.White
@@ -483,13 +478,13 @@ Partial Public Class frmMaster
                         IndexTmp = mv_arrObjFields(intNValIndex).TabIndex
                         Index2 = mv_arrObjFields(intNValIndex).GroupIndex
                         objCtrl = tabMaster.TabPages(IndexTmp).Controls(Index2)
-                        Ctlselect = objCtrl.Controls(CInt(mv_arrObjFields(intNValIndex).ControlIndex))
+                        Ctlselect = objCtrl.Controls(mv_arrObjFields(intNValIndex).ControlIndex)
                         Ctlselect.Enabled = False
                         Ctlselect.Text = "0"
                         IndexTmp = mv_arrObjFields(intCValIndex).TabIndex
                         Index2 = mv_arrObjFields(intCValIndex).GroupIndex
                         objCtrl = tabMaster.TabPages(IndexTmp).Controls(Index2)
-                        Ctlselect = objCtrl.Controls(CInt(mv_arrObjFields(intCValIndex).ControlIndex))
+                        Ctlselect = objCtrl.Controls(mv_arrObjFields(intCValIndex).ControlIndex)
                         Ctlselect.Enabled = True
                         strDefVal = strDefVal.Replace("<$BUSDATE>", BusDate)
                         strDefVal = strDefVal.Replace("<$BRID>", BranchId)
@@ -517,7 +512,7 @@ Partial Public Class frmMaster
             mv_blnIsLoading = False
             Throw objError
         Finally
-            xmlDString = Nothing
+            xmlDocData = Nothing
             BdsDeliMng = Nothing
         End Try
     End Sub

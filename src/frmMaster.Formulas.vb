@@ -229,10 +229,10 @@ NextField:
     ''' </summary>
     Public Function GetDBFunction(pv_strFunctionName As String, pv_strParameters As String) As String
         Try
-            Dim l_strRootData As XmlAttributeCollection
+            Dim l_xmlRootAttributes As XmlAttributeCollection
             Dim l_RetXMLDoc As New XmlDocument
            
-            Dim l_strInMsg As String, l_strResult As String
+            Dim l_strInMsg As String
             Dim l_objBDSDelv As BDSDeliveryManagement
 
             l_objBDSDelv = New BDSDeliveryManagement()
@@ -245,10 +245,9 @@ NextField:
             ' reply variable.
             l_RetXMLDoc.LoadXml(l_strInMsg)
 
-            l_strRootData = l_RetXMLDoc.DocumentElement.Attributes
-            l_strResult = l_strRootData.GetNamedItem("REFERENCE").Value
+            l_xmlRootAttributes = l_RetXMLDoc.DocumentElement.Attributes
 
-            Return (l_strResult)
+            Return l_xmlRootAttributes.GetNamedItem("REFERENCE").Value
         Catch ex As Exception
             Throw ex
         End Try
@@ -280,13 +279,13 @@ NextField:
     ''' and the default DateTime is returned.
     ''' </summary>
     Private Function BuildDATEEXP(ByVal strDATEEXP As String) As DateTime
-        Dim l_strAMTEXP As String
+        Dim l_strDATEEXP As String
         Try
 
             If Mid(strDATEEXP, 1, 1) = "@" Then 'Hard Coding
-                l_strAMTEXP = Mid(strDATEEXP, 2)
-                l_strAMTEXP = Replace(l_strAMTEXP, "<$BUSDATE>", BusDate)
-                Return DDMMYYYY_SystemDate(l_strAMTEXP)
+                l_strDATEEXP = Mid(strDATEEXP, 2)
+                l_strDATEEXP = Replace(l_strDATEEXP, "<$BUSDATE>", BusDate)
+                Return DDMMYYYY_SystemDate(l_strDATEEXP)
             Else
                 Return DDMMYYYY_SystemDate(GetControlValueByName(strDATEEXP, "V"))
             End If
@@ -480,19 +479,19 @@ NextField:
                     End If
                 ElseIf TypeOf l_ctrl Is TextBox Then
                     If UCase$(l_ctrl.Name) = pv_strCTLNAME Then
-                        GetControlByCtlName = CType(l_ctrl, TextBox)
+                        GetControlByCtlName = l_ctrl
                     End If
                 ElseIf TypeOf l_ctrl Is FlexMaskEditBox Then
                     If UCase$(l_ctrl.Name) = pv_strCTLNAME Then
-                        GetControlByCtlName = CType(l_ctrl, FlexMaskEditBox)
+                        GetControlByCtlName = l_ctrl
                     End If
                 ElseIf TypeOf l_ctrl Is DateTimePicker Then
                     If UCase$(l_ctrl.Name) = pv_strCTLNAME Then
-                        GetControlByCtlName = CType(l_ctrl, DateTimePicker)
+                        GetControlByCtlName = l_ctrl
                     End If
                 ElseIf TypeOf l_ctrl Is ComboBoxEx Then
                     If UCase$(l_ctrl.Name) = pv_strCTLNAME Then
-                        GetControlByCtlName = CType(l_ctrl, ComboBoxEx)
+                        GetControlByCtlName = l_ctrl
                     End If
                 End If
                 If Not (GetControlByCtlName Is Nothing) Then

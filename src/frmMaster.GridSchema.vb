@@ -11,7 +11,7 @@ Imports System.Xml
 Partial Public Class frmMaster
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
+#Region " Member Variables "
         ' khai bao bien
     Private mv_strLanguage As String ' bien mo ta ngon ngu nguoi dung dang chon
     Private mv_resourceManager As Resources.ResourceManager ' bien mo ta cac chuoi su dung cho giao dien (Label, Text)
@@ -171,18 +171,18 @@ Partial Public Class frmMaster
         Dim c_ModuleName As String = "AppCore.frmMaster." & ObjectName & ".Button_Click"
 
         Dim l_Control As Control
-        Dim l_Field As Integer
+        Dim l_intFieldIdx As Integer
         Dim l_Grid As GridEx
 
         Dim l_TabIdx As Integer
-        Dim l_RowIndex As Integer
+        Dim l_PanelIdx As Integer
         Dim l_GridIdx As Integer
         Dim l_Panel As Panel
-        Dim l_GrpByPhysical As String
-        Dim l_TypeOfObject As String
+        Dim l_strDetailKeyField As String
+        Dim l_strFullObjName As String
         Dim l_MainKeyValue As String
         Dim l_Control2Fill As Control
-        Dim l_lngMode As Integer
+        Dim l_intExeFlag As Integer
         Dim l_strInvName As String
         Dim l_strInvFormat As String
         Dim l_strInvValue As String
@@ -232,23 +232,23 @@ Partial Public Class frmMaster
             ' btnData button
             If l_Control.Name.IndexOf(PREFIXED_BTNDATA) <> -1 Then
                 ' The Tag of a data button holds the index of its field in mv_arrObjFields.
-                l_Field = CType(CType(sender, Control).Tag, Integer)
+                l_intFieldIdx = CType(l_Control.Tag, Integer)
 
                 ' check whether the field can be found
-                If mv_arrObjFields(l_Field) Is Nothing Then Exit Sub
+                If mv_arrObjFields(l_intFieldIdx) Is Nothing Then Exit Sub
 
-                l_strInvName = mv_arrObjFields(l_Field).InvName
-                l_strInvFormat = mv_arrObjFields(l_Field).InvFormat
+                l_strInvName = mv_arrObjFields(l_intFieldIdx).InvName
+                l_strInvFormat = mv_arrObjFields(l_intFieldIdx).InvFormat
                 l_strInvValue = GetInventoryValue(l_strInvName, l_strInvFormat)
 
-                l_TabIdx = mv_arrObjFields(l_Field).TabIndex
-                l_RowIndex = mv_arrObjFields(l_Field).GroupIndex
+                l_TabIdx = mv_arrObjFields(l_intFieldIdx).TabIndex
+                l_PanelIdx = mv_arrObjFields(l_intFieldIdx).GroupIndex
 
                 ' This relies on control order. The control at GroupIndex on the tab page must be
                 ' a Panel, and ControlIndex must point inside that panel to the control being
                 ' filled.
-                l_Panel = CType(tabMaster.TabPages.Item(l_TabIdx).Controls.Item(l_RowIndex), Panel)
-                l_Control2Fill = l_Panel.Controls.Item(mv_arrObjFields(l_Field).ControlIndex)
+                l_Panel = CType(tabMaster.TabPages.Item(l_TabIdx).Controls.Item(l_PanelIdx), Panel)
+                l_Control2Fill = l_Panel.Controls.Item(mv_arrObjFields(l_intFieldIdx).ControlIndex)
 
                 ' fill data back to the control
                 l_Control2Fill.Text = l_strInvValue
@@ -276,28 +276,28 @@ Partial Public Class frmMaster
                     ' "G", which hold a grid, have detail buttons handled here.
                     If mv_arrObjGroups(l_TabIdx) IsNot Nothing Then
                         If mv_arrObjGroups(l_TabIdx).GRTYPE = "G" Then
-                            l_RowIndex = mv_arrObjGroups(l_TabIdx).PANELIDX
+                            l_PanelIdx = mv_arrObjGroups(l_TabIdx).PANELIDX
                             l_GridIdx = mv_arrObjGroups(l_TabIdx).GRIDIDX
 
-                            l_Panel = CType(tabMaster.TabPages.Item(l_TabIdx).Controls.Item(l_RowIndex), Panel)
+                            l_Panel = CType(tabMaster.TabPages.Item(l_TabIdx).Controls.Item(l_PanelIdx), Panel)
                             l_Grid = CType(l_Panel.Controls.Item(l_GridIdx), GridEx)
 
                             l_strKeyFieldValue = KeyFieldValue
                             ' The grid Tag holds the key column name set when the grid schema was
                             ' loaded, and it is used as a cell name below, so it must be a single
                             ' column that exists in the grid.
-                            l_GrpByPhysical = CType(l_Grid.Tag, String)
+                            l_strDetailKeyField = CType(l_Grid.Tag, String)
 
-                            l_TypeOfObject = mv_arrObjGroups(l_TabIdx).OBJNAME
+                            l_strFullObjName = mv_arrObjGroups(l_TabIdx).OBJNAME
                             ' An object name of the form AA.BBB is split at the first dot into
                             ' module AA and object BBB. Without a dot, or with a dot at position
                             ' 0, the current module is used.
-                            If l_TypeOfObject.IndexOf(".") > 0 Then
-                                l_strModuleCode = l_TypeOfObject.Substring(0, l_TypeOfObject.IndexOf("."))
-                                l_strObjName = l_TypeOfObject.Substring(l_TypeOfObject.IndexOf(".") + 1)
+                            If l_strFullObjName.IndexOf(".") > 0 Then
+                                l_strModuleCode = l_strFullObjName.Substring(0, l_strFullObjName.IndexOf("."))
+                                l_strObjName = l_strFullObjName.Substring(l_strFullObjName.IndexOf(".") + 1)
                             Else
                                 l_strModuleCode = ModuleCode
-                                l_strObjName = l_TypeOfObject
+                                l_strObjName = l_strFullObjName
                             End If
 
                             ' Buttons whose name contains "_Reresh" fall through every branch and
@@ -308,7 +308,7 @@ Partial Public Class frmMaster
 
                                     ' Child screen modes are 1 for insert, 2 for edit and 0 for
                                     ' view.
-                                    l_lngMode = 1
+                                    l_intExeFlag = 1
                                     l_MainKeyValue = String.Empty
 
                                     Select Case l_strObjName
@@ -334,10 +334,10 @@ Partial Public Class frmMaster
                                             ' whatever the dialog result.
                                             Call LoadDetailData(tabMaster.TabPages.Item(l_TabIdx).Name)
                                         Case Else
-                                            l_frmChild = New frmMaster(l_strObjName, l_lngMode, UserLanguage, l_strModuleCode _
-                                                    , l_TypeOfObject, "N", tabMaster.TabPages(l_TabIdx).Text _
+                                            l_frmChild = New frmMaster(l_strObjName, l_intExeFlag, UserLanguage, l_strModuleCode _
+                                                    , l_strFullObjName, "N", tabMaster.TabPages(l_TabIdx).Text _
                                                     , TellerId, TellerRight, GroupCareBy, AuthString, BranchId, BusDate _
-                                                    , l_GrpByPhysical, KeyFieldType, l_MainKeyValue _
+                                                    , l_strDetailKeyField, KeyFieldType, l_MainKeyValue _
                                                     , LinkValue, LinkField, l_strKeyFieldValue, ObjectName, ModuleCode _
                                                     , mv_arrObjFields, l_strSQL, "", "", "")
                                             l_Dlg = l_frmChild.ShowDialog()
@@ -346,12 +346,12 @@ Partial Public Class frmMaster
 
                                 ElseIf l_Control.Name.IndexOf("_Edit") <> -1 Then
                                     ' edit detail
-                                    l_MainKeyValue = Trim(CStr(CType(l_Grid.CurrentRow, Xceed.Grid.DataRow).Cells(l_GrpByPhysical).Value))
-                                    l_lngMode = 2
-                                    l_frmChild = New frmMaster(l_strObjName, l_lngMode, UserLanguage, l_strModuleCode _
-                                                            , l_TypeOfObject, "N", tabMaster.TabPages(l_TabIdx).Text _
+                                    l_MainKeyValue = Trim(CStr(CType(l_Grid.CurrentRow, Xceed.Grid.DataRow).Cells(l_strDetailKeyField).Value))
+                                    l_intExeFlag = 2
+                                    l_frmChild = New frmMaster(l_strObjName, l_intExeFlag, UserLanguage, l_strModuleCode _
+                                                            , l_strFullObjName, "N", tabMaster.TabPages(l_TabIdx).Text _
                                                             , TellerId, TellerRight, GroupCareBy, AuthString, BranchId, BusDate _
-                                                            , l_GrpByPhysical, KeyFieldType, l_MainKeyValue _
+                                                            , l_strDetailKeyField, KeyFieldType, l_MainKeyValue _
                                                             , LinkValue, LinkField, l_strKeyFieldValue, ObjectName, ModuleCode _
                                                             , mv_arrObjFields, l_strSQL, "", "", "")
                                     l_Dlg = l_frmChild.ShowDialog()
@@ -364,21 +364,21 @@ Partial Public Class frmMaster
                                         ' and the grid is reloaded once after the loop.
                                         For l_Row = 0 To l_Grid.DataRows.Count - 1
                                             If l_Grid.SelectedRows.Contains(l_Grid.DataRows.Item(l_Row)) Then
-                                                l_MainKeyValue = Trim(CStr(CType(l_Grid.DataRows.Item(l_Row), CellRow).Cells(l_GrpByPhysical).Value))
+                                                l_MainKeyValue = Trim(CStr(CType(l_Grid.DataRows.Item(l_Row), CellRow).Cells(l_strDetailKeyField).Value))
                                                 ' grid delete should be handled generalised in the OnDeleteDetail'
-                                                Call OnDeleteDetail(l_GrpByPhysical, l_MainKeyValue, l_TypeOfObject, ObjectName, l_strSQL)
+                                                Call OnDeleteDetail(l_strDetailKeyField, l_MainKeyValue, l_strFullObjName, ObjectName, l_strSQL)
                                             End If
                                         Next l_Row
                                         ' refresh screen after delete'
                                         Call LoadDetailData(tabMaster.TabPages.Item(l_TabIdx).Name)
                                     End If
                                 ElseIf l_Control.Name.IndexOf("_View") <> -1 Then
-                                    l_lngMode = 0
-                                    l_MainKeyValue = Trim(CType(CType(l_Grid.CurrentRow, Xceed.Grid.DataRow).Cells(l_GrpByPhysical).Value, String))
-                                    l_frmChild = New frmMaster(l_strObjName, l_lngMode, UserLanguage, l_strModuleCode _
-                                                             , l_TypeOfObject, "N", tabMaster.TabPages(l_TabIdx).Text _
+                                    l_intExeFlag = 0
+                                    l_MainKeyValue = Trim(CType(CType(l_Grid.CurrentRow, Xceed.Grid.DataRow).Cells(l_strDetailKeyField).Value, String))
+                                    l_frmChild = New frmMaster(l_strObjName, l_intExeFlag, UserLanguage, l_strModuleCode _
+                                                             , l_strFullObjName, "N", tabMaster.TabPages(l_TabIdx).Text _
                                                              , TellerId, TellerRight, GroupCareBy, AuthString, BranchId, BusDate _
-                                                             , l_GrpByPhysical, KeyFieldType, l_MainKeyValue _
+                                                             , l_strDetailKeyField, KeyFieldType, l_MainKeyValue _
                                                              , LinkValue, LinkField, l_strKeyFieldValue, ObjectName, ModuleCode _
                                                              , mv_arrObjFields, l_strSQL, "", "", "")
                                     ' View changes nothing, so the tab is not reloaded.

@@ -38,7 +38,7 @@ Partial Public Class frmMaster
 		Dim iScreenHeight, iScreenWidth As Integer
 
 
-		Dim blnDisable As Boolean
+		Dim blnEnabled As Boolean
 		Dim blnMandatory As Boolean
 		Dim blnVisible As Boolean
 		Dim blnRiskField As Boolean
@@ -76,15 +76,15 @@ Partial Public Class frmMaster
 		Dim strFLDGRNAME As String
 		Dim strSAMODNAME As String
 		Dim strGRBUTTONS As String
-		Dim iBTNGap As Integer
-		Dim txtKeyValue As String
+		Dim iBTNTop As Integer
+		Dim strButtonFlag As String
 		Dim strGRTYPE As String
-		Dim txtGRCAPTION As String
-		Dim txtEN_GRCAPTION As String
+		Dim strGRCAPTION As String
+		Dim strEN_GRCAPTION As String
 		Dim strObjCaption As String
-		Dim txtEN_OBJTITLE As String
+		Dim strEN_OBJTITLE As String
 		Dim strOBJBUTTONS As String
-		Dim txtSEARCHCODE As String
+		Dim strGRSEARCHCODE As String
 		Dim strTAGFIELD As String
 		Dim strINVNAME As String
 		Dim strINVFORMAT As String
@@ -101,11 +101,11 @@ Partial Public Class frmMaster
 		Dim tabMasterPage As System.Windows.Forms.TabPage
 		Dim pnMasterPanel As System.Windows.Forms.Panel
 		Dim iPNIdx As Integer
-		Dim btnButtonXY As System.Windows.Forms.Button
+		Dim btnTabButton As System.Windows.Forms.Button
 		Dim iBTNPOS As Integer
-		Dim GGridEx As GridEx
-		Dim CGrpMasterGroups As CGrpMaster
-		Dim ClassCFieldMaster As CFieldMaster
+		Dim grdGroup As GridEx
+		Dim objGroup As CGrpMaster
+		Dim objFieldMaster As CFieldMaster
 		Dim columnManagerRow As Xceed.Grid.ColumnManagerRow
 
 		Try
@@ -179,7 +179,7 @@ Partial Public Class frmMaster
 						Case "OBJTITLE"
 							strObjCaption = Trim(strTmp)
 						Case "EN_OBJTITLE"
-							txtEN_OBJTITLE = Trim(strTmp)
+							strEN_OBJTITLE = Trim(strTmp)
 						Case "OBJBUTTONS"
 							strOBJBUTTONS = Trim(strTmp)
 						Case "GRNAME"
@@ -187,11 +187,11 @@ Partial Public Class frmMaster
 						Case "GRTYPE"
 							strGRTYPE = Trim(strTmp)
 						Case "GRCAPTION"
-							txtGRCAPTION = Trim(strTmp)
+							strGRCAPTION = Trim(strTmp)
 						Case "EN_GRCAPTION"
-							txtEN_GRCAPTION = Trim(strTmp)
+							strEN_GRCAPTION = Trim(strTmp)
 						Case "SEARCHCODE"
-							txtSEARCHCODE = Trim(strTmp)
+							strGRSEARCHCODE = Trim(strTmp)
 						Case "GRBUTTONS"
 							strGRBUTTONS = Trim(strTmp)
 					End Select
@@ -204,14 +204,14 @@ Partial Public Class frmMaster
 				tabMasterPage = New System.Windows.Forms.TabPage
 				tabMasterPage.Name = strGRNAME
 				If UserLanguage = "VN" Then
-					tabMasterPage.Text = txtGRCAPTION
+					tabMasterPage.Text = strGRCAPTION
 				Else
-					tabMasterPage.Text = txtEN_GRCAPTION
+					tabMasterPage.Text = strEN_GRCAPTION
 				End If
 
 				tabMasterPage.Visible = True
 				' Tag holds the group type and search code in the form "G[code]".
-				tabMasterPage.Tag = strGRTYPE & "[" & txtSEARCHCODE & "]"
+				tabMasterPage.Tag = strGRTYPE & "[" & strGRSEARCHCODE & "]"
 
 				iPNIdx = 0
 
@@ -228,7 +228,7 @@ Partial Public Class frmMaster
 				' The search code of a type "N" group becomes the query for GetMasterData. If
 				' several groups are "N", the last one wins.
 				If strGRTYPE = "N" Then
-					strXSQL = txtSEARCHCODE
+					strXSQL = strGRSEARCHCODE
 				End If
 
 				If strGRTYPE <> "N" Then
@@ -239,89 +239,89 @@ Partial Public Class frmMaster
 					' 6 Previous, 7 Next, 8 Last, 9 Refresh, 10 Export. "N" adds no button, "E"
 					' adds an enabled one, and any other character adds a disabled one.
 					For J = 0 To strGRBUTTONS.Length - 1
-						txtKeyValue = strGRBUTTONS.Substring(J, 1)
-						If txtKeyValue <> "N" Then
-							btnButtonXY = New System.Windows.Forms.Button
+						strButtonFlag = strGRBUTTONS.Substring(J, 1)
+						If strButtonFlag <> "N" Then
+							btnTabButton = New System.Windows.Forms.Button
 
 							Select Case (J + 1)
 								Case 9
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Reresh"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubRefresh")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Reresh"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubRefresh")
 								Case 1
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_View"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubView")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_View"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubView")
 								Case 2
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Insert"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubInsert")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Insert"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubInsert")
 								Case 3
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Edit"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubEdit")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Edit"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubEdit")
 								Case 4
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Delete"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubDelete")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Delete"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubDelete")
 								Case 5
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_First"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubFirst")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_First"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubFirst")
 								Case 6
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Previous"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubPrevious")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Previous"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubPrevious")
 								Case 7
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Next"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubNext")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Next"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubNext")
 								Case 8
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Last"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubLast")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Last"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubLast")
 								Case 10
-									btnButtonXY.Name = "btnTabPage_" & strGRNAME & "_Export"
-									btnButtonXY.Text = mv_resourceManager.GetString("btnSubExport")
+									btnTabButton.Name = "btnTabPage_" & strGRNAME & "_Export"
+									btnTabButton.Text = mv_resourceManager.GetString("btnSubExport")
 							End Select
 
-							btnButtonXY.Visible = True
-							btnButtonXY.Enabled = IIf(txtKeyValue = "E", True, False)
-							btnButtonXY.Top = 5
-							btnButtonXY.Height = 23
-							btnButtonXY.Width = tabpage_Button_POS_WIDTH
+							btnTabButton.Visible = True
+							btnTabButton.Enabled = IIf(strButtonFlag = "E", True, False)
+							btnTabButton.Top = 5
+							btnTabButton.Height = 23
+							btnTabButton.Width = tabpage_Button_POS_WIDTH
 							' Only enabled buttons move the position, 65 pixels apart: "EEE" gives
 							' Left 5, 70, 135. A disabled button takes the slot of the enabled
 							' button before it.
-							iBTNPOS += IIf(txtKeyValue = "E", 1, 0)
-							btnButtonXY.Left = 5 + iBTNPOS * 65
+							iBTNPOS += IIf(strButtonFlag = "E", 1, 0)
+							btnTabButton.Left = 5 + iBTNPOS * 65
 							' The group index links a button back to mv_arrObjGroups(i).
-							btnButtonXY.Tag = i
-							AddHandler btnButtonXY.Click, AddressOf Button_Click
+							btnTabButton.Tag = i
+							AddHandler btnTabButton.Click, AddressOf Button_Click
 
-							tabMasterPage.Controls.Add(btnButtonXY)
+							tabMasterPage.Controls.Add(btnTabButton)
 							iPNIdx = iPNIdx + 1
 						End If
 					Next
 
 					'Process for each Panel (separate for each TABPAGES)
-					If txtSEARCHCODE.Length > 0 Then
+					If strGRSEARCHCODE.Length > 0 Then
 						If strGRTYPE = "G" Then
-							GGridEx = New GridEx
+							grdGroup = New GridEx
 							columnManagerRow = New Xceed.Grid.ColumnManagerRow
 							columnManagerRow.BackColor = Color.FromArgb(64, 216, 84, 2)
 							columnManagerRow.Font = New Font("Tahoma", 8.25!, FontStyle.Bold)
-							GGridEx.FixedHeaderRows.Add(columnManagerRow)
-							GGridEx.ReadOnly = True
+							grdGroup.FixedHeaderRows.Add(columnManagerRow)
+							grdGroup.ReadOnly = True
 
-							pnMasterPanel.Controls.Add(GGridEx)
+							pnMasterPanel.Controls.Add(grdGroup)
 
 							' The index in the control collection of the corresponding GridEx control is
 							' recorded, to be used to set the corresponding data set.
-							iGridIDx = pnMasterPanel.Controls.IndexOf(GGridEx)
+							iGridIDx = pnMasterPanel.Controls.IndexOf(grdGroup)
 
-							GGridEx.Dock = DockStyle.Fill
+							grdGroup.Dock = DockStyle.Fill
 
 							' Links the GridEx control event handlers
-							AddHandler GGridEx.DoubleClick, AddressOf Grid_DblClick
+							AddHandler grdGroup.DoubleClick, AddressOf Grid_DblClick
 							' Handlers go on the row template so data rows built from it carry
 							' them. This happens before any data is loaded.
-							For J = 0 To GGridEx.DataRowTemplate.Cells.Count - 1
-								AddHandler GGridEx.DataRowTemplate.Cells(J).DoubleClick, AddressOf Grid_DblClick
-								AddHandler GGridEx.DataRowTemplate.Cells(J).Click, AddressOf Grid_Click
+							For J = 0 To grdGroup.DataRowTemplate.Cells.Count - 1
+								AddHandler grdGroup.DataRowTemplate.Cells(J).DoubleClick, AddressOf Grid_DblClick
+								AddHandler grdGroup.DataRowTemplate.Cells(J).Click, AddressOf Grid_Click
 							Next
-							AddHandler GGridEx.DataRowTemplate.KeyUp, AddressOf Grid_KeyUp
+							AddHandler grdGroup.DataRowTemplate.KeyUp, AddressOf Grid_KeyUp
 						End If
 					End If
 				End If
@@ -338,19 +338,19 @@ Partial Public Class frmMaster
 					pnMasterPanel.Dock = DockStyle.Bottom
 				End If
 
-				CGrpMasterGroups = New CGrpMaster
-				With CGrpMasterGroups
+				objGroup = New CGrpMaster
+				With objGroup
 					.OBJNAME = strSAMODNAME
 					.GRNAME = strGRNAME
 					.GRTYPE = strGRTYPE
-					.SEARCHCODE = txtSEARCHCODE
+					.SEARCHCODE = strGRSEARCHCODE
 					.GRBUTTONS = strGRBUTTONS
 					.CAREBYCHK = strCareByChk
 					.GRIDIDX = iGridIDx
 					.PANELIDX = iPNIdx
 				End With
 
-				mv_arrObjGroups(i) = CGrpMasterGroups
+				mv_arrObjGroups(i) = objGroup
 				tabMaster.TabPages.Add(tabMasterPage)
 			Next
 
@@ -362,41 +362,41 @@ Partial Public Class frmMaster
 			If UserLanguage = "VN" Then
 				Me.Text = strObjCaption
 			Else
-				Me.Text = txtEN_OBJTITLE
+				Me.Text = strEN_OBJTITLE
 			End If
 
-			iBTNGap = 5 + tabMaster.Top + tabMaster.Height
+			iBTNTop = 5 + tabMaster.Top + tabMaster.Height
 
 			' OBJBUTTONS is read by position: 1 navigate button with the link list, 2 External, 3
 			' Reject, 4 Approve, 5 OK, 6 Apply, 7 Cancel. Only "Y" shows a button, and all of them
 			' share one row below the tab control.
 			For J = 0 To strOBJBUTTONS.Length - 1
-				txtKeyValue = strOBJBUTTONS.Substring(J, 1)
+				strButtonFlag = strOBJBUTTONS.Substring(J, 1)
 
 				Select Case (J + 1)
 					Case 1
-						btnNavigate.Visible = IIf(txtKeyValue = "Y", True, False)
+						btnNavigate.Visible = IIf(strButtonFlag = "Y", True, False)
 						cboLink.Visible = btnNavigate.Visible
-						cboLink.Top = iBTNGap
-						btnNavigate.Top = iBTNGap
+						cboLink.Top = iBTNTop
+						btnNavigate.Top = iBTNTop
 					Case 2
-						btnExternal.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnExternal.Top = iBTNGap
+						btnExternal.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnExternal.Top = iBTNTop
 					Case 3
-						btnReject.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnReject.Top = iBTNGap
+						btnReject.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnReject.Top = iBTNTop
 					Case 4
-						btnApprove.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnApprove.Top = iBTNGap
+						btnApprove.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnApprove.Top = iBTNTop
 					Case 5
-						btnOK.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnOK.Top = iBTNGap
+						btnOK.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnOK.Top = iBTNTop
 					Case 6
-						btnApply.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnApply.Top = iBTNGap
+						btnApply.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnApply.Top = iBTNTop
 					Case 7
-						btnCancel.Visible = IIf(txtKeyValue = "Y", True, False)
-						btnCancel.Top = iBTNGap
+						btnCancel.Visible = IIf(strButtonFlag = "Y", True, False)
+						btnCancel.Top = iBTNTop
 				End Select
 			Next
 
@@ -424,8 +424,8 @@ Partial Public Class frmMaster
 			mv_strXMLFldMaster = strMessage
 
 			xmlObjDefDoc.LoadXml(strMessage)
-			mv_xmlDocumentMater = xmlObjDefDoc
-			mv_ListOfObjDataRef = CommonLibrary.ObjectDataRefHelper.GetListObjDataRef(mv_xmlDocumentMater)
+			mv_xmlDocumentMaster = xmlObjDefDoc
+			mv_ListOfObjDataRef = CommonLibrary.ObjectDataRefHelper.GetListObjDataRef(mv_xmlDocumentMaster)
 
 			xmlMasterNode = xmlObjDefDoc.SelectNodes("/ObjectMessage/ObjData")
 
@@ -478,7 +478,7 @@ Partial Public Class frmMaster
 						Case "DISABLE"
 							' A DISABLE value of "N" means the field is enabled. This flag is
 							' stored in Enabled below.
-							blnDisable = IIf(Trim(strTmp) = "N", True, False)
+							blnEnabled = IIf(Trim(strTmp) = "N", True, False)
 						Case "MANDATORY"
 							blnMandatory = IIf(Trim(strTmp) = "Y", True, False)
 						Case "AMTEXP"
@@ -611,8 +611,8 @@ Partial Public Class frmMaster
 					strDEFVAL = GetRefFieldValueByName(strDEFVAL, "V")
 				End If
 
-				ClassCFieldMaster = New CFieldMaster
-				With ClassCFieldMaster
+				objFieldMaster = New CFieldMaster
+				With objFieldMaster
 					.FieldName = strFLDNAME
 					.ColumnName = strDEFNAME
 					.Caption = strCapt
@@ -627,7 +627,7 @@ Partial Public Class frmMaster
 					.LookupCheck = strLCHK
 					.DefaultValue = strDEFVAL
 					.Visible = blnVisible
-					.Enabled = blnDisable
+					.Enabled = blnEnabled
 					.Mandatory = blnMandatory
 					.AmtExp = strAMTEXP
 					.ValidTag = strVALIDTAG
@@ -659,7 +659,7 @@ Partial Public Class frmMaster
 				End With
 
 				'Set each row into array
-				mv_arrObjFields(i) = ClassCFieldMaster
+				mv_arrObjFields(i) = objFieldMaster
 			Next
 
 			ReDim Preserve mv_arrObjFields(xmlMasterNode.Count)

@@ -93,7 +93,7 @@ Partial Public Class frmMaster
         Dim intTabIndex, intControlIndex As Integer
         Dim intGroupIndex As Integer
         Dim strProcName As String = "AppCore.frmMaster." & ObjectName & ".FillMasterData2Screen"
-        Dim strTagValue, strTagField As String
+        Dim strTagValue, strTagFieldValue As String
         Dim iPos As Integer
         Try
 
@@ -162,14 +162,14 @@ Partial Public Class frmMaster
                 ' that does not start with "[" leaves Enabled as it was.
                 iPos = strTagValue.IndexOf("[")
                 If iPos = 0 Then
-                    strTagField = GetFieldValueByName(mv_arrObjFields(i).TagField)
-                    If mv_arrObjFields(i).TagValue.IndexOf("[" + strTagField + "]") >= 0 Then
+                    strTagFieldValue = GetFieldValueByName(mv_arrObjFields(i).TagField)
+                    If mv_arrObjFields(i).TagValue.IndexOf("[" + strTagFieldValue + "]") >= 0 Then
                         ctlControl.Enabled = True
                     Else
                         ctlControl.Enabled = False
                     End If
                 Else
-                    strTagField = String.Empty
+                    strTagFieldValue = String.Empty
                 End If
 
             Next
@@ -186,8 +186,8 @@ Partial Public Class frmMaster
         Dim xmlDocument As New XmlDocument()
         Dim nodeList As XmlNodeList
         Dim i, j As Integer
-        Dim mv_FieldName As String
-        Dim mv_FieldValue As String
+        Dim strMemoFldName As String
+        Dim strMemoFldValue As String
 
         Dim strFieldName As String
         Dim strFieldType As String
@@ -195,7 +195,7 @@ Partial Public Class frmMaster
         Dim strFieldValue As String
         Dim strXMLOutput As String
         Dim ObjClass As BDSDeliveryManagement
-        Dim mv_DataRow As DataRow
+        Dim drMemo As DataRow
         Dim strSQL As String
         ObjClass = New BDSDeliveryManagement()
 
@@ -215,7 +215,7 @@ Partial Public Class frmMaster
                 For i = 0 To nodeList.Item(0).ChildNodes.Count - 1
                     xChildNode = nodeList.Item(0).ChildNodes(i)
                     If CType(xChildNode.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value = "ACTION_FLAG" Then
-                        FlagLog = xChildNode.InnerText.ToString()
+                        FlagLog = xChildNode.InnerText
                         Exit For
                     End If
                     xChildNode = Nothing
@@ -251,20 +251,20 @@ Partial Public Class frmMaster
 
                     For i = 0 To nodeList.Item(0).ChildNodes.Count - 1
                         cNode = nodeList.Item(0).ChildNodes(i)
-                        mv_FieldName = CType(cNode.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value
+                        strMemoFldName = CType(cNode.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value
 
-                        mv_FieldValue = cNode.InnerText.ToString()
+                        strMemoFldValue = cNode.InnerText
                         cNode = Nothing
 
                         ' Hashtable.Add throws on a repeated fldname. The Catch then ends the
                         ' method with the hash only partly filled.
-                        mv_arrMemoHash.Add(mv_FieldName, mv_FieldValue)
+                        mv_arrMemoHash.Add(strMemoFldName, strMemoFldValue)
 
                     Next
                     '3. Loc du lieu xuong datarow
                     Call PrepareDataSet(mv_dsMemoInput)
                     ' Columns with no matching field stay at their default in the new row.
-                    mv_DataRow = mv_dsMemoInput.Tables(0).NewRow()
+                    drMemo = mv_dsMemoInput.Tables(0).NewRow()
                     j = UBound(mv_arrObjFields)
                     For Each dc As DataColumn In mv_dsMemoInput.Tables(0).Columns
 
@@ -284,11 +284,11 @@ Partial Public Class frmMaster
                                     If String.Compare(strDataType, "N") = 0 Then
                                         ' Commas are removed before conversion, so "1,250,000"
                                         ' becomes 1250000.
-                                        mv_DataRow(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
+                                        drMemo(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
                                     ElseIf String.Compare(strDataType, "D") = 0 Then
-                                        mv_DataRow(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
+                                        drMemo(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
                                     Else
-                                        mv_DataRow(strFieldName) = strFieldValue.Trim()
+                                        drMemo(strFieldName) = strFieldValue.Trim()
                                     End If
                                     If ExeFlag = 9 Then
                                         mv_arrObjFields(i).FieldValue = strFieldValue
@@ -307,11 +307,11 @@ Partial Public Class frmMaster
                                     strFieldName = mv_arrObjFields(i).FieldName
                                     strFieldValue = CStr(mv_arrMemoHash.Item(strFieldName))
                                     If String.Compare(strDataType, "N") = 0 Then
-                                        mv_DataRow(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
+                                        drMemo(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
                                     ElseIf String.Compare(strDataType, "D") = 0 Then
-                                        mv_DataRow(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
+                                        drMemo(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
                                     Else
-                                        mv_DataRow(strFieldName) = strFieldValue.Trim()
+                                        drMemo(strFieldName) = strFieldValue.Trim()
                                     End If
                                     If ExeFlag = 9 Then
                                         mv_arrObjFields(i).FieldValue = strFieldValue
@@ -326,7 +326,7 @@ Partial Public Class frmMaster
 
                     Next
 
-                    mv_dsMemoInput.Tables(0).Rows.Add(mv_DataRow)
+                    mv_dsMemoInput.Tables(0).Rows.Add(drMemo)
 
                 Else
                     mv_arrMemoHash = Nothing
@@ -360,19 +360,17 @@ Partial Public Class frmMaster
         Dim strFieldValue As String
         Dim strXMLOutput As String
         Dim ObjClass As BDSDeliveryManagement
-        Dim mv_DataRow As DataRow
+        Dim drOldInput As DataRow
         Dim strProcName As String = "AppCore.frmMaster." & ObjectName & ".GetMasterData"
         ObjClass = New BDSDeliveryManagement()
         Dim xmlDocument As New XmlDocument()
-        Dim pv_strSender As String
 
         Dim cNode As XmlNode
-        Dim m_Alias As String
-        Dim m_Value As String
-        Dim m_strSQL As String
+        Dim strNodeName As String
+        Dim strNodeValue As String
+        Dim strSearchSQL As String
         Try
-            pv_strSender = KeyFieldType
-            Select Case pv_strSender
+            Select Case KeyFieldType
 
                 Case "C"
                     ' Quotes in the key are doubled, so O'Neil gives NAME = 'O''Neil'.
@@ -400,8 +398,8 @@ Partial Public Class frmMaster
             ' SUA THEM TRUONG HOP FORM XU LY ODMAST
             strSQLField = String.Empty
             If String.Compare(TableName, "CFSY02") = 0 Then
-                m_strSQL = "SELECT SEARCHCMDSQL FROM SEARCH WHERE SEARCHCODE='" & Replace(pv_strSearchCodeTab, "'", "''") & "'"
-                strXMLOutput = BuildXMLObjMsg("", BranchId, "", TellerId, LocalObject, "O", ObjectName, "INQUIRY", m_strSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
+                strSearchSQL = "SELECT SEARCHCMDSQL FROM SEARCH WHERE SEARCHCODE='" & Replace(pv_strSearchCodeTab, "'", "''") & "'"
+                strXMLOutput = BuildXMLObjMsg("", BranchId, "", TellerId, LocalObject, "O", ObjectName, "INQUIRY", strSearchSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
                 ObjClass.Message(strXMLOutput)
                 xmlDocument.LoadXml(strXMLOutput)
                 nodeList = xmlDocument.SelectNodes("/ObjectMessage/ObjData")
@@ -410,11 +408,11 @@ Partial Public Class frmMaster
                         For i = 0 To nodeList.Item(j).ChildNodes.Count - 1
                             cNode = nodeList.Item(j).ChildNodes(i)
 
-                            m_Alias = cNode.Attributes.GetNamedItem("fldname").Value
-                            m_Value = Trim(cNode.InnerText)
-                            Select Case m_Alias
+                            strNodeName = cNode.Attributes.GetNamedItem("fldname").Value
+                            strNodeValue = Trim(cNode.InnerText)
+                            Select Case strNodeName
                                 Case "SEARCHCMDSQL"
-                                    strSQLField = Trim(m_Value)
+                                    strSQLField = Trim(strNodeValue)
                                     ' The stored SEARCHCMDSQL must place <$KEYVAL> inside quotes,
                                     ' because only the quote doubling is applied here.
                                     strSQLField = strSQLField.Replace("<$KEYVAL>", Replace(KeyFieldValue, "'", "''"))
@@ -463,7 +461,7 @@ Partial Public Class frmMaster
                         cNode = nodeList.Item(0).ChildNodes(i)
 
                         strFieldName = CType(cNode.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value
-                        strFieldValue = cNode.InnerText.ToString()
+                        strFieldValue = cNode.InnerText
                         cNode = Nothing
                         ' There is no Exit For, so every field with this name receives the value.
                         For intLoop = 0 To j - 1
@@ -503,7 +501,7 @@ Partial Public Class frmMaster
             'tiep tuc 3a. Khoi tao dataset
             Call PrepareDataSet(mv_dsOldInput)
             ' This row is a snapshot of the values as loaded, before any edit on screen.
-            mv_DataRow = mv_dsOldInput.Tables(0).NewRow()
+            drOldInput = mv_dsOldInput.Tables(0).NewRow()
             'tiep tuc 3b. load du lieu tu mang mv_arrObjFields gan xuong  datasert
             j = UBound(mv_arrObjFields)
             For Each dc As DataColumn In mv_dsOldInput.Tables(0).Columns
@@ -521,11 +519,11 @@ Partial Public Class frmMaster
                             If String.Compare(strDataType, "N") = 0 Then
                                 ' Commas are removed before conversion, so "1,250,000" becomes
                                 ' 1250000.
-                                mv_DataRow(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
+                                drOldInput(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
                             ElseIf String.Compare(strDataType, "D") = 0 Then
-                                mv_DataRow(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
+                                drOldInput(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
                             Else
-                                mv_DataRow(strFieldName) = strFieldValue.Trim()
+                                drOldInput(strFieldName) = strFieldValue.Trim()
                             End If
                             Exit For
                         End If
@@ -539,11 +537,11 @@ Partial Public Class frmMaster
 
                             strFieldName = mv_arrObjFields(intLoop).FieldName
                             If String.Compare(strDataType, "N") = 0 Then
-                                mv_DataRow(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
+                                drOldInput(strFieldName) = gf_Cdbl(strFieldValue.Replace(",", "").Trim())
                             ElseIf String.Compare(strDataType, "D") = 0 Then
-                                mv_DataRow(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
+                                drOldInput(strFieldName) = DDMMYYYY_SystemDate(strFieldValue.Trim())
                             Else
-                                mv_DataRow(strFieldName) = strFieldValue.Trim()
+                                drOldInput(strFieldName) = strFieldValue.Trim()
                             End If
                             Exit For
                         End If
@@ -553,11 +551,11 @@ Partial Public Class frmMaster
 
             Next
 
-            mv_dsOldInput.Tables(0).Rows.Add(mv_DataRow)
+            mv_dsOldInput.Tables(0).Rows.Add(drOldInput)
 
         Catch ex As Exception
-            ' m_strSQL is set only in the CFSY02 branch, so for other tables this line is empty.
-            Dim strMessage As String = "Error source: " & strProcName & vbNewLine & "Error code: " & lngErrCode.ToString() & vbNewLine & "Error message: " & ex.Message & vbNewLine & m_strSQL
+            ' strSearchSQL is set only in the CFSY02 branch, so for other tables this line is empty.
+            Dim strMessage As String = "Error source: " & strProcName & vbNewLine & "Error code: " & lngErrCode.ToString() & vbNewLine & "Error message: " & ex.Message & vbNewLine & strSearchSQL
             ' Errors are logged, not rethrown; the form continues with whatever state was reached.
             LogError.Write(strMessage, EventLogEntryType.Error)
         Finally
@@ -573,41 +571,41 @@ Partial Public Class frmMaster
         Dim i As Integer
         Dim ctlControl As System.Windows.Forms.Control
         Dim lngErrCode As Long = 0
-        Dim strFmName As String
+        Dim strTabName As String
         Dim strProcName As String = "AppCore.frmMaster." & ObjectName & ".LoadDetailData"
         Dim strMessage As String
-        Dim strObjName, strGroupType As String
+        Dim strObjName, strTabTag As String
         Dim strDefaultWhere As String
-        Dim strGridName, strJoinWhere, strOrginWhere, strSqlSuffix As String
-        Dim strGridValue As String
+        Dim strTabType, strJoinWhere, strOrginWhere, strSqlSuffix As String
+        Dim strSearchCode As String
         Dim strXMLOutput As String
         Dim strSQLField As String
-        Dim chileGrid As System.Windows.Forms.Control
+        Dim ctlChild As System.Windows.Forms.Control
         Dim objdeliveryclass As BDSDeliveryManagement = New BDSDeliveryManagement()
         Dim xmlDocument As New XmlDocument()
         Try
             If tabMaster.TabPages.Count > 0 Then
                 For i = 0 To tabMaster.TabPages.Count - 1
                     ' Kiem tra xem Tab nao co Khoi Group thi xu ly
-                    strGroupType = CStr(tabMaster.TabPages(i).Tag)
-                    strFmName = tabMaster.TabPages(i).Name
+                    strTabTag = CStr(tabMaster.TabPages(i).Tag)
+                    strTabName = tabMaster.TabPages(i).Name
                     ' A tab Tag has the form grid type, one skipped character, then the search
                     ' code. "G[SEARCHX]" gives "G" and "SEARCHX". A Tag shorter than two
                     ' characters, or none, throws here, and the Catch stops the loop for all
                     ' remaining tabs.
-                    strGridName = strGroupType.Substring(0, 1)
-                    strGridValue = strGroupType.Substring(2)
-                    strGridValue = strGridValue.Replace("]", String.Empty)
+                    strTabType = strTabTag.Substring(0, 1)
+                    strSearchCode = strTabTag.Substring(2)
+                    strSearchCode = strSearchCode.Replace("]", String.Empty)
                     ' "N" tabs never load. An empty pv_strRefeshTab loads every tab; otherwise
                     ' only the tab whose Name matches exactly is loaded.
-                    If strGridName <> "N" And ((pv_strRefeshTab.Trim.Length = 0) Or (String.Compare(pv_strRefeshTab, strFmName) = 0)) Then
+                    If strTabType <> "N" And ((pv_strRefeshTab.Trim.Length = 0) Or (String.Compare(pv_strRefeshTab, strTabName) = 0)) Then
 
                         strDefaultWhere = "SELECT * " & _
                                                    "FROM V_SEARCHCD " & _
                                                    "WHERE 0=0 "
                         ' UPPER is applied only to the column, so the code taken from the Tag must
                         ' already be upper case to match.
-                        strJoinWhere = " UPPER(SEARCHCODE) = '" & strGridValue.Replace("'", "''") & "' " & _
+                        strJoinWhere = " UPPER(SEARCHCODE) = '" & strSearchCode.Replace("'", "''") & "' " & _
                                     "ORDER BY POSITION"
 
                         strXMLOutput = BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SY.SEARCHFLD", "INQUIRY", strDefaultWhere,
@@ -617,14 +615,14 @@ Partial Public Class frmMaster
 
                         ' Neu la nhom detail thi xu ly
                         For Each ctlControl In tabMaster.TabPages(i).Controls
-                            If ctlControl.Name = "pn" & strFmName Then Exit For
+                            If ctlControl.Name = "pn" & strTabName Then Exit For
                         Next
                         ' Only "G" tabs fill grids. Other types send the schema request and stop
                         ' there.
-                        If strGridName = "G" Then
-                            For Each chileGrid In ctlControl.Controls
-                                If TypeOf chileGrid Is GridEx Then
-                                    LoadGridExSchema(CType(chileGrid, GridEx), strXMLOutput, strObjName, strOrginWhere, strSqlSuffix)
+                        If strTabType = "G" Then
+                            For Each ctlChild In ctlControl.Controls
+                                If TypeOf ctlChild Is GridEx Then
+                                    LoadGridExSchema(CType(ctlChild, GridEx), strXMLOutput, strObjName, strOrginWhere, strSqlSuffix)
                                     ' A grid whose schema returns no SQL is left unfilled.
                                     If strOrginWhere.Trim.Length > 0 Then
                                         strOrginWhere = strOrginWhere & vbNewLine & strSqlSuffix
@@ -649,10 +647,10 @@ Partial Public Class frmMaster
 
                                         strXMLOutput = BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "SA.ALLCODE", "INQUIRY", strOrginWhere, "", "", "", "", "", "", "", "T", "", "", "VN")
                                         objdeliveryclass.Message(strXMLOutput)
-                                        FillDataGrid(CType(chileGrid, GridEx), strXMLOutput, "", "", "", 0, 0, 0)
+                                        FillDataGrid(CType(ctlChild, GridEx), strXMLOutput, "", "", "", 0, 0, 0)
                                         ' Groups are indexed by tab position, so mv_arrObjGroups
                                         ' needs one entry per tab in the same order.
-                                        mv_arrObjGroups(i).KEYFIELD = CStr(chileGrid.Tag)
+                                        mv_arrObjGroups(i).KEYFIELD = CStr(ctlChild.Tag)
                                         mv_arrObjGroups(i).OBJNAME = strObjName
                                     End If
                                 End If

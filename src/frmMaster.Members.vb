@@ -15,7 +15,7 @@ Partial Public Class frmMaster
     Private mv_dblWindowSizeRatio_X As Double
     Private mv_dblWindowSizeRatio_Y As Double
     Private mv_strXMLFldMaster As String
-    Private mv_xmlDocumentMater As XmlDocument
+    Private mv_xmlDocumentMaster As XmlDocument
     ''' <summary>The key clause of the record shown, as GetLogMaster looks up its pending change.</summary>
     Private mv_strRecordKey As String
 #End Region

@@ -60,9 +60,9 @@ Partial Public Class frmMaster
         ' Purpose: Build the general save function processing 
         ' --------------------------------------------------------------------------------------------------------------------- 
         Dim strSQL As String
-        Dim iDeleteFlag As Long = 0
+        Dim lngErrorCode As Long = 0
         Dim strMsg As String
-        Dim strErrParams As String ' For error
+        Dim strErrMessage As String ' For error
         Dim strModule As String = "AppCore.frmMaster." & ObjectName & ".OnSave"
         Dim strRefAutoId As String
         Dim objBDSDelivery As New BDSDeliveryManagement
@@ -70,9 +70,7 @@ Partial Public Class frmMaster
             ' Any FlagLog other than NONE ends the save after the prompt, whichever button is
             ' pressed, so nothing is validated or sent.
             If FlagLog <> "NONE" Then
-                Dim strActionFlagLog As Integer
-                strActionFlagLog = MsgBox(mv_resourceManager.GetString("ERR_INVALID_STATUS_01"), MsgBoxStyle.OKCancel, "FlexCustodian")
-                If strActionFlagLog = MsgBoxResult.Cancel Then
+                If MsgBox(mv_resourceManager.GetString("ERR_INVALID_STATUS_01"), MsgBoxStyle.OKCancel, "FlexCustodian") = MsgBoxResult.Cancel Then
                     Exit Sub
                 Else
                     Exit Sub
@@ -108,7 +106,7 @@ Partial Public Class frmMaster
                             ' Mode 1 builds the data from the new input only; there are no old
                             ' values on an add.
                             CommonLibrary.modCommond.BuildXMLObjData(mv_dsInput, strMsg, Nothing, 1)
-                            Dim strSql1 As String
+                            Dim strInqMsg As String
                             Dim strQuery As String
                             Dim strCODEID As String
                             Dim strCATYPE As String
@@ -119,8 +117,8 @@ Partial Public Class frmMaster
                             Dim NodeMessageObj As XmlNodeList
                             Dim nodeObj As XmlNode
                             Dim intParentObjNode, intObjNode As Integer
-                            Dim strCAMAST_FldName As String
-                            Dim strCAMAST_FldValue As String
+                            Dim strFldName As String
+                            Dim strFldValue As String
 
                             Dim nodeInqObj As XmlNode
                             Dim intParentObjInqNode, intInqObjNode As Integer
@@ -150,20 +148,20 @@ Partial Public Class frmMaster
                                     For intParentObjNode = 0 To NodeMessageObj.Count - 1
                                         For intObjNode = 0 To NodeMessageObj.Item(intParentObjNode).ChildNodes.Count - 1
                                             nodeObj = NodeMessageObj.Item(intParentObjNode).ChildNodes(intObjNode)
-                                            strCAMAST_FldValue = nodeObj.InnerText.ToString
+                                            strFldValue = nodeObj.InnerText
                                             ' Every ObjData child must carry a fldname attribute;
                                             ' a child without one raises an exception that aborts
                                             ' the save through the Catch below.
-                                            strCAMAST_FldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("CODEID") Then
-                                                    strCODEID = strCAMAST_FldValue
+                                                    strCODEID = strFldValue
                                                 ElseIf .Equals("REPORTDATE") Then
-                                                    strREPORTDATE = strCAMAST_FldValue
+                                                    strREPORTDATE = strFldValue
                                                 ElseIf .Equals("CATYPE") Then
-                                                    strCATYPE = strCAMAST_FldValue
+                                                    strCATYPE = strFldValue
                                                 ElseIf .Equals("CAMASTID") Then
-                                                    strCAMASTID = strCAMAST_FldValue
+                                                    strCAMASTID = strFldValue
                                                 End If
                                             End With
                                             nodeObj = Nothing
@@ -173,30 +171,30 @@ Partial Public Class frmMaster
                                 End If
                                 'CODEID, REPORTDATE, CATYPE 
                                 strQuery = "SELECT COUNT(*) COUNT FROM CAMAST WHERE  DELTD ='N' AND CATYPE ='" & Replace(strCATYPE, "'", "''") & "' AND  REPORTDATE =TO_DATE('" & Replace(strREPORTDATE, "'", "''") & "','dd/MM/yyyy') AND CODEID ='" & Replace(strCODEID, "'", "''") & "' AND CAMASTID <> '" & Replace(strCAMASTID, "'", "''") & "'"
-                                strSql1 = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
+                                strInqMsg = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                ' The reply is read back from strSql1 after this call; the
+                                ' The reply is read back from strInqMsg after this call; the
                                 ' returned status is not used, so a failed inquiry only shows up
                                 ' as a missing or unparsable COUNT.
-                                objBDSDelivery.Message(strSql1)
+                                objBDSDelivery.Message(strInqMsg)
 
-                                If strSql1.Length > 0 Then
+                                If strInqMsg.Length > 0 Then
 
 
-                                    docMessageObj.LoadXml(strSql1)
+                                    docMessageObj.LoadXml(strInqMsg)
 
                                     NodeMessageObj = docMessageObj.SelectNodes("/ObjectMessage/ObjData")
                                     For intParentObjInqNode = 0 To NodeMessageObj.Count - 1
                                         For intInqObjNode = 0 To NodeMessageObj.Item(intParentObjInqNode).ChildNodes.Count - 1
                                             nodeInqObj = NodeMessageObj.Item(intParentObjInqNode).ChildNodes(intInqObjNode)
-                                            strCAMAST_FldValue = nodeInqObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeInqObj.InnerText
+                                            strFldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("COUNT") Then
                                                     ' A COUNT that cannot be converted to a number
                                                     ' raises an exception and aborts the save before the
                                                     ' record is sent.
-                                                    dblCount = CType(strCAMAST_FldValue, Double)
+                                                    dblCount = CType(strFldValue, Double)
                                                 End If
                                             End With
                                             nodeInqObj = Nothing
@@ -228,29 +226,29 @@ Partial Public Class frmMaster
                                     For intParentObjNode = 0 To NodeMessageObj.Count - 1
                                         For intObjNode = 0 To NodeMessageObj.Item(intParentObjNode).ChildNodes.Count - 1
                                             nodeObj = NodeMessageObj.Item(intParentObjNode).ChildNodes(intObjNode)
-                                            strCAMAST_FldValue = nodeObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeObj.InnerText
+                                            strFldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("TYPE") Then
-                                                    strType = strCAMAST_FldValue
+                                                    strType = strFldValue
                                                 ElseIf .Equals("CFCUSTID") Then
-                                                    strCFCUSTID = strCAMAST_FldValue
+                                                    strCFCUSTID = strFldValue
                                                 ElseIf .Equals("IDCODE") Then
-                                                    strIDCODE = strCAMAST_FldValue
+                                                    strIDCODE = strFldValue
                                                 ElseIf .Equals("IDDATE") Then
-                                                    strIDDATE = strCAMAST_FldValue
+                                                    strIDDATE = strFldValue
                                                 ElseIf .Equals("IDPLACE") Then
-                                                    strIDPLACE = strCAMAST_FldValue
+                                                    strIDPLACE = strFldValue
                                                 ElseIf .Equals("CUSTID") Then
-                                                    strCUSTID = strCAMAST_FldValue
+                                                    strCUSTID = strFldValue
                                                 ElseIf .Equals("ACNIDCODE") Then
-                                                    strACNIDCODE = strCAMAST_FldValue
+                                                    strACNIDCODE = strFldValue
                                                 ElseIf .Equals("ACNIDDATE") Then
-                                                    strACNIDDATE = strCAMAST_FldValue
+                                                    strACNIDDATE = strFldValue
                                                 ElseIf .Equals("ACNIDPLACE") Then
-                                                    strIDPLACE = strCAMAST_FldValue
+                                                    strIDPLACE = strFldValue
                                                 ElseIf .Equals("BANKACC") Then
-                                                    strBANKACC = strCAMAST_FldValue
+                                                    strBANKACC = strFldValue
                                                 End If
                                             End With
                                             nodeObj = Nothing
@@ -271,24 +269,24 @@ Partial Public Class frmMaster
                                 ' warning when TYPE is 1. The value is matched with LIKE, so % or
                                 ' _ in it act as wildcards.
                                 strQuery = "SELECT COUNT(*) COUNT FROM VW_AFMAST_CUSTODYCD WHERE  BANKACCTNO like '" & Replace(strBANKACC, "'", "''") & "'"
-                                strSql1 = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
+                                strInqMsg = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                objBDSDelivery.Message(strSql1)
+                                objBDSDelivery.Message(strInqMsg)
 
-                                If strSql1.Length > 0 Then
+                                If strInqMsg.Length > 0 Then
 
 
-                                    docMessageObj.LoadXml(strSql1)
+                                    docMessageObj.LoadXml(strInqMsg)
 
                                     NodeMessageObj = docMessageObj.SelectNodes("/ObjectMessage/ObjData")
                                     For intParentObjInqNode = 0 To NodeMessageObj.Count - 1
                                         For intInqObjNode = 0 To NodeMessageObj.Item(intParentObjInqNode).ChildNodes.Count - 1
                                             nodeInqObj = NodeMessageObj.Item(intParentObjInqNode).ChildNodes(intInqObjNode)
-                                            strCAMAST_FldValue = nodeInqObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeInqObj.InnerText
+                                            strFldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("COUNT") Then
-                                                    dblCount = CType(strCAMAST_FldValue, Double)
+                                                    dblCount = CType(strFldValue, Double)
                                                 End If
                                             End With
                                             nodeInqObj = Nothing
@@ -307,17 +305,17 @@ Partial Public Class frmMaster
 
 
                             'Delivery Message to BDSDeliverSvr
-                            iDeleteFlag = objBDSDelivery.Message(strMsg)
+                            lngErrorCode = objBDSDelivery.Message(strMsg)
 
                             ' A non-zero result means the server refused the record; the error
-                            ' text for the user's language is put in strErrParams.
-                            CommonLibrary.modCommond.GetErrorFromMessage(strMsg, strModule, iDeleteFlag, strErrParams, UserLanguage)
+                            ' text for the user's language is put in strErrMessage.
+                            CommonLibrary.modCommond.GetErrorFromMessage(strMsg, strModule, lngErrorCode, strErrMessage, UserLanguage)
 
-                            If iDeleteFlag <> 0 Then 'Add not successful
+                            If lngErrorCode <> 0 Then 'Add not successful
                                 ' The cursor is reset before the message box so the user is not
                                 ' left with a busy pointer.
                                 Cursor.Current = Cursors.Default
-                                MsgBox(strErrParams, vbInformation + vbOKOnly, Me.Text)
+                                MsgBox(strErrMessage, vbInformation + vbOKOnly, Me.Text)
                                 Exit Sub
                             Else ''Add successful
                                 ' "@" in the resource text is replaced by the form caption, e.g.
@@ -375,7 +373,7 @@ Partial Public Class frmMaster
                             ' Mode 2 passes mv_dsOldInput so the message carries both old and new
                             ' values.
                             CommonLibrary.modCommond.BuildXMLObjData(mv_dsInput, strMsg, mv_dsOldInput, 2)
-                            Dim strSql1 As String
+                            Dim strInqMsg As String
                             Dim strQuery As String
                             Dim strCODEID As String
                             Dim strCATYPE As String
@@ -386,8 +384,8 @@ Partial Public Class frmMaster
                             Dim NodeMessageObj As XmlNodeList
                             Dim nodeObj As XmlNode
                             Dim intParentObjNode, intObjNode As Integer
-                            Dim strCAMAST_FldName As String
-                            Dim strCAMAST_FldValue As String
+                            Dim strFldName As String
+                            Dim strFldValue As String
 
                             Dim nodeInqObj As XmlNode
                             Dim intParentObjInqNode, intInqObjNode As Integer
@@ -414,17 +412,17 @@ Partial Public Class frmMaster
                                     For intParentObjNode = 0 To NodeMessageObj.Count - 1
                                         For intObjNode = 0 To NodeMessageObj.Item(intParentObjNode).ChildNodes.Count - 1
                                             nodeObj = NodeMessageObj.Item(intParentObjNode).ChildNodes(intObjNode)
-                                            strCAMAST_FldValue = nodeObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeObj.InnerText
+                                            strFldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("CODEID") Then
-                                                    strCODEID = strCAMAST_FldValue
+                                                    strCODEID = strFldValue
                                                 ElseIf .Equals("REPORTDATE") Then
-                                                    strREPORTDATE = strCAMAST_FldValue
+                                                    strREPORTDATE = strFldValue
                                                 ElseIf .Equals("CATYPE") Then
-                                                    strCATYPE = strCAMAST_FldValue
+                                                    strCATYPE = strFldValue
                                                 ElseIf .Equals("CAMASTID") Then
-                                                    strCAMASTID = strCAMAST_FldValue
+                                                    strCAMASTID = strFldValue
                                                 End If
                                             End With
                                             nodeObj = Nothing
@@ -434,24 +432,24 @@ Partial Public Class frmMaster
                                 End If
                                 'CODEID, REPORTDATE, CATYPE 
                                 strQuery = "SELECT COUNT(*) COUNT FROM CAMAST WHERE  DELTD ='N' AND CATYPE ='" & Replace(strCATYPE, "'", "''") & "' AND  REPORTDATE =TO_DATE('" & Replace(strREPORTDATE, "'", "''") & "','dd/MM/yyyy') AND CODEID ='" & Replace(strCODEID, "'", "''") & "' AND CAMASTID <> '" & Replace(strCAMASTID, "'", "''") & "'"
-                                strSql1 = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
+                                strInqMsg = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                objBDSDelivery.Message(strSql1)
+                                objBDSDelivery.Message(strInqMsg)
 
-                                If strSql1.Length > 0 Then
+                                If strInqMsg.Length > 0 Then
 
 
-                                    docMessageObj.LoadXml(strSql1)
+                                    docMessageObj.LoadXml(strInqMsg)
 
                                     NodeMessageObj = docMessageObj.SelectNodes("/ObjectMessage/ObjData")
                                     For intParentObjInqNode = 0 To NodeMessageObj.Count - 1
                                         For intInqObjNode = 0 To NodeMessageObj.Item(intParentObjInqNode).ChildNodes.Count - 1
                                             nodeInqObj = NodeMessageObj.Item(intParentObjInqNode).ChildNodes(intInqObjNode)
-                                            strCAMAST_FldValue = nodeInqObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeInqObj.InnerText
+                                            strFldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("COUNT") Then
-                                                    dblCount = CType(strCAMAST_FldValue, Double)
+                                                    dblCount = CType(strFldValue, Double)
                                                 End If
                                             End With
                                             nodeInqObj = Nothing
@@ -479,29 +477,29 @@ Partial Public Class frmMaster
                                     For intParentObjNode = 0 To NodeMessageObj.Count - 1
                                         For intObjNode = 0 To NodeMessageObj.Item(intParentObjNode).ChildNodes.Count - 1
                                             nodeObj = NodeMessageObj.Item(intParentObjNode).ChildNodes(intObjNode)
-                                            strCAMAST_FldValue = nodeObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeObj.InnerText
+                                            strFldName = CType(nodeObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("TYPE") Then
-                                                    strType = strCAMAST_FldValue
+                                                    strType = strFldValue
                                                 ElseIf .Equals("CFCUSTID") Then
-                                                    strCFCUSTID = strCAMAST_FldValue
+                                                    strCFCUSTID = strFldValue
                                                 ElseIf .Equals("IDCODE") Then
-                                                    strIDCODE = strCAMAST_FldValue
+                                                    strIDCODE = strFldValue
                                                 ElseIf .Equals("IDDATE") Then
-                                                    strIDDATE = strCAMAST_FldValue
+                                                    strIDDATE = strFldValue
                                                 ElseIf .Equals("IDPLACE") Then
-                                                    strIDPLACE = strCAMAST_FldValue
+                                                    strIDPLACE = strFldValue
                                                 ElseIf .Equals("CUSTID") Then
-                                                    strCUSTID = strCAMAST_FldValue
+                                                    strCUSTID = strFldValue
                                                 ElseIf .Equals("ACNIDCODE") Then
-                                                    strACNIDCODE = strCAMAST_FldValue
+                                                    strACNIDCODE = strFldValue
                                                 ElseIf .Equals("ACNIDDATE") Then
-                                                    strACNIDDATE = strCAMAST_FldValue
+                                                    strACNIDDATE = strFldValue
                                                 ElseIf .Equals("ACNIDPLACE") Then
-                                                    strIDPLACE = strCAMAST_FldValue
+                                                    strIDPLACE = strFldValue
                                                 ElseIf .Equals("BANKACC") Then
-                                                    strBANKACC = strCAMAST_FldValue
+                                                    strBANKACC = strFldValue
                                                 End If
                                             End With
                                             nodeObj = Nothing
@@ -518,24 +516,24 @@ Partial Public Class frmMaster
                                 End If
 
                                 strQuery = "SELECT COUNT(*) COUNT FROM VW_AFMAST_CUSTODYCD WHERE  BANKACCTNO like '" & Replace(strBANKACC, "'", "''") & "'"
-                                strSql1 = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
+                                strInqMsg = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", ObjectName, "INQUIRY", strQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                objBDSDelivery.Message(strSql1)
+                                objBDSDelivery.Message(strInqMsg)
 
-                                If strSql1.Length > 0 Then
+                                If strInqMsg.Length > 0 Then
 
 
-                                    docMessageObj.LoadXml(strSql1)
+                                    docMessageObj.LoadXml(strInqMsg)
 
                                     NodeMessageObj = docMessageObj.SelectNodes("/ObjectMessage/ObjData")
                                     For intParentObjInqNode = 0 To NodeMessageObj.Count - 1
                                         For intInqObjNode = 0 To NodeMessageObj.Item(intParentObjInqNode).ChildNodes.Count - 1
                                             nodeInqObj = NodeMessageObj.Item(intParentObjInqNode).ChildNodes(intInqObjNode)
-                                            strCAMAST_FldValue = nodeInqObj.InnerText.ToString
-                                            strCAMAST_FldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                            With Trim(strCAMAST_FldName)
+                                            strFldValue = nodeInqObj.InnerText
+                                            strFldName = CType(nodeInqObj.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
+                                            With Trim(strFldName)
                                                 If .Equals("COUNT") Then
-                                                    dblCount = CType(strCAMAST_FldValue, Double)
+                                                    dblCount = CType(strFldValue, Double)
                                                 End If
                                             End With
                                             nodeInqObj = Nothing
@@ -554,13 +552,13 @@ Partial Public Class frmMaster
 
 
                             'Delivery Message to BDSDeliverSvr
-                            iDeleteFlag = objBDSDelivery.Message(strMsg)
-                            CommonLibrary.modCommond.GetErrorFromMessage(strMsg, strModule, iDeleteFlag, strErrParams, UserLanguage)
+                            lngErrorCode = objBDSDelivery.Message(strMsg)
+                            CommonLibrary.modCommond.GetErrorFromMessage(strMsg, strModule, lngErrorCode, strErrMessage, UserLanguage)
                             ' A non-zero result means the edit was refused; the form stays open
                             ' with the user's changes.
-                            If iDeleteFlag <> 0 Then 'Edit not successful
+                            If lngErrorCode <> 0 Then 'Edit not successful
                                 Cursor.Current = Cursors.Default
-                                MsgBox(strErrParams, vbInformation + vbOKOnly, Me.Text)
+                                MsgBox(strErrMessage, vbInformation + vbOKOnly, Me.Text)
                                 Exit Sub
                             Else 'Edit successful
                                 MsgBox(Replace(ResourceManager.GetString("EditSuccess"), "@", Me.Text), MsgBoxStyle.Information + vbOKOnly, "FlexCustodian")

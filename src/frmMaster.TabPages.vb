@@ -37,7 +37,7 @@ Partial Public Class frmMaster
 
     Private Sub LoadTabPageControl()
         Dim i_LoopIndex As Integer
-        Dim I_CollIndx As Integer
+        Dim I_TabIdx As Integer
         Dim I_GroupIndx As Integer
         Dim lngCtl As Long = 0
         Dim ltv As ListView
@@ -46,17 +46,17 @@ Partial Public Class frmMaster
         Dim comboex As ComboBoxEx
         Dim SubGroupScreen As Panel
         Dim i_nPosY As Integer
-        Dim i_LcValue As Boolean
+        Dim l_blnTagEnabled As Boolean
         Dim i_findpos As Integer
         Dim I_CurIdx As Integer
         Dim I_MaxIdx As Integer
         Dim i_leftPos As Integer
         Dim i_ctrWidth As Integer
-        Dim l_increlation As Integer
+        Dim l_intRowCount As Integer
         Dim l_intNumOfField As Integer
         Dim l_strFuncName As String = "AppCore.frmMaster." & ObjectName & ".LoadTabPageControl"
         Dim l_strTagGroupName As String
-        Dim l_strObjTypeRef As String
+        Dim l_strPanelName As String
         Dim l_strTagValue As String
         Dim l_strTagFieldValue As String
         Dim l_ctrl As Control
@@ -82,14 +82,14 @@ Partial Public Class frmMaster
                     End If
                     ' Only the child panel named "pn" plus the page name is filled; other controls
                     ' on the page are left as they are.
-                    l_strObjTypeRef = "pn" & tabMaster.TabPages(i_LoopIndex).Name
+                    l_strPanelName = "pn" & tabMaster.TabPages(i_LoopIndex).Name
                     ' Each page is selected while it is filled; the first page is selected again
                     ' once all pages are built.
                     tabMaster.SelectedIndex = i_LoopIndex
 
                     For Each l_ctrl In tabMaster.TabPages(i_LoopIndex).Controls
                         l_ctrl.SuspendLayout()
-                        If l_ctrl.Name = l_strObjTypeRef Then
+                        If l_ctrl.Name = l_strPanelName Then
                             l_ctrl.Show()
 
                             SubGroupScreen = l_ctrl
@@ -102,7 +102,7 @@ Partial Public Class frmMaster
 
                             l_intNumOfField = mv_arrObjFields.GetLength(0)
                             I_CurIdx = 0
-                            l_increlation = 0
+                            l_intRowCount = 0
                             If l_intNumOfField > 0 Then
                                 Dim k_LoopIndex As Integer
                                 For k_LoopIndex = 0 To l_intNumOfField - 1
@@ -131,7 +131,7 @@ Partial Public Class frmMaster
                                     End If
                                     ' Rows are 25 pixels apart from a 10-pixel top margin. For
                                     ' example, the third visible row is at 10 + 2 * 25 = 60.
-                                    i_nPosY = 10 + l_increlation * 25
+                                    i_nPosY = 10 + l_intRowCount * 25
 
                                     lb.Top = i_nPosY
                                     lb.Left = 5
@@ -161,7 +161,7 @@ Partial Public Class frmMaster
                                     lb.Name = PREFIXED_LBLCAP & Trim(mv_arrObjFields(k_LoopIndex).FieldName)
 
                                     'Xac dinh cac truong cua cac control doi tuong
-                                    i_LcValue = False
+                                    l_blnTagEnabled = False
                                     l_strTagFieldValue = String.Empty
                                     If mv_arrObjFields(k_LoopIndex).TagField.Trim.Length > 0 Then
                                         ' A TagValue starting with "[" is a bracketed list of
@@ -176,10 +176,10 @@ Partial Public Class frmMaster
                                             ' matters.
                                             l_strTagFieldValue = GetFieldValueByName(mv_arrObjFields(k_LoopIndex).TagField)
                                             If mv_arrObjFields(k_LoopIndex).TagValue.IndexOf("[" & l_strTagFieldValue & "]") >= 0 Then
-                                                i_LcValue = True
+                                                l_blnTagEnabled = True
                                             End If
                                         Else
-                                            i_LcValue = mv_arrObjFields(k_LoopIndex).Enabled
+                                            l_blnTagEnabled = mv_arrObjFields(k_LoopIndex).Enabled
                                         End If
                                     End If
 
@@ -231,7 +231,7 @@ Partial Public Class frmMaster
                                             ' A TagField rule replaces the field's own Enabled
                                             ' flag; the mode checks below can still turn it off.
                                             If mv_arrObjFields(k_LoopIndex).TagField.Trim.Length > 0 Then
-                                                txtedt.Enabled = i_LcValue
+                                                txtedt.Enabled = l_blnTagEnabled
 
                                             Else
                                                 txtedt.Enabled = mv_arrObjFields(k_LoopIndex).Enabled
@@ -329,7 +329,7 @@ Partial Public Class frmMaster
                                             mskedt.MaxLength = mv_arrObjFields(k_LoopIndex).FieldLength
 
                                             If mv_arrObjFields(k_LoopIndex).TagField.Trim.Length > 0 Then
-                                                mskedt.Enabled = i_LcValue
+                                                mskedt.Enabled = l_blnTagEnabled
                                             Else
                                                 mskedt.Enabled = mv_arrObjFields(k_LoopIndex).Enabled
                                             End If
@@ -395,7 +395,7 @@ Partial Public Class frmMaster
 
                                             comboex.Tag = k_LoopIndex
                                             If mv_arrObjFields(k_LoopIndex).TagField.Trim.Length > 0 Then
-                                                comboex.Enabled = i_LcValue
+                                                comboex.Enabled = l_blnTagEnabled
                                             Else
                                                 comboex.Enabled = mv_arrObjFields(k_LoopIndex).Enabled
                                             End If
@@ -429,13 +429,11 @@ Partial Public Class frmMaster
                                             End If
 
                                             'Load combo desc: neu combo co mo ta thi check la ref hay
-                                            Dim l_strComboLookup As String
-                                            l_strComboLookup = mv_arrObjFields(k_LoopIndex).LookupList
                                             ' A separate BindingContext per combo keeps combos
                                             ' bound to the same data source from sharing one
                                             ' current position.
                                             comboex.BindingContext = New System.Windows.Forms.BindingContext()
-                                            If l_strComboLookup.Trim.Length > 0 Then
+                                            If mv_arrObjFields(k_LoopIndex).LookupList.Trim.Length > 0 Then
                                                 FillComboExRefData(mv_ListOfObjDataRef, comboex, mv_arrObjFields(k_LoopIndex).FieldName, UserLanguage)
                                             End If
 
@@ -572,9 +570,9 @@ Partial Public Class frmMaster
                                     ' rows (100 pixels), anything else one.
                                     If SubGroupScreen.Controls.Item(mv_arrObjFields(k_LoopIndex).ControlIndex).Visible Then
                                         If mv_arrObjFields(k_LoopIndex).ControlType = "L" Then
-                                            l_increlation = l_increlation + 4
+                                            l_intRowCount = l_intRowCount + 4
                                         Else
-                                            l_increlation = l_increlation + 1
+                                            l_intRowCount = l_intRowCount + 1
                                         End If
                                         I_MaxIdx = i_nPosY
                                     End If
@@ -598,10 +596,10 @@ Partial Public Class frmMaster
                     End If
                     If Len(mv_arrObjFields(i_LoopIndex).SearchCode) > 0 Or
                             mv_arrObjFields(i_LoopIndex).LookUp = "Y" Then
-                        I_CollIndx = mv_arrObjFields(i_LoopIndex).TabIndex
+                        I_TabIdx = mv_arrObjFields(i_LoopIndex).TabIndex
                         I_GroupIndx = mv_arrObjFields(i_LoopIndex).GroupIndex
 
-                        SubGroupScreen = tabMaster.TabPages(I_CollIndx).Controls(I_GroupIndx)
+                        SubGroupScreen = tabMaster.TabPages(I_TabIdx).Controls(I_GroupIndx)
                         l_ctrl = SubGroupScreen.Controls(mv_arrObjFields(i_LoopIndex).ControlIndex)
 
                         If mv_arrObjFields(i_LoopIndex).ControlType = "T" Or
@@ -619,9 +617,9 @@ Partial Public Class frmMaster
                     End If
 
                     If mv_arrObjFields(i_LoopIndex).ControlType = "L" Then
-                        I_CollIndx = mv_arrObjFields(i_LoopIndex).TabIndex
+                        I_TabIdx = mv_arrObjFields(i_LoopIndex).TabIndex
                         I_GroupIndx = mv_arrObjFields(i_LoopIndex).GroupIndex
-                        SubGroupScreen = tabMaster.TabPages(I_CollIndx).Controls(I_GroupIndx)
+                        SubGroupScreen = tabMaster.TabPages(I_TabIdx).Controls(I_GroupIndx)
                         l_ctrl = SubGroupScreen.Controls(mv_arrObjFields(i_LoopIndex).ControlIndex)
                         ' mv_strGLGRP and mv_strCCYCD hold whatever the last built GLGRP or CCYCD
                         ' editor showed. With no GLGRP value, the list view is left empty.

@@ -25,8 +25,8 @@ Partial Public Class frmMaster
             Dim blnSubAddress As Boolean
             Dim cbo As ComboBoxEx
             Dim arrLen As Integer
-            Dim ObjPicture As Control
-            Dim intTabIndex As Integer
+            Dim ctrlField As Control
+            Dim intFieldIndex As Integer
             Dim strParentField As String
             Dim strCurFieldValue As String
             Dim strTagvalue As String
@@ -58,8 +58,8 @@ Partial Public Class frmMaster
             xmlDOMObjData = New XmlDocument
 
             If InStr(CType(sender, Control).Name, PREFIXED_MSKDATA) > 0 And TypeOf sender Is ComboBoxEx Then
-                intTabIndex = CType(sender, Control).Tag
-                If Not mv_arrObjFields(intTabIndex) Is Nothing Then
+                intFieldIndex = CType(sender, Control).Tag
+                If Not mv_arrObjFields(intFieldIndex) Is Nothing Then
                     ' The lookup fill runs only while a data field has focus, so it follows user
                     ' changes and not programmatic ones.
                     strSearchCode = CType(sender, ComboBoxEx).SelectedValue
@@ -67,9 +67,9 @@ Partial Public Class frmMaster
 
                     strFieldname = Mid(CType(sender, Control).Name, Len(PREFIXED_MSKDATA) + 1)
                     'IF THE DATA TYPE IS LOOKUP THEN FILLED THE LOOKUP DATA INSTEAD OF DEFINITION.DATA  
-                    If mv_arrObjFields(intTabIndex).LookUp = "Y" And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
+                    If mv_arrObjFields(intFieldIndex).LookUp = "Y" And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
 
-                        strLookupTag = mv_arrObjFields(intTabIndex).LookupList
+                        strLookupTag = mv_arrObjFields(intFieldIndex).LookupList
                         strSearchXmlmsg = BuildXMLObjMsg("", BranchId, "", TellerId, "Y",
                                                                       "O", "SA.LOOKUP", "INQUIRY", strLookupTag, "", "", "", "", "", "", "", "T", "", "", "VN")
                         obj.Message(strSearchXmlmsg)
@@ -89,9 +89,9 @@ Partial Public Class frmMaster
                 If cbo.SelectedIndex <> -1 Then
                     strValuefield = CType(cbo.SelectedValue, String).Trim
                     ' Tag holds the field's index into mv_arrObjFields.
-                    intTabIndex = CType(sender, Control).Tag
-                    strFieldname = mv_arrObjFields(intTabIndex).FieldName
-                    mv_arrObjFields(intTabIndex).FieldValue = strValuefield
+                    intFieldIndex = CType(sender, Control).Tag
+                    strFieldname = mv_arrObjFields(intFieldIndex).FieldName
+                    mv_arrObjFields(intFieldIndex).FieldValue = strValuefield
                     ' Both values are kept across events, so a change to either one refills list
                     ' views with the current pair.
                     If strFieldname = "GLGRP" Then
@@ -101,10 +101,10 @@ Partial Public Class frmMaster
                     End If
                     arrLen = UBound(mv_arrObjFields)
                     For intRow = 0 To arrLen - 1
-                        ObjPicture = GetControlByIndex(intRow)
+                        ctrlField = GetControlByIndex(intRow)
                         If strFieldname = "GLGRP" Or strFieldname = "CCYCD" Then
                             If mv_arrObjFields(intRow).ControlType = "L" Then
-                                DoFillReturnValue(mv_strGLGRP, ModuleCode, CType(ObjPicture, ListView), mv_strCCYCD)
+                                DoFillReturnValue(mv_strGLGRP, ModuleCode, CType(ctrlField, ListView), mv_strCCYCD)
                             End If
                         End If
                         ' Each field whose TagField names the changed field is a child whose state
@@ -112,51 +112,51 @@ Partial Public Class frmMaster
                         If String.Compare(strFieldname, mv_arrObjFields(intRow).TagField) = 0 Then
                             'Tu dong an doi tuong con co thuoc tinh la TagField tuong ung
                             strTagvalue = mv_arrObjFields(intRow).TagValue.Trim
-                            Dim iCurValue As Integer
-                            iCurValue = mv_arrObjFields(intRow).TagValue.Trim().IndexOf("[")
+                            Dim intBracketPos As Integer
+                            intBracketPos = mv_arrObjFields(intRow).TagValue.Trim().IndexOf("[")
                             ' A TagValue starting with "[" lists the parent values that enable the
                             ' child. For example "[A][B]" enables it for A or B and disables it
                             ' for anything else.
-                            If iCurValue = 0 Then
+                            If intBracketPos = 0 Then
                                 If Not strTagvalue.IndexOf("[" & strValuefield & "]") < 0 Or strTagvalue.Trim.Length = 0 Then
                                     ' When ExeFlag is 2, risk fields stay disabled even when the
                                     ' parent value matches.
                                     If ExeFlag = 2 And mv_arrObjFields(intRow).RiskField = True Then
-                                        ObjPicture.Enabled = False
+                                        ctrlField.Enabled = False
                                     Else
-                                        ObjPicture.Enabled = True
-                                        ObjPicture.BackColor = Color.White
+                                        ctrlField.Enabled = True
+                                        ctrlField.BackColor = Color.White
                                     End If
                                     ' The colour marks how the field resolves input: search code
                                     ' before lookup list. It applies whether or not the field was
                                     ' enabled just above.
                                     If Len(mv_arrObjFields(intRow).SearchCode) > 0 Then
-                                        ObjPicture.BackColor = Color.GreenYellow
+                                        ctrlField.BackColor = Color.GreenYellow
                                     ElseIf Len(mv_arrObjFields(intRow).LookupList) > 0 Then
-                                        ObjPicture.BackColor = Color.Khaki
+                                        ctrlField.BackColor = Color.Khaki
                                     End If
                                 Else
                                     'Gan gia tri mac dinh
-                                    ObjPicture.Enabled = False
-                                    ObjPicture.BackColor = Color.LightGray
+                                    ctrlField.Enabled = False
+                                    ctrlField.BackColor = Color.LightGray
                                     If (mv_arrObjFields(intRow).DefaultValue <> String.Empty) Then
-                                        If (TypeOf ObjPicture Is ComboBoxEx) Then
-                                            CType(ObjPicture, ComboBoxEx).SelectedValue = mv_arrObjFields(intRow).DefaultValue
+                                        If (TypeOf ctrlField Is ComboBoxEx) Then
+                                            CType(ctrlField, ComboBoxEx).SelectedValue = mv_arrObjFields(intRow).DefaultValue
                                             ' Reading the value back keeps FieldValue equal to
                                             ' what the combo actually holds if the default is not
                                             ' among its items.
-                                            mv_arrObjFields(intRow).FieldValue = CType(ObjPicture, ComboBoxEx).SelectedValue
-                                        ElseIf (TypeOf ObjPicture Is TextBox Or TypeOf ObjPicture Is FlexMaskEditBox) Then
-                                            ObjPicture.Text = mv_arrObjFields(intRow).DefaultValue
-                                            mv_arrObjFields(intRow).FieldValue = ObjPicture.Text
+                                            mv_arrObjFields(intRow).FieldValue = CType(ctrlField, ComboBoxEx).SelectedValue
+                                        ElseIf (TypeOf ctrlField Is TextBox Or TypeOf ctrlField Is FlexMaskEditBox) Then
+                                            ctrlField.Text = mv_arrObjFields(intRow).DefaultValue
+                                            mv_arrObjFields(intRow).FieldValue = ctrlField.Text
                                         End If
                                     End If
                                 End If
                             Else
                                 ' Without a bracketed list, the child takes its configured Enabled
                                 ' state.
-                                ObjPicture.Enabled = mv_arrObjFields(intRow).Enabled
-                                ObjPicture.BackColor = Color.White
+                                ctrlField.Enabled = mv_arrObjFields(intRow).Enabled
+                                ctrlField.BackColor = Color.White
                             End If
                             strTaglistData = mv_arrObjFields(intRow).TagListData.Trim
                             If strTaglistData.Length > 0 And mv_arrObjFields(intRow).ControlType = "C" Then
@@ -174,7 +174,7 @@ Partial Public Class frmMaster
                                 End If
 
                                 mv_blnIsLoading = True
-                                FillComboEx(strTaglistData, CType(ObjPicture, ComboBoxEx), strValuefield, UserLanguage)
+                                FillComboEx(strTaglistData, CType(ctrlField, ComboBoxEx), strValuefield, UserLanguage)
                                 mv_blnIsLoading = False
                             End If
                         End If
@@ -185,7 +185,7 @@ Partial Public Class frmMaster
                         End If
                         'Relation definition - parent-child
                         If (mv_arrObjFields(intRow).DefDesc.Length > 0) Then
-                            ObjPicture.Text = FillDefinitionDescription(intRow)
+                            ctrlField.Text = FillDefinitionDescription(intRow)
                         End If
                     Next intRow
                     If blnSubAddress Then
@@ -198,17 +198,17 @@ Partial Public Class frmMaster
             If strFieldname = "DFTYPE" And strValuefield = "L" Then
                 For intRow = 0 To arrLen - 1
                     If mv_arrObjFields(intRow).FieldName = "RRTYPE" Then
-                        ObjPicture = GetControlByIndex(intRow)
+                        ctrlField = GetControlByIndex(intRow)
                         ' This compares displayed text, so it fires only when the list shows this
                         ' exact caption. The related field is then reset to another caption.
-                        If ObjPicture.Text.Trim() = "Giải ngân từ CI" Then
+                        If ctrlField.Text.Trim() = "Giải ngân từ CI" Then
                             If UserLanguage = "EN" Then
                                 MsgBox(Replace(ResourceManager.GetString("ERR_INVALID_VALUE"), "@", mv_arrObjFields(intRow).EnCaption), vbInformation, "FlexCustodian")
                             Else
                                 MsgBox(Replace(ResourceManager.GetString("ERR_INVALID_VALUE"), "@", mv_arrObjFields(intRow).Caption), vbInformation, "FlexCustodian")
                             End If
-                            ObjPicture.Focus()
-                            ObjPicture.Text = "Nguồn công ty"
+                            ctrlField.Focus()
+                            ctrlField.Text = "Nguồn công ty"
                         End If
                     End If
                 Next
@@ -217,17 +217,17 @@ Partial Public Class frmMaster
             If strFieldname = "RRTYPE" And strValuefield = "O" Then
                 For intRow = 0 To arrLen - 1
                     If mv_arrObjFields(intRow).FieldName = "DFTYPE" Then
-                        ObjPicture = GetControlByIndex(intRow)
+                        ctrlField = GetControlByIndex(intRow)
                         ' The same rule in the other direction: an "O" in RRTYPE does not allow
                         ' this DFTYPE caption.
-                        If ObjPicture.Text.Trim() = "Margin loan" Then
+                        If ctrlField.Text.Trim() = "Margin loan" Then
                             If UserLanguage = "EN" Then
                                 MsgBox(Replace(ResourceManager.GetString("ERR_INVALID_VALUE"), "@", mv_arrObjFields(intRow).EnCaption), vbInformation, "FlexCustodian")
                             Else
                                 MsgBox(Replace(ResourceManager.GetString("ERR_INVALID_VALUE"), "@", mv_arrObjFields(intRow).Caption), vbInformation, "FlexCustodian")
                             End If
-                            ObjPicture.Focus()
-                            ObjPicture.Text = "Forward on trading"
+                            ctrlField.Focus()
+                            ctrlField.Text = "Forward on trading"
                         End If
                     End If
                 Next
@@ -237,16 +237,16 @@ Partial Public Class frmMaster
             ' Runs after the dependent fields are refreshed, under the same focus condition as the
             ' earlier block.
             If InStr(CType(sender, Control).Name, PREFIXED_MSKDATA) > 0 And TypeOf sender Is ComboBoxEx Then
-                intTabIndex = CType(sender, Control).Tag
-                If Not mv_arrObjFields(intTabIndex) Is Nothing Then
+                intFieldIndex = CType(sender, Control).Tag
+                If Not mv_arrObjFields(intFieldIndex) Is Nothing Then
                     strSearchCode = CType(sender, ComboBoxEx).SelectedValue
 
 
                     strFieldname = Mid(CType(sender, Control).Name, Len(PREFIXED_MSKDATA) + 1)
                     'IF THE DATA TYPE IS LOOKUP THEN FILLED THE LOOKUP DATA INSTEAD OF DEFINITION.DATA  
-                    If mv_arrObjFields(intTabIndex).LookUp = "Y" And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
+                    If mv_arrObjFields(intFieldIndex).LookUp = "Y" And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
 
-                        strLookupTag = mv_arrObjFields(intTabIndex).LookupList
+                        strLookupTag = mv_arrObjFields(intFieldIndex).LookupList
                         strSearchXmlmsg = BuildXMLObjMsg("", BranchId, "", TellerId, "Y",
                                                                       "O", "SA.LOOKUP", "INQUIRY", strLookupTag, "", "", "", "", "", "", "", "T", "", "", "VN")
                         obj.Message(strSearchXmlmsg)
@@ -307,12 +307,12 @@ Partial Public Class frmMaster
 #Region "Validating"
 
     Public Overridable Sub mskData_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
-        Dim intTabIndex As Integer
+        Dim intFieldIndex As Integer
         Dim strFieldname As String
         Dim blnIsLookup As Boolean = False
         Dim strInputVal As String
         Dim arrLen As Integer
-        Dim ObjPicture As Control
+        Dim ctrlField As Control
         Dim ind As Integer
         Dim strDataType As String
 
@@ -326,18 +326,18 @@ Partial Public Class frmMaster
             If InStr(CType(sender, Control).Name, PREFIXED_MSKDATA) > 0 Then
 
                 ' Tag indexes mv_arrObjFields, as in the combo handler.
-                intTabIndex = CType(sender, Control).Tag
-                If Not mv_arrObjFields(intTabIndex) Is Nothing Then
+                intFieldIndex = CType(sender, Control).Tag
+                If Not mv_arrObjFields(intFieldIndex) Is Nothing Then
 
                     strInputVal = CType(sender, Control).Text
                     strFieldname = Mid(CType(sender, Control).Name, Len(PREFIXED_MSKDATA) + 1)
                     ' The mandatory check applies only when focus is moving to another data field.
                     ' Moving to any other control skips it.
-                    If mv_arrObjFields(intTabIndex).Mandatory And Len(strInputVal) = 0 And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
+                    If mv_arrObjFields(intFieldIndex).Mandatory And Len(strInputVal) = 0 And InStr(Me.ActiveControl.Name, PREFIXED_MSKDATA) > 0 Then
                         If UserLanguage = "EN" Then
-                            MsgBox(Replace(ResourceManager.GetString("ERR_MANDATORY_FIELD"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                            MsgBox(Replace(ResourceManager.GetString("ERR_MANDATORY_FIELD"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                         Else
-                            MsgBox(Replace(ResourceManager.GetString("ERR_MANDATORY_FIELD"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                            MsgBox(Replace(ResourceManager.GetString("ERR_MANDATORY_FIELD"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                         End If
 
                         ' Cancelling keeps focus in the field. Exit Sub then also skips
@@ -348,14 +348,14 @@ Partial Public Class frmMaster
                     End If
                     ' Type checks run only on non-empty input, so an empty optional field passes.
                     If Len(strInputVal) > 0 Then
-                        strDataType = Trim(mv_arrObjFields(intTabIndex).DataType)
+                        strDataType = Trim(mv_arrObjFields(intFieldIndex).DataType)
                         Select Case strDataType
                             Case "N" 'Number
                                 If Not IsNumeric(strInputVal) Then
                                     If UserLanguage = "EN" Then
-                                        MsgBox(Replace(ResourceManager.GetString("ERR_NUMERIC_VALUE"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                                        MsgBox(Replace(ResourceManager.GetString("ERR_NUMERIC_VALUE"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                                     Else
-                                        MsgBox(Replace(ResourceManager.GetString("ERR_NUMERIC_VALUE"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                                        MsgBox(Replace(ResourceManager.GetString("ERR_NUMERIC_VALUE"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                                     End If
 
                                     e.Cancel = True
@@ -366,9 +366,9 @@ Partial Public Class frmMaster
                                     ' before formatting.
                                     If Len(strInputVal) > 30 Then
                                         If UserLanguage = "EN" Then
-                                            MsgBox(Replace(ResourceManager.GetString("ERR_OVER_DBL_VALUE"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                                            MsgBox(Replace(ResourceManager.GetString("ERR_OVER_DBL_VALUE"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                                         Else
-                                            MsgBox(Replace(ResourceManager.GetString("ERR_OVER_DBL_VALUE"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                                            MsgBox(Replace(ResourceManager.GetString("ERR_OVER_DBL_VALUE"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                                         End If
 
                                         e.Cancel = True
@@ -378,9 +378,9 @@ Partial Public Class frmMaster
                             Case "D"
                                 If Not IsDateValue(strInputVal) Then
                                     If UserLanguage = "EN" Then
-                                        MsgBox(Replace(ResourceManager.GetString("ERR_DATE_VALUE"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                                        MsgBox(Replace(ResourceManager.GetString("ERR_DATE_VALUE"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                                     Else
-                                        MsgBox(Replace(ResourceManager.GetString("ERR_DATE_VALUE"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                                        MsgBox(Replace(ResourceManager.GetString("ERR_DATE_VALUE"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                                     End If
 
                                     e.Cancel = True
@@ -390,27 +390,27 @@ Partial Public Class frmMaster
                     End If
                     'NOTE: HERE IS CODE FOR DOING VALIDATING THE LOOKUP SEARCHCODE AND LOOKUP DATA-SpecialFeaturesUnits on frmMaster
                     'IF SEARCHCODE ' <SHOULD BE PUT AFTER THE MANDATORY VALIDATING CODE BECAUSE IT WILL EXIT SUB FROM HERE
-                    If Len(mv_arrObjFields(intTabIndex).SearchCode) > 0 And Len(strInputVal) > 0 Then
+                    If Len(mv_arrObjFields(intFieldIndex).SearchCode) > 0 And Len(strInputVal) > 0 Then
                         ' A search code takes precedence when a field has both a search code and a
                         ' lookup list.
                         blnIsLookup = FillControlValueBySearchCode(sender, strInputVal, strFieldname)
                         If Not blnIsLookup Then
                             If UserLanguage = "EN" Then
-                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                             Else
-                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                             End If
 
                             e.Cancel = True
                             Exit Sub
                         End If
-                    ElseIf mv_arrObjFields(intTabIndex).LookUp = "Y" And Len(strInputVal) > 0 Then
+                    ElseIf mv_arrObjFields(intFieldIndex).LookUp = "Y" And Len(strInputVal) > 0 Then
                         blnIsLookup = FillControlValueByLookup(sender, strInputVal, strFieldname)
                         If Not blnIsLookup Then
                             If UserLanguage = "EN" Then
-                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intTabIndex).EnCaption), vbInformation, "FlexCustodian")
+                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intFieldIndex).EnCaption), vbInformation, "FlexCustodian")
                             Else
-                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intTabIndex).Caption), vbInformation, "FlexCustodian")
+                                MsgBox(Replace(ResourceManager.GetString("ERR_LOOKUP_VALUE"), "@", mv_arrObjFields(intFieldIndex).Caption), vbInformation, "FlexCustodian")
                             End If
 
                             e.Cancel = True
@@ -423,9 +423,9 @@ Partial Public Class frmMaster
                             ' Refreshes descriptions whose DefParam refers to this field as
                             ' "$REF_" plus its name. For example "$REF_CUSTID" is refreshed when
                             ' CUSTID is validated.
-                            If (mv_arrObjFields(ind).DefDesc.Length > 0 And mv_arrObjFields(ind).DefParam.IndexOf(PREFIXED_REFMASTER & mv_arrObjFields(intTabIndex).FieldName) >= 0) Then
-                                ObjPicture = GetControlByIndex(ind)
-                                ObjPicture.Text = FillDefinitionDescription(ind)
+                            If (mv_arrObjFields(ind).DefDesc.Length > 0 And mv_arrObjFields(ind).DefParam.IndexOf(PREFIXED_REFMASTER & mv_arrObjFields(intFieldIndex).FieldName) >= 0) Then
+                                ctrlField = GetControlByIndex(ind)
+                                ctrlField.Text = FillDefinitionDescription(ind)
                             End If
                         Next
                     End If
@@ -437,20 +437,20 @@ Partial Public Class frmMaster
                         strCATYPEDESCRIPTION = String.Empty
                         ' Copies the transfer start date into the begin date each time it is
                         ' validated.
-                        If String.Compare(ObjectName, "CA.CAMAST") = 0 And String.Compare(mv_arrObjFields(intTabIndex).FieldName, "014FRDATETRANSFER") = 0 Then
+                        If String.Compare(ObjectName, "CA.CAMAST") = 0 And String.Compare(mv_arrObjFields(intFieldIndex).FieldName, "014FRDATETRANSFER") = 0 Then
                             strBegindate = GetControlValueByName("014FRDATETRANSFER", "V")
-                            ObjPicture = GetControlByName("014BEGINDATE")
-                            ObjPicture.Text = strBegindate
+                            ctrlField = GetControlByName("014BEGINDATE")
+                            ctrlField.Text = strBegindate
                         End If
-                        If String.Compare(ObjectName, "CA.CAMAST") = 0 And String.Compare(mv_arrObjFields(intTabIndex).FieldName, "PURPOSEDESC") = 0 And Trim(GetControlValueByName("PURPOSEDESC", "V")).Length = 0 Then
+                        If String.Compare(ObjectName, "CA.CAMAST") = 0 And String.Compare(mv_arrObjFields(intFieldIndex).FieldName, "PURPOSEDESC") = 0 And Trim(GetControlValueByName("PURPOSEDESC", "V")).Length = 0 Then
                             ' A purpose description left empty is filled from the field named
                             ' after the CATYPE value plus "DESCRIPTION". For example "010" reads
                             ' "010DESCRIPTION".
                             strDefcode = GetControlValueByName("CATYPE", "V")
                             strCATYPEDESCRIPTION = strDefcode & "DESCRIPTION"
                             strBegindate = GetControlValueByName(strCATYPEDESCRIPTION, "V")
-                            ObjPicture = GetControlByName("PURPOSEDESC")
-                            ObjPicture.Text = strBegindate
+                            ctrlField = GetControlByName("PURPOSEDESC")
+                            ctrlField.Text = strBegindate
                         End If
                     End If
                 End If
@@ -603,13 +603,10 @@ Partial Public Class frmMaster
 
             strWhere = strTemp
 
-            Dim strObjMsg As String
-            strObjMsg = v_strInvName
-
             Dim strXML As String
             strXML = BuildXMLObjMsg("",
                                       BranchId, "", TellerId, "N",
-                                      "O", "SY.AUTH", "INQUIRY", "", strObjMsg, "GetInventory", "", "", strWhere, "", "", "T", "", "",
+                                      "O", "SY.AUTH", "INQUIRY", "", v_strInvName, "GetInventory", "", "", strWhere, "", "", "T", "", "",
                                       "VN")
             ' CLAUSE is read from strXML as it stands after this call.
             obj.Message(strXML) 'build XML

@@ -6,8 +6,6 @@ Imports System.ServiceModel
 
 Partial Public Class frmTransact
     Inherits System.Windows.Forms.Form
-#Region "Form Level Variables"
-#End Region
     Private Sub frmTransact_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         Try
             Select Case e.KeyCode
@@ -26,12 +24,12 @@ Partial Public Class frmTransact
                                                 " WHERE TRIM(TLTX.CHAIN)='N' AND TRIM(TLTX.DIRECT)='Y' AND TRIM(TLTX.TLTXCD) = TRIM(FLDMASTER.OBJNAME) AND TRIM(FLDMASTER.MODCODE) LIKE '%' ORDER BY TLTXCD"
 
                         l_frmLookup.ShowDialog()
-                        Dim l_ReturnValue As Short
+                        Dim l_iTabPos As Short
                         ' The value is the text before the first tab. With no tab, InStr gives 0
                         ' and the code box is left unchanged.
-                        l_ReturnValue = InStr(l_frmLookup.RETURNDATA, Chr(9))
-                        If l_ReturnValue > 0 Then
-                            Me.ActiveControl.Text = Mid(l_frmLookup.RETURNDATA, 1, l_ReturnValue - 1)
+                        l_iTabPos = InStr(l_frmLookup.RETURNDATA, Chr(9))
+                        If l_iTabPos > 0 Then
+                            Me.ActiveControl.Text = Mid(l_frmLookup.RETURNDATA, 1, l_iTabPos - 1)
                             ' The code box's Enter runs, so the chosen code is handled as if the user
                             ' had typed and confirmed it.
                             frmTransact_KeyDown(Me, New KeyEventArgs(Keys.Enter))
@@ -52,7 +50,7 @@ Partial Public Class frmTransact
                             Dim l_strRefValue As String
                             Dim arrITEM As Object
                             Dim objSRCtl As Control
-                            Dim l_strLabel As String
+                            Dim l_strFldName As String
                             Dim l_iLabel As Integer
                             Dim blnContractInfoOK As Boolean = True
 
@@ -84,8 +82,8 @@ Partial Public Class frmTransact
                                 End If
                                 ' The field name follows the prefix, for example "mskData05" gives
                                 ' "05".
-                                l_strLabel = Mid(Me.ActiveControl.Name, Len(PREFIXED_MSKDATA) + 1)
-                                FillLookupData(l_strLabel, mv_frmSearchScreen.ReturnValue, mv_frmSearchScreen.FULLDATA, mv_frmSearchScreen.KeyColumn)
+                                l_strFldName = Mid(Me.ActiveControl.Name, Len(PREFIXED_MSKDATA) + 1)
+                                FillLookupData(l_strFldName, mv_frmSearchScreen.ReturnValue, mv_frmSearchScreen.FULLDATA, mv_frmSearchScreen.KeyColumn)
                                 mv_frmSearchScreen.Dispose()
                             End If
                         Else
@@ -150,19 +148,19 @@ Partial Public Class frmTransact
                                 l_frmLookup.ShowDialog()
 
                                 If Not (l_frmLookup.RETURNDATA Is Nothing) Then
-                                    Dim l_ReturnValue As Short
-                                    l_ReturnValue = InStr(l_frmLookup.RETURNDATA, vbTab)
-                                    If l_ReturnValue > 0 Then
-                                        Me.ActiveControl.Text = Mid(l_frmLookup.RETURNDATA, 1, l_ReturnValue - 1)
+                                    Dim l_iTabPos As Short
+                                    l_iTabPos = InStr(l_frmLookup.RETURNDATA, vbTab)
+                                    If l_iTabPos > 0 Then
+                                        Me.ActiveControl.Text = Mid(l_frmLookup.RETURNDATA, 1, l_iTabPos - 1)
                                         l_arrCtl = pnTransDetail.Controls(mv_arrObjFields(l_iFLDMSK).LabelIndex)
                                         l_arrCtl.Top = Me.ActiveControl.Top
                                         ' The label shows the text after the first tab. The value
                                         ' before it is passed on keyed as "VALUE".
-                                        l_arrCtl.Text = Mid(l_frmLookup.RETURNDATA, l_ReturnValue + 1)
+                                        l_arrCtl.Text = Mid(l_frmLookup.RETURNDATA, l_iTabPos + 1)
                                         l_arrCtl.Visible = True
-                                        Dim l_strLabel As String
-                                        l_strLabel = Mid(Me.ActiveControl.Name, Len(PREFIXED_MSKDATA) + 1)
-                                        FillLookupData(l_strLabel, Mid(l_frmLookup.RETURNDATA, 1, l_ReturnValue - 1), l_frmLookup.FULLDATA, "VALUE")
+                                        Dim l_strFldName As String
+                                        l_strFldName = Mid(Me.ActiveControl.Name, Len(PREFIXED_MSKDATA) + 1)
+                                        FillLookupData(l_strFldName, Mid(l_frmLookup.RETURNDATA, 1, l_iTabPos - 1), l_frmLookup.FULLDATA, "VALUE")
                                     End If
                                 End If
                                 l_frmLookup.Dispose()

@@ -32,61 +32,61 @@ Partial Public Class frmTransact
         ' The tab is rebuilt from scratch on each call, so grids from earlier codes are dropped.
         If Not tabTransact.TabPages.Contains(TabFEEDetails) Then tabTransact.TabPages.Add(TabFEEDetails)
         TabFEEDetails.Controls.Clear()
-        Dim mv_Gridex As New GridEx()
-        With mv_Gridex
-            mv_Gridex.Dock = DockStyle.Fill
-            Dim mv_ColumnHeader As New Xceed.Grid.ColumnManagerRow
-            mv_ColumnHeader.BackColor = Color.FromArgb(64, 216, 84, 2)
-            mv_ColumnHeader.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
-            mv_Gridex.FixedHeaderRows.Add(mv_ColumnHeader)
+        Dim v_grdFee As New GridEx()
+        With v_grdFee
+            v_grdFee.Dock = DockStyle.Fill
+            Dim v_rowHeader As New Xceed.Grid.ColumnManagerRow
+            v_rowHeader.BackColor = Color.FromArgb(64, 216, 84, 2)
+            v_rowHeader.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
+            v_grdFee.FixedHeaderRows.Add(v_rowHeader)
 
             'Build data columns
-            mv_Gridex.Columns.Add(New Column("FEECD", GetType(System.String)))
-            mv_Gridex.Columns.Add(New Column("FEENAME", GetType(System.String)))
-            mv_Gridex.Columns.Add(New Column("GLACCTNO", GetType(System.String)))
-            mv_Gridex.Columns.Add(New Column("FORP", GetType(System.String)))
-            mv_Gridex.Columns.Add(New Column("FEEAMT", GetType(System.Double)))
-            mv_Gridex.Columns.Add(New Column("FEERATE", GetType(System.Double)))
-            mv_Gridex.Columns.Add(New Column("MINVAL", GetType(System.Double)))
-            mv_Gridex.Columns.Add(New Column("MAXVAL", GetType(System.Double)))
-            mv_Gridex.Columns.Add(New Column("VATRATE", GetType(System.Double)))
+            v_grdFee.Columns.Add(New Column("FEECD", GetType(System.String)))
+            v_grdFee.Columns.Add(New Column("FEENAME", GetType(System.String)))
+            v_grdFee.Columns.Add(New Column("GLACCTNO", GetType(System.String)))
+            v_grdFee.Columns.Add(New Column("FORP", GetType(System.String)))
+            v_grdFee.Columns.Add(New Column("FEEAMT", GetType(System.Double)))
+            v_grdFee.Columns.Add(New Column("FEERATE", GetType(System.Double)))
+            v_grdFee.Columns.Add(New Column("MINVAL", GetType(System.Double)))
+            v_grdFee.Columns.Add(New Column("MAXVAL", GetType(System.Double)))
+            v_grdFee.Columns.Add(New Column("VATRATE", GetType(System.Double)))
 
             'Build tab FEE 
             TabFEEDetails.Text = mv_ResourceManager.GetString("FEEDETAIL_EN")
-            mv_Gridex.Columns("FEECD").Title = mv_ResourceManager.GetString("FEECD_EN")
-            mv_Gridex.Columns("FEENAME").Title = mv_ResourceManager.GetString("FEENAME_EN")
-            mv_Gridex.Columns("GLACCTNO").Title = mv_ResourceManager.GetString("GLACCTNO_EN")
-            mv_Gridex.Columns("FORP").Title = mv_ResourceManager.GetString("FORP_EN")
-            mv_Gridex.Columns("FEEAMT").Title = mv_ResourceManager.GetString("FEEAMT_EN")
-            mv_Gridex.Columns("FEERATE").Title = mv_ResourceManager.GetString("FEERATE_EN")
-            mv_Gridex.Columns("MINVAL").Title = mv_ResourceManager.GetString("MINVAL_EN")
-            mv_Gridex.Columns("MAXVAL").Title = mv_ResourceManager.GetString("MAXVAL_EN")
-            mv_Gridex.Columns("VATRATE").Title = mv_ResourceManager.GetString("VATRATE_EN")
+            v_grdFee.Columns("FEECD").Title = mv_ResourceManager.GetString("FEECD_EN")
+            v_grdFee.Columns("FEENAME").Title = mv_ResourceManager.GetString("FEENAME_EN")
+            v_grdFee.Columns("GLACCTNO").Title = mv_ResourceManager.GetString("GLACCTNO_EN")
+            v_grdFee.Columns("FORP").Title = mv_ResourceManager.GetString("FORP_EN")
+            v_grdFee.Columns("FEEAMT").Title = mv_ResourceManager.GetString("FEEAMT_EN")
+            v_grdFee.Columns("FEERATE").Title = mv_ResourceManager.GetString("FEERATE_EN")
+            v_grdFee.Columns("MINVAL").Title = mv_ResourceManager.GetString("MINVAL_EN")
+            v_grdFee.Columns("MAXVAL").Title = mv_ResourceManager.GetString("MAXVAL_EN")
+            v_grdFee.Columns("VATRATE").Title = mv_ResourceManager.GetString("VATRATE_EN")
 
-            mv_Gridex.Columns("FEECD").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
-            mv_Gridex.Columns("FEENAME").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Left
-            mv_Gridex.Columns("GLACCTNO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
-            mv_Gridex.Columns("FORP").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
-            mv_Gridex.Columns("FEEAMT").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
-            mv_Gridex.Columns("MINVAL").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
-            mv_Gridex.Columns("MAXVAL").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
-            mv_Gridex.Columns("FEERATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
-            mv_Gridex.Columns("VATRATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("FEECD").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
+            v_grdFee.Columns("FEENAME").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Left
+            v_grdFee.Columns("GLACCTNO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
+            v_grdFee.Columns("FORP").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("FEEAMT").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("MINVAL").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("MAXVAL").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("FEERATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+            v_grdFee.Columns("VATRATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
 
-            mv_Gridex.DataRows.Clear()
+            v_grdFee.DataRows.Clear()
 
-            Dim v_strMsgAccInfoQuery As String
+            Dim v_strFeeMsg As String
             ' Single quotes in the code are doubled so the value stays inside the SQL string
             ' literal.
-            Dim msgAccInfoQuery As String = "SELECT * FROM FEEMASTER WHERE FEECD IN (SELECT FEECD FROM FEEMAP WHERE TLTXCD='" & Replace(pv_tltxcd, "'", "''") & "') AND STATUS='Y'"
+            Dim v_strFeeSQL As String = "SELECT * FROM FEEMASTER WHERE FEECD IN (SELECT FEECD FROM FEEMAP WHERE TLTXCD='" & Replace(pv_tltxcd, "'", "''") & "') AND STATUS='Y'"
             Dim v_bizBDS As New BDSDeliveryManagement()
-            v_strMsgAccInfoQuery = BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "CF.AFMAST", "INQUIRY", msgAccInfoQuery, "", "", "", "", "", "", "", "T", "", "", "VN")
-            v_bizBDS.Message(v_strMsgAccInfoQuery)
-            FillDataGrid(mv_Gridex, v_strMsgAccInfoQuery, "", "", "", 0, 0, 0)
-            TabFEEDetails.Controls.Add(mv_Gridex)
+            v_strFeeMsg = BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "CF.AFMAST", "INQUIRY", v_strFeeSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
+            v_bizBDS.Message(v_strFeeMsg)
+            FillDataGrid(v_grdFee, v_strFeeMsg, "", "", "", 0, 0, 0)
+            TabFEEDetails.Controls.Add(v_grdFee)
             ' With no active fee for the code, the page is taken out of tabTransact until a
             ' code with fees puts it back.
-            If mv_Gridex.DataRows.Count = 0 Then
+            If v_grdFee.DataRows.Count = 0 Then
                 tabTransact.TabPages.Remove(TabFEEDetails)
             End If
         End With
@@ -117,11 +117,11 @@ Partial Public Class frmTransact
                 If InStr(oCtl.Name, PREFIXED_MSKDATA) > 0 Then
                     Dim v_strData As String = String.Empty
                     Dim i_Index As Integer
-                    Dim v_strFielName, v_strFielType, v_strColName, v_strPrintInfo, v_strPrintInfoName As String
+                    Dim v_strFieldName, v_strFieldType, v_strColName, v_strPrintInfo, v_strPrintInfoName As String
                     i_Index = CInt(oCtl.Tag)
-                    v_strFielName = Trim(mv_arrObjFields(i_Index).FieldName)
+                    v_strFieldName = Trim(mv_arrObjFields(i_Index).FieldName)
                     v_strColName = Trim(mv_arrObjFields(i_Index).ColumnName)
-                    v_strFielType = Trim(mv_arrObjFields(i_Index).DataType)
+                    v_strFieldType = Trim(mv_arrObjFields(i_Index).DataType)
                     v_strPrintInfo = Replace(mv_arrObjFields(i_Index).PrintInfo, "#", String.Empty) 'replace all # mark
 
                     If Len(v_strPrintInfo) > 0 Then
@@ -143,10 +143,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -172,10 +172,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -196,10 +196,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -220,10 +220,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -244,10 +244,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -268,10 +268,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -292,10 +292,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -316,10 +316,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -339,10 +339,10 @@ Partial Public Class frmTransact
                                 Dim NewNode As System.Xml.XmlNode
                                 NewNode = v_xmlDocument.CreateNode(System.Xml.XmlNodeType.Element, "entry", "")
                                 v_xmlAttribute = v_xmlDocument.CreateAttribute("fldname")
-                                v_xmlAttribute.Value = v_strFielName
+                                v_xmlAttribute.Value = v_strFieldName
                                 NewNode.Attributes.Append(v_xmlAttribute)
                                 v_xmlAttribute1 = v_xmlDocument.CreateAttribute("fldtype")
-                                v_xmlAttribute1.Value = v_strFielType
+                                v_xmlAttribute1.Value = v_strFieldType
                                 NewNode.Attributes.Append(v_xmlAttribute1)
                                 v_xmlAttribute2 = v_xmlDocument.CreateAttribute("defname")
                                 v_xmlAttribute2.Value = v_strColName
@@ -418,7 +418,7 @@ Partial Public Class frmTransact
                     v_SUBTXNO = CType(TmpNode.Attributes.GetNamedItem("subtxno"), XmlAttribute).Value
                     v_strDorC = CType(TmpNode.Attributes.GetNamedItem("dorc"), XmlAttribute).Value
                     v_strCCYCD = CType(TmpNode.Attributes.GetNamedItem("ccycd"), XmlAttribute).Value
-                    v_strAcctNo = CType(TmpNode.Attributes.GetNamedItem("acctno"), XmlAttribute).Value.ToString
+                    v_strAcctNo = CType(TmpNode.Attributes.GetNamedItem("acctno"), XmlAttribute).Value
                     ' The amount is the entry's text, parsed by CDbl with the current culture.
                     ' Empty or non-numeric text throws.
                     dblAmount = CDbl(TmpNode.InnerXml)
@@ -472,7 +472,7 @@ Partial Public Class frmTransact
         Dim dblAmount As Double
         Dim v_strAcctNo, v_strDorC, v_strCCYCD, v_SUBTXNO As String
         Dim objAccounts As CAccountEntry
-        Dim v_AcctnoDR, v_AcctnoCR, v_DAMT, v_Refnum, v_strCurr As String
+        Dim v_AcctnoDR, v_AcctnoCR, v_strEnteredDorC, v_Refnum, v_strCurr As String
         For Each oCtl In pnTransDetail.Controls
             Select Case oCtl.Name
                 Case "mskData10"
@@ -482,7 +482,7 @@ Partial Public Class frmTransact
                 Case "mskData97"
                     v_SUBTXNO = oCtl.Text
                 Case "mskData98"
-                    v_DAMT = oCtl.Text
+                    v_strEnteredDorC = oCtl.Text
                 Case "mskData02"
                     ' Account templates may carry "####" or "AAAA" as a branch placeholder. Both
                     ' are replaced with the teller's branch, e.g. branch "0101" turns "####.123"
@@ -509,7 +509,7 @@ Partial Public Class frmTransact
         With objAccounts
             .SUBTXNO = v_SUBTXNO
             .CCYCD = v_strCurr
-            .DORC = v_DAMT
+            .DORC = v_strEnteredDorC
             .ACCTNO = v_AcctnoCR
             .AMOUNT = dblAmount
         End With
@@ -521,7 +521,7 @@ Partial Public Class frmTransact
             .CCYCD = v_strCurr
             ' Any value other than "D", including empty, yields "D" here, the reverse of the first
             ' posting.
-            .DORC = IIf(v_DAMT = "D", "C", "D")
+            .DORC = IIf(v_strEnteredDorC = "D", "C", "D")
             .ACCTNO = v_AcctnoDR
             .AMOUNT = dblAmount
         End With
@@ -534,7 +534,7 @@ Partial Public Class frmTransact
             .SUBTXNO = v_SUBTXNO + 1
             .CCYCD = v_strCurr
             ' Same side as the first posting, so for "D" the postings are D, C, D.
-            .DORC = IIf(v_DAMT = "D", "D", "C")
+            .DORC = IIf(v_strEnteredDorC = "D", "D", "C")
             .ACCTNO = v_Refnum
             .AMOUNT = dblAmount
         End With

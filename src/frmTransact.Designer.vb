@@ -59,9 +59,9 @@ Partial Public Class frmTransact
         '
         Me.pnTransDetail.AutoScroll = True
         Me.pnTransDetail.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.pnTransDetail.Location = New System.Drawing.Point(8, 54)
+        Me.pnTransDetail.Location = New System.Drawing.Point(8, PANEL_TOP)
         Me.pnTransDetail.Name = "pnTransDetail"
-        Me.pnTransDetail.Size = New System.Drawing.Size(784, 300)
+        Me.pnTransDetail.Size = New System.Drawing.Size(BASED_PANEL_WIDTH, PANEL_HEIGHT)
         Me.pnTransDetail.TabIndex = 1
         Me.pnTransDetail.Visible = False
         '
@@ -72,7 +72,7 @@ Partial Public Class frmTransact
         Me.tabTransact.Controls.Add(Me.TabFEEDetails)
         Me.tabTransact.Location = New System.Drawing.Point(8, 364)
         Me.tabTransact.Name = "tabTransact"
-        Me.tabTransact.Size = New System.Drawing.Size(784, 140)
+        Me.tabTransact.Size = New System.Drawing.Size(BASED_PANEL_WIDTH, TABS_HEIGHT)
         Me.tabTransact.TabIndex = 2
         Me.tabTransact.Visible = False
         Me.tabAccountEntry.Name = "tabAccountEntry"
@@ -81,13 +81,13 @@ Partial Public Class frmTransact
         '
         'lblHelper and the buttons (DisplayButton places them)
         '
-        Me.lblHelper.Location = New System.Drawing.Point(8, 420)
+        Me.lblHelper.Location = New System.Drawing.Point(8, LABEL_HELPER_TOP)
         Me.lblHelper.Name = "lblHelper"
         Me.lblHelper.Size = New System.Drawing.Size(360, 23)
         Me.lblHelper.ForeColor = System.Drawing.Color.DimGray
         For Each v_btn As System.Windows.Forms.Button In New System.Windows.Forms.Button() {btnOK, btnCANCEL, btnAdjust, btnEntries, btnReject, btnApprove, btnRefuse, btnVoucher}
-            v_btn.Size = New System.Drawing.Size(BTN_WIDTH, 23)
-            v_btn.Top = 420
+            v_btn.Size = New System.Drawing.Size(BTN_WIDTH, CONTROL_HEIGHT)
+            v_btn.Top = LABEL_HELPER_TOP
             v_btn.Visible = v_btn Is btnOK OrElse v_btn Is btnCANCEL
         Next
         Me.btnOK.Name = "btnOK"

@@ -14,10 +14,10 @@ Partial Public Class frmTransact
             Dim mskData As FlexMaskEditBox
             Dim cboData As ComboBox
             Dim txtData As TextBox
-            Dim lstLen, nMaxY, iCol, nBorder, nFieldCount, nTop As Integer
+            Dim nWidth, nMaxY, iCol, nRow, nFieldCount, nTop As Integer
             Dim sLookUpList As String
-            Dim bg As New BDSDeliveryManagement
-            Dim v_strFieldValue, v_strFieldName As String
+            Dim objDeliveryManagement As New BDSDeliveryManagement
+            Dim v_strFieldName As String
             Dim strRetMsg, strDefaultValue, strTagValue, strTagFieldValue As String
             mv_blnOnDisplayScreen = True
             pnTransDetail.Controls.Clear()
@@ -63,13 +63,13 @@ Partial Public Class frmTransact
                     mskData.Text = mv_strTxBusDate
                 End If
                 mskData.Enabled = mv_isEnableBackDate
-                lblCap.Top = 10
-                lblCap.Left = 10
+                lblCap.Top = CONTROL_TOP
+                lblCap.Left = CONTROL_LEFT
                 mskData.Top = lblCap.Top
                 mskData.Left = 162
                 pnTransDetail.Controls.Add(lblCap)
                 pnTransDetail.Controls.Add(mskData)
-                nBorder = CInt(IIf(mv_isBackDate, 1, 0))
+                nRow = CInt(IIf(mv_isBackDate, 1, 0))
                 For i = 0 To nFieldCount - 1
                     If Not mv_arrObjFields(i) Is Nothing Then
                         lblCap = New Label
@@ -77,9 +77,9 @@ Partial Public Class frmTransact
                         lblCap.Visible = mv_arrObjFields(i).Visible
                         lbl.Visible = False
 
-                        nTop = 10 + nBorder * 25
+                        nTop = CONTROL_TOP + nRow * 25
                         lblCap.Top = nTop
-                        lblCap.Left = 10
+                        lblCap.Left = CONTROL_LEFT
                         lblCap.Width = LBLCAPTION_WIDTH
 
                         If mv_arrObjFields(i).Mandatory Then
@@ -109,15 +109,15 @@ Partial Public Class frmTransact
                                 txtData.Top = nTop
                                 iCol = 162
                                 txtData.Left = iCol
-                                lstLen = mv_arrObjFields(i).FieldLength * 15
-                                If ALL_WIDTH < iCol + lstLen Then
-                                    lstLen = ALL_WIDTH - iCol
+                                nWidth = mv_arrObjFields(i).FieldLength * WIDTH_PERCHAR
+                                If ALL_WIDTH < iCol + nWidth Then
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
                                 txtData.MaxLength = mv_arrObjFields(i).FieldLength
-                                txtData.Width = CInt(lstLen * 2 / 3)
+                                txtData.Width = CInt(nWidth * 2 / 3)
                                 txtData.Tag = i
                                 txtData.Enabled = mv_arrObjFields(i).Enabled
-                                txtData.ReadOnly = CBool(mv_arrObjFields(i).OnlyRead)
+                                txtData.ReadOnly = mv_arrObjFields(i).OnlyRead
                                 txtData.Name = PREFIXED_MSKDATA & Trim(mv_arrObjFields(i).FieldName)
                                 If Len(Trim(mv_arrObjFields(i).FieldValue)) > 0 Then
                                     txtData.Text = Trim(mv_arrObjFields(i).FieldValue)
@@ -133,8 +133,7 @@ Partial Public Class frmTransact
                                 If mv_arrObjFields(i).Enabled Then
                                     v_strFieldName = Trim(mv_arrObjFields(i).ColumnName)
                                     If Len(txtData.Text) < 10 And (v_strFieldName = "CUSTODYCD") Then
-                                        v_strFieldValue = "022C"
-                                        txtData.Text = Trim(v_strFieldValue)
+                                        txtData.Text = "022C"
                                     End If
 
                                 End If
@@ -146,9 +145,9 @@ Partial Public Class frmTransact
                                 lbl.AutoSize = True
                                 iCol = txtData.Left + txtData.Width + 2
                                 If iCol >= ALL_WIDTH Then
-                                    lstLen = 0
+                                    nWidth = 0
                                 Else
-                                    lstLen = ALL_WIDTH - iCol
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
                                 If Trim(mv_arrObjFields(i).DataType) = "P" Then
                                     txtData.PasswordChar = "*"c
@@ -159,11 +158,11 @@ Partial Public Class frmTransact
                                 mskData.Top = nTop
                                 iCol = 162
                                 mskData.Left = iCol
-                                lstLen = mv_arrObjFields(i).FieldLength * 15
-                                If ALL_WIDTH < iCol + lstLen Then
-                                    lstLen = ALL_WIDTH - iCol
+                                nWidth = mv_arrObjFields(i).FieldLength * WIDTH_PERCHAR
+                                If ALL_WIDTH < iCol + nWidth Then
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
-                                mskData.Width = CInt(lstLen * 2 / 3)
+                                mskData.Width = CInt(nWidth * 2 / 3)
                                 mskData.Tag = i
                                 mskData.PromptChar = "_"
                                 If Trim(mv_arrObjFields(i).DataType) = "N" Then
@@ -179,7 +178,7 @@ Partial Public Class frmTransact
                                 mskData.Mask = mv_arrObjFields(i).InputMask
                                 mskData.MaxLength = mv_arrObjFields(i).FieldLength
                                 mskData.Enabled = mv_arrObjFields(i).Enabled
-                                mskData.ReadOnly = CBool(mv_arrObjFields(i).OnlyRead)
+                                mskData.ReadOnly = mv_arrObjFields(i).OnlyRead
                                 mskData.Name = PREFIXED_MSKDATA & Trim(mv_arrObjFields(i).FieldName)
                                 If Len(Trim(mv_arrObjFields(i).FieldValue)) > 0 Then
                                     mskData.Text = Trim(mv_arrObjFields(i).FieldValue)
@@ -193,8 +192,7 @@ Partial Public Class frmTransact
                                 If mv_arrObjFields(i).Enabled Then
                                     v_strFieldName = Trim(mv_arrObjFields(i).ColumnName)
                                     If Len(mskData.Text) < 10 And (v_strFieldName = "CUSTODYCD") Then
-                                        v_strFieldValue = "022C"
-                                        mskData.Text = Trim(v_strFieldValue)
+                                        mskData.Text = "022C"
                                     End If
 
                                 End If
@@ -206,9 +204,9 @@ Partial Public Class frmTransact
                                 lbl.AutoSize = True
                                 iCol = mskData.Left + mskData.Width + 2
                                 If iCol >= ALL_WIDTH Then
-                                    lstLen = 0
+                                    nWidth = 0
                                 Else
-                                    lstLen = ALL_WIDTH - iCol
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
                             Case "C"
                                 cboData = New ComboBoxEx
@@ -216,14 +214,14 @@ Partial Public Class frmTransact
                                 cboData.Top = nTop
                                 iCol = 162
                                 cboData.Left = iCol
-                                lstLen = mv_arrObjFields(i).FieldLength * 15
-                                If ALL_WIDTH < iCol + lstLen Then
-                                    lstLen = ALL_WIDTH - iCol
+                                nWidth = mv_arrObjFields(i).FieldLength * WIDTH_PERCHAR
+                                If ALL_WIDTH < iCol + nWidth Then
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
-                                cboData.Width = lstLen
+                                cboData.Width = nWidth
                                 cboData.Tag = i
                                 cboData.Enabled = mv_arrObjFields(i).Enabled
-                                CType(cboData, ComboBoxEx).ReadOnly = CBool(mv_arrObjFields(i).OnlyRead)
+                                CType(cboData, ComboBoxEx).ReadOnly = mv_arrObjFields(i).OnlyRead
                                 cboData.Name = PREFIXED_MSKDATA & Trim(mv_arrObjFields(i).FieldName)
                                 cboData.DropDownStyle = ComboBoxStyle.DropDown
                                 AddHandler cboData.Validating, AddressOf v_cboData_Validating
@@ -232,9 +230,9 @@ Partial Public Class frmTransact
                                 lbl.AutoSize = True
                                 iCol = cboData.Left + cboData.Width + 2
                                 If iCol >= ALL_WIDTH Then
-                                    lstLen = 0
+                                    nWidth = 0
                                 Else
-                                    lstLen = ALL_WIDTH - iCol
+                                    nWidth = ALL_WIDTH - iCol
                                 End If
                                 ''''''''''''''''''''''''''''''''''''''''''''
                                 'Load REF Combobox
@@ -252,7 +250,7 @@ Partial Public Class frmTransact
                                         sLookUpList = mv_arrObjFields(i).TagList.Replace("<$TAGFIELD>", strTagFieldValue.Replace("'", "''"))
                                         sLookUpList = sLookUpList.Replace("<$TAGVALUE>", strTagValue.Replace("'", "''"))
                                         strRetMsg = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "SA.LOOKUP", "INQUIRY", sLookUpList, "", "", "", "", "", "", "", "T", "", "", "VN")
-                                        bg.Message(strRetMsg)
+                                        objDeliveryManagement.Message(strRetMsg)
                                         modCoreLib.FillComboEx(strRetMsg, cboData, "", UserLanguage)
                                     End If
                                 End If
@@ -260,7 +258,7 @@ Partial Public Class frmTransact
                         End Select
                         lbl.Tag = mv_arrObjFields(i).LookupCheck
                         lbl.Left = iCol
-                        lbl.Width = CInt((784 * mv_dblWindowSizeRatio_X) - (0 - iCol) - 2)
+                        lbl.Width = CInt((BASED_PANEL_WIDTH * mv_dblWindowSizeRatio_X) - (0 - iCol) - 2)
                         lbl.Text = ""
                         lbl.Name = PREFIXED_LBLDESC & Trim(mv_arrObjFields(i).FieldName)
                         pnTransDetail.Controls.Add(lblCap)
@@ -301,16 +299,16 @@ Partial Public Class frmTransact
                         End Select
 
                         If mv_arrObjFields(i).Visible Then
-                            nBorder += 1
+                            nRow += 1
                             nMaxY = nTop
                         End If
                     End If
                 Next i
-                pnTransDetail.Width = CInt(mv_dblWindowSizeRatio_X * 784)
-                If nMaxY + 46 < 54 + 300 * mv_dblWindowSizeRatio_Y Then
+                pnTransDetail.Width = CInt(mv_dblWindowSizeRatio_X * BASED_PANEL_WIDTH)
+                If nMaxY + 46 < PANEL_TOP + PANEL_HEIGHT * mv_dblWindowSizeRatio_Y Then
                     pnTransDetail.Height = nMaxY + 46
                 Else
-                    pnTransDetail.Height = CInt(300 * mv_dblWindowSizeRatio_Y)
+                    pnTransDetail.Height = CInt(PANEL_HEIGHT * mv_dblWindowSizeRatio_Y)
                 End If
                 If Not mv_arrObjAccounts Is Nothing Then
                     RetrievePostmap()
@@ -361,16 +359,16 @@ Partial Public Class frmTransact
             Next
             DisplayButton()
 
-            Dim Wwidth, Hheight As Integer
-            Wwidth = Me.Width
-            Hheight = Me.Height
+            Dim intFormWidth, intFormHeight As Integer
+            intFormWidth = Me.Width
+            intFormHeight = Me.Height
             Dim SW As Screen = Screen.PrimaryScreen
             ' Calculate the screen size
             Dim ScreenHeight As Integer = SW.Bounds.Height
             Dim ScreenWidth As Integer = SW.Bounds.Width
             ' center form
-            Me.Left = CInt((ScreenWidth - Wwidth) / 2)
-            Me.Top = CInt((ScreenHeight - Hheight) / 2)
+            Me.Left = CInt((ScreenWidth - intFormWidth) / 2)
+            Me.Top = CInt((ScreenHeight - intFormHeight) / 2)
         Catch ex As Exception
             mv_blnOnDisplayScreen = False
             LogError.Write(ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Error)
@@ -421,16 +419,16 @@ Partial Public Class frmTransact
         Dim ctlControl As Control
         Dim n, k, j, i As Integer
         Dim xmlNodes As XmlNodeList
-        Dim v_strFieldName, v_strFieldValue, v_strRetMsg, v_strObjMsg, v_strLookupList As String
-        Dim bc As BDSDeliveryManagement
+        Dim v_strFieldName, v_strFieldValue, v_strRetMsg, v_strLookupList As String
+        Dim objDeliveryManagement As BDSDeliveryManagement
         Dim objXMLDoc As XmlDocument
         Dim objXMLNode As XmlNode
         Dim objXMLAttribute As XmlAttribute
         Dim objLabel As Control
-        Dim v_Label As String
+        Dim v_strFullName As String
 
 
-        objXMLDoc = New XmlDocument : bc = New BDSDeliveryManagement
+        objXMLDoc = New XmlDocument : objDeliveryManagement = New BDSDeliveryManagement
         Try
             For Each ctlControl In pnTransDetail.Controls
                 If TypeOf (ctlControl) Is TextBox Or TypeOf (ctlControl) Is FlexMaskEditBox Then
@@ -445,8 +443,7 @@ Partial Public Class frmTransact
                                 v_strLookupList = mv_arrObjFields(i).LookupList
                                 If v_strLookupList.Length > 0 Then
                                     v_strRetMsg = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", v_strLookupList, "", "", "", "", "", "", "", "T", "", "", "VN")
-                                    bc.Message(v_strRetMsg)
-                                    v_strObjMsg = v_strRetMsg
+                                    objDeliveryManagement.Message(v_strRetMsg)
 
                                     objXMLDoc.LoadXml(v_strRetMsg)
                                     xmlNodes = objXMLDoc.SelectNodes("/ObjectMessage/ObjData")
@@ -459,13 +456,13 @@ Partial Public Class frmTransact
                                             objXMLNode = xmlNodes.Item(j).ChildNodes(k)
                                             objXMLAttribute = objXMLNode.Attributes.GetNamedItem("fldname")
                                             If objXMLAttribute.Value = "VALUE" Then
-                                                v_strFieldValue = Trim(objXMLNode.InnerText.ToString())
+                                                v_strFieldValue = Trim(objXMLNode.InnerText)
                                                 If ctlControl.Text = v_strFieldValue Then
                                                     For n = 0 To xmlNodes.Item(j).ChildNodes.Count - 1
                                                         objXMLNode = xmlNodes.Item(j).ChildNodes(n)
                                                         objXMLAttribute = objXMLNode.Attributes.GetNamedItem("fldname")
                                                         If objXMLAttribute.Value = "DISPLAY" Then
-                                                            v_strFieldName = Trim(objXMLNode.InnerText.ToString())
+                                                            v_strFieldName = Trim(objXMLNode.InnerText)
                                                             bStop = True
                                                             Exit For
                                                         End If
@@ -500,31 +497,30 @@ Partial Public Class frmTransact
                                                  "WHERE ISS.ISSUERID=SB.ISSUERID AND SB.CODEID='" & Replace(CStr(CType(ctlControl, ComboBoxEx).SelectedValue), "'", "''") & "'"
 
                                 v_strRetMsg = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", v_strLookupList, "", "", "", "", "", "", "", "T", "", "", "VN")
-                                bc.Message(v_strRetMsg)
-                                v_strObjMsg = v_strRetMsg
+                                objDeliveryManagement.Message(v_strRetMsg)
 
-                                objXMLDoc.LoadXml(v_strObjMsg)
+                                objXMLDoc.LoadXml(v_strRetMsg)
                                 xmlNodes = objXMLDoc.SelectNodes("/ObjectMessage/ObjData")
 
                                 xmlNodes = objXMLDoc.SelectNodes("/ObjectMessage/ObjData")
-                                v_Label = String.Empty
+                                v_strFullName = String.Empty
                                 For j = 0 To xmlNodes.Count - 1
                                     For k = 0 To xmlNodes.Item(j).ChildNodes.Count - 1
                                         objXMLNode = xmlNodes.Item(j).ChildNodes(k)
-                                        v_strFieldValue = objXMLNode.InnerText.ToString()
+                                        v_strFieldValue = objXMLNode.InnerText
                                         objXMLAttribute = objXMLNode.Attributes.GetNamedItem("fldname")
                                         v_strFieldName = objXMLAttribute.Value
 
                                         Select Case Trim(v_strFieldName)
                                             Case "FULLNAME"
-                                                v_Label = v_strFieldValue
+                                                v_strFullName = v_strFieldValue
                                         End Select
                                         objXMLNode = Nothing
                                     Next
                                 Next
                                 objLabel = pnTransDetail.Controls.Item(mv_arrObjFields(i).LabelIndex)
                                 objLabel.Top = ctlControl.Top
-                                objLabel.Text = v_Label
+                                objLabel.Text = v_strFullName
                                 objLabel.Visible = True
                             End If
                         End If
@@ -535,7 +531,7 @@ Partial Public Class frmTransact
             LogError.Write(ex.Message & vbCrLf & ex.StackTrace, EventLogEntryType.Error)
         Finally
             objXMLDoc = Nothing
-            bc = Nothing
+            objDeliveryManagement = Nothing
         End Try
     End Sub
 #End Region

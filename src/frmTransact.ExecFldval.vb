@@ -30,28 +30,28 @@ Partial Public Class frmTransact
 
 #Region "Function area"
 
-    Private Function ExecFldval(ByVal v_xmlDocument As XmlDocument, ByRef pv_int As Integer) As Long
-        Dim mv_sResults() As String
-        Dim mv_arrResults() As String
+    Private Function ExecFldval(ByVal v_xmlDocument As XmlDocument, ByRef pv_intFldIdx As Integer) As Long
+        Dim v_sResults() As String
+        Dim v_arrResults() As String
         Dim idx, i As Integer
-        Dim mv_dFMX, mv_dFMY, mv_dFMI As Double
+        Dim v_dFMX, v_dFMY, v_dFMI As Double
 
-        Dim mv_dAvailBal As Double
-        Dim mv_dMinBalReq As Double
-        Dim mv_dAccruedBonus As Double
+        Dim v_dAvailBal As Double
+        Dim v_dMinBalReq As Double
+        Dim v_dAccruedBonus As Double
 
-        Dim mv_strTemp, mv_strTemp2, mv_strAvail, mv_strBalance, mv_strMinBal As String
+        Dim v_strTemp, v_strTemp2, v_strAvail, v_strBalance, v_strMinBal As String
 
-        Dim mv_dtDate_From As Date
-        Dim mv_dtDate_To As Date
+        Dim v_dtDate_From As Date
+        Dim v_dtDate_To As Date
 
-        Dim mv_Evaluator As New Evaluator
+        Dim v_Evaluator As New Evaluator
 
-        mv_dFMX = 0
-        mv_dFMY = 0
-        mv_dFMI = -1
+        v_dFMX = 0
+        v_dFMY = 0
+        v_dFMI = -1
 
-        Dim mv_blnRunningBalanceBooked As Boolean = False
+        Dim v_blnRunningBalanceBooked As Boolean = False
 
         For idx = 0 To mv_arrObjFldVals.GetLength(0) - 1
 
@@ -65,49 +65,49 @@ Partial Public Class frmTransact
 
                     'support field transaction full reference (ex. TBAMT.AMOUNT, need to map to transaction document)
                     If .TAGVALUE.StartsWith("@") Then
-                        mv_strTemp = .TAGVALUE.Trim("@"c)
+                        v_strTemp = .TAGVALUE.Trim("@"c)
                     Else
-                        mv_strTemp = BuildAMTEXP(v_xmlDocument, .TAGVALUE)
+                        v_strTemp = BuildAMTEXP(v_xmlDocument, .TAGVALUE)
                     End If
 
                     ' A value rule applies only when the built TAGFIELD equals the resolved
                     ' TAGVALUE, or when TAGFIELD is blank, which makes the rule unconditional.
-                    If (String.Compare(BuildAMTEXP(v_xmlDocument, .TAGFIELD), mv_strTemp) = 0) Or Trim(.TAGFIELD) = "" Then
+                    If (String.Compare(BuildAMTEXP(v_xmlDocument, .TAGFIELD), v_strTemp) = 0) Or Trim(.TAGFIELD) = "" Then
                         If .VALTYPE = "E" Then
                             If mv_arrObjFields(.IDXFLD).DataType <> "D" Then
 
                                 Select Case .OPERATOR
                                     Case "EX"
-                                        mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                        v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
                                         If mv_arrObjFields(.IDXFLD).DataType = "N" Then
                                             ' Numeric fields are passed through FRound with 0
                                             ' digits before being formatted.
-                                            pnTransDetail.Controls(i).Text = CType(FRound(mv_Evaluator.Eval(mv_strTemp), 0), String)
+                                            pnTransDetail.Controls(i).Text = CType(FRound(v_Evaluator.Eval(v_strTemp), 0), String)
                                             FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
                                         Else
-                                            pnTransDetail.Controls(i).Text = mv_Evaluator.Eval(mv_strTemp)
+                                            pnTransDetail.Controls(i).Text = v_Evaluator.Eval(v_strTemp)
                                         End If
 
                                     Case "MA"
-                                        mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
-                                        mv_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
+                                        v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                        v_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
 
                                         If mv_arrObjFields(.IDXFLD).DataType = "N" Then
-                                            pnTransDetail.Controls(i).Text = CType(FRound(GetMax(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2)), 0), String)
+                                            pnTransDetail.Controls(i).Text = CType(FRound(GetMax(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2)), 0), String)
                                             FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
                                         Else
-                                            pnTransDetail.Controls(i).Text = GetMax(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2)).ToString
+                                            pnTransDetail.Controls(i).Text = GetMax(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2)).ToString
                                         End If
 
                                     Case "MI"
-                                        mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
-                                        mv_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
+                                        v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                        v_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
 
                                         If mv_arrObjFields(.IDXFLD).DataType = "N" Then
-                                            pnTransDetail.Controls(i).Text = CType(FRound(GetMin(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2)), 0), String)
+                                            pnTransDetail.Controls(i).Text = CType(FRound(GetMin(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2)), 0), String)
                                             FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
                                         Else
-                                            pnTransDetail.Controls(i).Text = GetMin(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2)).ToString
+                                            pnTransDetail.Controls(i).Text = GetMin(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2)).ToString
                                         End If
 
 
@@ -116,52 +116,52 @@ Partial Public Class frmTransact
                                         ' keep their text.
                                         If mv_arrObjFields(.IDXFLD).DataType = "N" Then
 
-                                            mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
-                                            mv_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
+                                            v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                            v_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
 
-                                            pnTransDetail.Controls(i).Text = GetMinPositive(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2)).ToString
+                                            pnTransDetail.Controls(i).Text = GetMinPositive(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2)).ToString
                                             FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
                                         End If
 
                                     Case "FM"
                                         If mv_arrObjFields(.IDXFLD).DataType = "N" Then
 
-                                            mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
-                                            mv_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
+                                            v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                            v_strTemp2 = BuildAMTEXP(v_xmlDocument, .VALEXP2)
                                             ' The same as IP but floored, so 7.9 becomes 7.
-                                            pnTransDetail.Controls(i).Text = Math.Floor(GetMinPositive(mv_Evaluator.Eval(mv_strTemp), mv_Evaluator.Eval(mv_strTemp2))).ToString
+                                            pnTransDetail.Controls(i).Text = Math.Floor(GetMinPositive(v_Evaluator.Eval(v_strTemp), v_Evaluator.Eval(v_strTemp2))).ToString
                                             FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
                                         End If
 
                                     Case "ES"
-                                        mv_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
+                                        v_strTemp = BuildAMTEXP(v_xmlDocument, .VALEXP)
 
                                         ' The field is left untouched unless the built expression
                                         ' contains "M". Only the parts before and after the first
                                         ' "M" are read.
-                                        If InStr(mv_strTemp, "M") > 0 Then
+                                        If InStr(v_strTemp, "M") > 0 Then
 
-                                            mv_sResults = mv_strTemp.Split("M"c)
-                                            mv_dFMX = CType(mv_sResults(0), Double)
-                                            mv_dFMY = CType(mv_sResults(1), Double)
+                                            v_sResults = v_strTemp.Split("M"c)
+                                            v_dFMX = CType(v_sResults(0), Double)
+                                            v_dFMY = CType(v_sResults(1), Double)
 
                                             ' Ceiling division on an "XMY" expression. For "10M3"
                                             ' the remainder 1 is above zero, so the field shows 10
                                             ' \ 3 + 1 = 4. For "9M3" it shows 9 / 3 = 3. A zero Y
                                             ' sets the remainder to 0 and shows 0.
-                                            mv_dFMI = IIf(mv_dFMY <> 0, mv_dFMX Mod mv_dFMY, 0)
+                                            v_dFMI = IIf(v_dFMY <> 0, v_dFMX Mod v_dFMY, 0)
 
-                                            pnTransDetail.Controls(i).Text = If(mv_dFMI > 0, mv_dFMX \ mv_dFMY + 1, If(mv_dFMY > 0, mv_dFMX / mv_dFMY, 0)).ToString
+                                            pnTransDetail.Controls(i).Text = If(v_dFMI > 0, v_dFMX \ v_dFMY + 1, If(v_dFMY > 0, v_dFMX / v_dFMY, 0)).ToString
                                         End If
 
                                     Case "FX"
-                                        mv_strTemp = .VALEXP
-                                        mv_strTemp2 = BuildFUNCPARA(.VALEXP2)
+                                        v_strTemp = .VALEXP
+                                        v_strTemp2 = BuildFUNCPARA(.VALEXP2)
 
                                         If TypeOf pnTransDetail.Controls(i) Is ComboBoxEx Then
-                                            CType(pnTransDetail.Controls(i), ComboBoxEx).SelectedValue = GetDBFunction(mv_strTemp, mv_strTemp2).ToString
+                                            CType(pnTransDetail.Controls(i), ComboBoxEx).SelectedValue = GetDBFunction(v_strTemp, v_strTemp2)
                                         Else
-                                            pnTransDetail.Controls(i).Text = GetDBFunction(mv_strTemp, mv_strTemp2).ToString
+                                            pnTransDetail.Controls(i).Text = GetDBFunction(v_strTemp, v_strTemp2)
 
                                             If mv_arrObjFields(.IDXFLD).DataType = "N" Then
                                                 FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
@@ -170,46 +170,46 @@ Partial Public Class frmTransact
 
                                         'Added Running Balance Transaction in Transaction PAge
                                     Case "RM"
-                                        mv_strTemp = .VALEXP
-                                        mv_strTemp2 = .VALEXP2
+                                        v_strTemp = .VALEXP
+                                        v_strTemp2 = .VALEXP2
 
                                         'field balcurrent => tbamt.amount
-                                        If mv_arrObjFields(pv_int).FieldName = mv_strTemp Then
+                                        If mv_arrObjFields(pv_intFldIdx).FieldName = v_strTemp Then
 
                                             ' The bank balance is fetched once per call and reused
                                             ' by every later RM entry in the loop. This keeps the
                                             ' available, balance and minimum fields from one
                                             ' lookup.
-                                            If mv_blnRunningBalanceBooked = False Then
-                                                mv_blnRunningBalanceBooked = True
+                                            If v_blnRunningBalanceBooked = False Then
+                                                v_blnRunningBalanceBooked = True
                                                 ' The result is pipe-separated: index 0 is the
                                                 ' balance, 1 the accrued bonus and 2 the minimum
                                                 ' balance required.
-                                                mv_arrResults = modCoreLib.GetBankBalance(BuildAMTEXP(v_xmlDocument, .VALEXP)).Split("|"c)
+                                                v_arrResults = modCoreLib.GetBankBalance(BuildAMTEXP(v_xmlDocument, .VALEXP)).Split("|"c)
 
-                                                mv_dAccruedBonus = CDbl(mv_arrResults(1))
-                                                mv_dMinBalReq = CDbl(mv_arrResults(2))
+                                                v_dAccruedBonus = CDbl(v_arrResults(1))
+                                                v_dMinBalReq = CDbl(v_arrResults(2))
                                                 ' Available balance is balance minus minimum,
                                                 ' floored at zero. For example, 1,000,000 - 200,000
                                                 ' gives 800,000, while 150,000 - 200,000 gives 0.
-                                                mv_dAvailBal = Math.Max(CDbl(mv_arrResults(0)) - CDbl(mv_arrResults(2)), 0)
+                                                v_dAvailBal = Math.Max(CDbl(v_arrResults(0)) - CDbl(v_arrResults(2)), 0)
                                             End If
 
-                                            If mv_strTemp2 = "AVLBAL" Then
+                                            If v_strTemp2 = "AVLBAL" Then
 
                                                 ' The "0,0" format adds thousands separators and
                                                 ' drops the decimals, so 1234567 shows as
                                                 ' "1,234,567".
-                                                mv_strAvail = mv_dAvailBal.ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
-                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", mv_strAvail)
-                                            ElseIf mv_strTemp2 = "BALANCE" Then
+                                                v_strAvail = v_dAvailBal.ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
+                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", v_strAvail)
+                                            ElseIf v_strTemp2 = "BALANCE" Then
 
-                                                mv_strBalance = CDbl(mv_arrResults(0)).ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
-                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", mv_strBalance)
-                                            ElseIf mv_strTemp2 = "MINBAL" Then
+                                                v_strBalance = CDbl(v_arrResults(0)).ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
+                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", v_strBalance)
+                                            ElseIf v_strTemp2 = "MINBAL" Then
 
-                                                mv_strMinBal = mv_dMinBalReq.ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
-                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", mv_strMinBal)
+                                                v_strMinBal = v_dMinBalReq.ToString("0,0", System.Globalization.CultureInfo.InvariantCulture)
+                                                pnTransDetail.Controls(i).Text = String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:0,0}", v_strMinBal)
 
                                             End If
 
@@ -225,24 +225,24 @@ Partial Public Class frmTransact
                                         ' when VALEXP is "00". Otherwise it keeps the value from
                                         ' an earlier DF entry in this call, or the default Date.
                                         If .VALEXP = "00" Then
-                                            mv_dtDate_From = DDMMYYYY_SystemDate(pnTransDetail.Controls(0).Text)   'valdate
+                                            v_dtDate_From = DDMMYYYY_SystemDate(pnTransDetail.Controls(0).Text)   'valdate
                                         End If
-                                        mv_dtDate_To = DDMMYYYY_SystemDate(BuildAMTEXP(v_xmlDocument, .VALEXP2))   'effdate
+                                        v_dtDate_To = DDMMYYYY_SystemDate(BuildAMTEXP(v_xmlDocument, .VALEXP2))   'effdate
 
                                         ' The result is the day count from the start date to the
                                         ' target date, and it is negative when the target is
                                         ' earlier. For example, 01/03 to 31/03 gives 30.
-                                        pnTransDetail.Controls(i).Text = DateDiff(Microsoft.VisualBasic.DateInterval.Day, mv_dtDate_From, mv_dtDate_To).ToString
+                                        pnTransDetail.Controls(i).Text = DateDiff(Microsoft.VisualBasic.DateInterval.Day, v_dtDate_From, v_dtDate_To).ToString
 
                                     Case "FX"
 
-                                        mv_strTemp = .VALEXP 'function name
-                                        mv_strTemp2 = BuildFUNCPARA(.VALEXP2)  'contains _F.fieldname (transaction field) and _CTRLNAME.LookupCode (lookup value)
+                                        v_strTemp = .VALEXP 'function name
+                                        v_strTemp2 = BuildFUNCPARA(.VALEXP2)  'contains _F.fieldname (transaction field) and _CTRLNAME.LookupCode (lookup value)
 
                                         If TypeOf pnTransDetail.Controls(i) Is ComboBoxEx Then
-                                            CType(pnTransDetail.Controls(i), ComboBoxEx).SelectedValue = GetDBFunction(mv_strTemp, mv_strTemp2).ToString
+                                            CType(pnTransDetail.Controls(i), ComboBoxEx).SelectedValue = GetDBFunction(v_strTemp, v_strTemp2)
                                         Else
-                                            pnTransDetail.Controls(i).Text = GetDBFunction(mv_strTemp, mv_strTemp2).ToString
+                                            pnTransDetail.Controls(i).Text = GetDBFunction(v_strTemp, v_strTemp2)
 
                                             If mv_arrObjFields(.IDXFLD).DataType = "N" Then
                                                 FormatNumericTextbox(CType(pnTransDetail.Controls(i), TextBox))
@@ -255,25 +255,25 @@ Partial Public Class frmTransact
                         ElseIf .VALTYPE = "I" Then
 
                             ' Lookup rules run only for the field that triggered this call.
-                            If mv_arrObjFields(pv_int).FieldName = mv_arrObjFldVals(idx).FLDNAME Then
+                            If mv_arrObjFields(pv_intFldIdx).FieldName = mv_arrObjFldVals(idx).FLDNAME Then
 
                                 Select Case .OPERATOR
                                     Case "FX"
 
-                                        mv_strTemp = .VALEXP
-                                        mv_strTemp2 = BuildFUNCPARA(.VALEXP2)
+                                        v_strTemp = .VALEXP
+                                        v_strTemp2 = BuildFUNCPARA(.VALEXP2)
 
-                                        Dim mv_iValue As Integer = 0
+                                        Dim v_iValue As Integer = 0
                                         ' The function result is converted to Integer, so a
                                         ' non-numeric result throws here.
-                                        mv_iValue = GetDBFunction(mv_strTemp, mv_strTemp2).ToString
-                                        If mv_iValue <> 0 Then
-                                            ' On the first non-zero result, pv_int is overwritten
+                                        v_iValue = GetDBFunction(v_strTemp, v_strTemp2)
+                                        If v_iValue <> 0 Then
+                                            ' On the first non-zero result, pv_intFldIdx is overwritten
                                             ' with the index of the rule in mv_arrObjFldVals, not
                                             ' a field index, and the loop stops. Zero means no
                                             ' rule produced a value.
-                                            pv_int = idx
-                                            Return mv_iValue
+                                            pv_intFldIdx = idx
+                                            Return v_iValue
                                         End If
                                 End Select
 
@@ -291,35 +291,35 @@ Partial Public Class frmTransact
 
     Private Sub FormatNumericTextbox(ByVal pv_ctrl As TextBox)
 
-        Dim mv_strDec As String
-        Dim mv_fmtvar As String
-        Dim mv_tbIdx As Integer
+        Dim v_strDec As String
+        Dim v_fmtvar As String
+        Dim v_tbIdx As Integer
 
         Try
             ' The textbox Tag holds the index of its field in mv_arrObjFields.
-            mv_tbIdx = CType(pv_ctrl.Tag, Integer)
-            mv_fmtvar = mv_arrObjFields(mv_tbIdx).FieldFormat
-            If (mv_fmtvar.Length > 0) Then
+            v_tbIdx = CType(pv_ctrl.Tag, Integer)
+            v_fmtvar = mv_arrObjFields(v_tbIdx).FieldFormat
+            If (v_fmtvar.Length > 0) Then
                 ' The decimal count is the number of characters after the first "." in
                 ' FieldFormat. For example, "#,##0.00" gives 2. A format with no "." or an empty
                 ' format gives 0.
-                If (mv_fmtvar.IndexOf(".") <> -1) Then
-                    mv_strDec = Mid(mv_fmtvar, mv_fmtvar.IndexOf(".") + 2).Length
+                If (v_fmtvar.IndexOf(".") <> -1) Then
+                    v_strDec = Mid(v_fmtvar, v_fmtvar.IndexOf(".") + 2).Length
                 Else
-                    mv_strDec = 0
+                    v_strDec = 0
                 End If
             Else
-                mv_strDec = 0
+                v_strDec = 0
             End If
 
             If (IsNumeric(pv_ctrl.Text)) Then
                 ' When the value formatted to the field's decimals equals FRound(value, 0), the
                 ' FRound result is formatted instead. Otherwise the text is formatted as typed.
                 ' Non-numeric text is left unchanged.
-                If CDbl(FormatNumber(pv_ctrl.Text, CInt(mv_strDec), , , )) = FRound(CDbl(pv_ctrl.Text), 0) Then
-                    pv_ctrl.Text = FormatNumber(FRound(CDbl(pv_ctrl.Text), 0), CInt(mv_strDec), , , )
+                If CDbl(FormatNumber(pv_ctrl.Text, CInt(v_strDec), , , )) = FRound(CDbl(pv_ctrl.Text), 0) Then
+                    pv_ctrl.Text = FormatNumber(FRound(CDbl(pv_ctrl.Text), 0), CInt(v_strDec), , , )
                 Else
-                    pv_ctrl.Text = FormatNumber(pv_ctrl.Text, CInt(mv_strDec), , , )
+                    pv_ctrl.Text = FormatNumber(pv_ctrl.Text, CInt(v_strDec), , , )
                 End If
             End If
         Catch ex As Exception
@@ -380,6 +380,4 @@ Partial Public Class frmTransact
 
 #End Region
 
-#Region "Windows Form Designer generated code "
-#End Region
 End Class

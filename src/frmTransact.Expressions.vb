@@ -26,47 +26,46 @@ Partial Public Class frmTransact
     ''' </summary>
     Private Function BuildAMTEXP(ByVal pv_xmlDocument As Xml.XmlDocument, ByVal strAMTEXP As String) As String
 
-        Const CONTROL_PREFIX As String = "mskData"
         Dim objControl As Control
         Dim strControlValue As String
         Dim strResult As String
         Dim lngId As Long
 
         Try
-            Dim strOperand As String
-            Dim strOperator As String
-            Dim strOperand2 As String
+            Dim strVatAmt As String
+            Dim strExpression As String
+            Dim strFeeAmt As String
             Dim strVar As String
 
             ' Without a root element the fee and VAT amounts fall back to 0.
             If pv_xmlDocument.DocumentElement IsNot Nothing Then
-                strOperand2 = pv_xmlDocument.DocumentElement.Attributes("FEEAMT").Value.ToString
+                strFeeAmt = pv_xmlDocument.DocumentElement.Attributes("FEEAMT").Value
             Else
-                strOperand2 = 0
+                strFeeAmt = 0
             End If
 
             If pv_xmlDocument.DocumentElement IsNot Nothing Then
-                strOperand = pv_xmlDocument.DocumentElement.Attributes("VATAMT").Value.ToString
+                strVatAmt = pv_xmlDocument.DocumentElement.Attributes("VATAMT").Value
             Else
-                strOperand = 0
+                strVatAmt = 0
             End If
 
             ' Amounts that are not numeric become 0, so the built expression stays arithmetic.
-            If Not IsNumeric(strOperand2) Then
-                strOperand2 = 0
+            If Not IsNumeric(strFeeAmt) Then
+                strFeeAmt = 0
             End If
 
-            If Not IsNumeric(strOperand) Then
-                strOperand = 0
+            If Not IsNumeric(strVatAmt) Then
+                strVatAmt = 0
             End If
 
-            strOperator = Nothing
+            strExpression = Nothing
             lngId = 1
 
             ' An expression starting with "@" is taken literally without the "@", so "@100" gives
             ' "100".
             If Mid(strAMTEXP, 1, 1) = "@" Then
-                strOperator = Mid(strAMTEXP, 2)
+                strExpression = Mid(strAMTEXP, 2)
             Else
                 ' Tokens are two characters long and read from position 1. With an odd length, the
                 ' last single character is ignored.
@@ -77,33 +76,33 @@ Partial Public Class frmTransact
 
                         'Fee amount
                         Case Is = "FF"
-                            strOperator = strOperator & strOperand2
+                            strExpression = strExpression & strFeeAmt
 
                             'VAT amount
                         Case Is = "VV"
-                            strOperator = strOperator & strOperand
+                            strExpression = strExpression & strVatAmt
 
                             'Operators
                         Case Is = "++", "--", "**", "//"
                             ' A doubled symbol stands for one operator or bracket, so "++" adds
                             ' "+".
-                            strOperator = strOperator & Mid(strVar, 1, 1)
+                            strExpression = strExpression & Mid(strVar, 1, 1)
 
                             'Brackets
                         Case Is = "((", "))"
-                            strOperator = strOperator & Mid(strVar, 1, 1)
+                            strExpression = strExpression & Mid(strVar, 1, 1)
 
                             '@1 = 1
                         Case Is = "@1"
-                            strOperator = strOperator & "1"
+                            strExpression = strExpression & "1"
 
                             'MD is taken as M
                         Case Is = "MD"
-                            strOperator = strOperator & "M"
+                            strExpression = strExpression & "M"
 
                             'BD is taken as current business date
                         Case Is = "BD"
-                            strOperator = strOperator & BusDate
+                            strExpression = strExpression & BusDate
 
                             'Values of the entered fields
                         Case Else
@@ -113,7 +112,7 @@ Partial Public Class frmTransact
                                 ' The first control whose name contains the prefix plus the code
                                 ' is used. A code can therefore match a longer field name, and
                                 ' control order decides which one wins.
-                                If InStr(objControl.Name, (CONTROL_PREFIX & strVar)) > 0 Then
+                                If InStr(objControl.Name, (PREFIXED_MSKDATA & strVar)) > 0 Then
 
                                     If (TypeOf objControl Is ComboBoxEx) Then
                                         'Take the value from the dropdown list
@@ -132,13 +131,13 @@ Partial Public Class frmTransact
 
                                 End If
                             Next
-                            strOperator = strOperator & strControlValue
+                            strExpression = strExpression & strControlValue
                     End Select
                     lngId = lngId + 2
                 Loop
             End If
 
-            strResult = strOperator
+            strResult = strExpression
 
         Catch ex As Exception
             ' The error is written to the event log and then passed on to the caller.
@@ -210,9 +209,9 @@ Partial Public Class frmTransact
                                             ' If an item is chosen but its value is empty, the
                                             ' item whose text exactly matches the display is
                                             ' selected again. The value then comes from the list.
-                                            Dim strSelectedValue = TryCast(objControl, ComboBoxEx).Text
+                                            Dim strDisplayText = TryCast(objControl, ComboBoxEx).Text
                                             If (TryCast(objControl, ComboBoxEx).SelectedValue = "") Then
-                                                TryCast(objControl, ComboBoxEx).SelectedIndex = TryCast(objControl, ComboBoxEx).FindStringExact(strSelectedValue)
+                                                TryCast(objControl, ComboBoxEx).SelectedIndex = TryCast(objControl, ComboBoxEx).FindStringExact(strDisplayText)
                                             End If
                                             strControlValue = TryCast(objControl, ComboBoxEx).SelectedValue
                                         End If
@@ -291,9 +290,9 @@ Partial Public Class frmTransact
                                 If TypeOf objControl Is ComboBoxEx Then
                                     ' Same re-selection as in BuildFUNCPARA, so the value comes
                                     ' from the list item matching the displayed text.
-                                    Dim strSelectedValue = TryCast(objControl, ComboBoxEx).Text
+                                    Dim strDisplayText = TryCast(objControl, ComboBoxEx).Text
                                     If (TryCast(objControl, ComboBoxEx).SelectedValue = "") Then
-                                        TryCast(objControl, ComboBoxEx).SelectedIndex = TryCast(objControl, ComboBoxEx).FindStringExact(strSelectedValue)
+                                        TryCast(objControl, ComboBoxEx).SelectedIndex = TryCast(objControl, ComboBoxEx).FindStringExact(strDisplayText)
                                     End If
                                     strControlValue = TryCast(objControl, ComboBoxEx).SelectedValue
                                 Else

@@ -72,7 +72,7 @@ Partial Public Class frmTransact
         For i = 0 To nodeList.Count - 1
             For j = 0 To nodeList.Item(i).ChildNodes.Count - 1
                 Dim childNode As XmlNode = nodeList.Item(i).ChildNodes(j)
-                strValue = childNode.InnerText.ToString()
+                strValue = childNode.InnerText
                 ' Every returned child node must carry a fldname attribute, or this line throws.
                 strFieldName = CType(childNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                 Select Case Trim(strFieldName)

@@ -62,7 +62,7 @@ Partial Public Class frmTransact
                 For rowIdx = 0 To oNodes.Count - 1
                     For colIdx = 0 To oNodes.Item(rowIdx).ChildNodes.Count - 1
                         Dim oNode As XmlNode = oNodes.Item(rowIdx).ChildNodes.Item(colIdx)
-                        Dim v_strValue As String = oNode.InnerText.ToString
+                        Dim v_strValue As String = oNode.InnerText
                         Dim v_strFldName As String = oNode.Attributes.GetNamedItem("fldname").Value
                         Select Case Trim(v_strFldName)
                             Case "TXDESC"
@@ -121,11 +121,11 @@ Partial Public Class frmTransact
                 Dim v_strFieldName As String
                 Dim v_strDefName As String
                 Dim v_strCaption As String
-                Dim v_strDisplayOrder As Integer
+                Dim v_intDisplayOrder As Integer
                 Dim v_strFldType As String
                 Dim v_strInputMask As String
                 Dim v_strFieldFormat As String
-                Dim v_strFieldLength As Integer
+                Dim v_intFieldLength As Integer
                 Dim v_strLookupList As String
                 Dim v_strLookupCheck As String
                 Dim v_blnVisible As Boolean
@@ -153,7 +153,7 @@ Partial Public Class frmTransact
                 Dim v_strFldRound As String
                 For colIdx = 0 To oNodes.Item(rowIdx).ChildNodes.Count - 1
                     Dim oNode As XmlNode = oNodes.Item(rowIdx).ChildNodes.Item(colIdx)
-                    Dim v_strValue As String = oNode.InnerText.ToString
+                    Dim v_strValue As String = oNode.InnerText
                     Dim v_strFldName As String = oNode.Attributes.GetNamedItem("fldname").Value
                     Select Case Trim(v_strFldName)
                         Case "FLDNAME"
@@ -169,7 +169,7 @@ Partial Public Class frmTransact
                                 v_strCaption = Trim(v_strValue)
                             End If
                         Case "ODRNUM"
-                            v_strDisplayOrder = CInt(Trim(v_strValue))
+                            v_intDisplayOrder = CInt(Trim(v_strValue))
                         Case "FLDTYPE"
                             v_strFldType = Trim(v_strValue)
                         Case "FLDMASK"
@@ -177,7 +177,7 @@ Partial Public Class frmTransact
                         Case "FLDFORMAT"
                             v_strFieldFormat = Trim(v_strValue)
                         Case "FLDLEN"
-                            v_strFieldLength = CInt(Trim(v_strValue))
+                            v_intFieldLength = CInt(Trim(v_strValue))
                         Case "LLIST"
                             v_strLookupList = Trim(v_strValue)
                             ' Tokens in the lookup list are replaced once, at load, with the
@@ -251,11 +251,11 @@ Partial Public Class frmTransact
                     .FieldName = v_strFieldName
                     .ColumnName = v_strDefName
                     .Caption = v_strCaption
-                    .DisplayOrder = v_strDisplayOrder
+                    .DisplayOrder = v_intDisplayOrder
                     .FieldType = v_strFldType
                     .InputMask = v_strInputMask
                     .FieldFormat = v_strFieldFormat
-                    .FieldLength = v_strFieldLength
+                    .FieldLength = v_intFieldLength
                     .LookupList = v_strLookupList
                     .LookupCheck = v_strLookupCheck
                     .LookupName = v_strLookupName
@@ -287,7 +287,7 @@ Partial Public Class frmTransact
                         For v_nloopDeflIDX = 0 To v_oNodesDefl.Count - 1
                             For v_nloopDeflFld = 0 To v_oNodesDefl.Item(v_nloopDeflIDX).ChildNodes.Count - 1
                                 Dim oNode As XmlNode = v_oNodesDefl.Item(v_nloopDeflIDX).ChildNodes.Item(v_nloopDeflFld)
-                                Dim v_strValue As String = oNode.InnerText.ToString
+                                Dim v_strValue As String = oNode.InnerText
                                 Dim v_strFldName As String = oNode.Attributes.GetNamedItem("fldname").Value
                                 Select Case Trim(v_strFldName)
                                     Case "DEFNAME"
@@ -371,7 +371,7 @@ Partial Public Class frmTransact
                 Dim v_strTagValue As String
                 For colIdx = 0 To oNodes.Item(rowIdx).ChildNodes.Count - 1
                     Dim oNode As XmlNode = oNodes.Item(rowIdx).ChildNodes.Item(colIdx)
-                    Dim v_strValue1 As String = oNode.InnerText.ToString
+                    Dim v_strValue1 As String = oNode.InnerText
                     Dim v_strFldName As String = oNode.Attributes.GetNamedItem("fldname").Value
                     Select Case Trim(v_strFldName)
                         Case "FLDNAME"

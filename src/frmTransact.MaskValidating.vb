@@ -15,19 +15,19 @@ Partial Public Class frmTransact
             Dim strTemp As String
 
             Dim strBuf As String
-            Dim strFields, strVals As String
+            Dim strFields, strSearchSQL As String
 
             Dim strKeyField, strSeccode As String
             Dim strValueField1, strValue As String
-            Dim strValueField2, strDesc As String
+            Dim strDataType, strDesc As String
             Dim strKeyName As String
             Dim strColumnName As String
             Dim k As Integer
             Dim xmlNodeList As Xml.XmlNodeList
-            Dim strAmt As String
+            Dim strDisplay As String
 
             Dim ctlLabel As Control
-            Dim lng As Integer
+            Dim lngResult As Integer
             Dim iArrayIndex As Integer
             Dim strMessage As String
             Dim strLookUpList As String
@@ -58,8 +58,8 @@ Partial Public Class frmTransact
                     End If
 
                     If Len(strTemp) > 0 Then
-                        strValueField2 = Trim(mv_arrObjFields(intFieldCtlIndex).DataType)
-                        Select Case strValueField2
+                        strDataType = Trim(mv_arrObjFields(intFieldCtlIndex).DataType)
+                        Select Case strDataType
                             Case "N"
                                 If Not IsNumeric(strTemp) Then
                                     MessageBox.Show(mv_ResourceManager.GetString("ERR_NUMERIC_VALUE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -126,7 +126,7 @@ Partial Public Class frmTransact
 
                     End If
                     If Len(mv_arrObjFields(intFieldCtlIndex).SearchCode) > 0 Then
-                        If Not (Not mv_arrObjFields(intFieldCtlIndex).Mandatory And CType(Me.pnTransDetail.Controls(Me.mv_arrObjFields(intFieldCtlIndex).ControlIndex), Control).Text.Trim.Length = 0) Then
+                        If Not (Not mv_arrObjFields(intFieldCtlIndex).Mandatory And Me.pnTransDetail.Controls(Me.mv_arrObjFields(intFieldCtlIndex).ControlIndex).Text.Trim.Length = 0) Then
                             strSeccode = mv_arrObjFields(intFieldCtlIndex).SearchCode
                             If Len(strTemp) > 0 Then
                                 strCODE = Replace(strTemp, ".", "").ToUpper
@@ -150,18 +150,18 @@ Partial Public Class frmTransact
                                                 Case "KEYNAME"
                                                     strKeyName = Trim(strValue)
                                                 Case "SEARCHCMDSQL"
-                                                    strVals = Trim(strValue)
+                                                    strSearchSQL = Trim(strValue)
                                             End Select
                                         End With
                                     Next k
                                 Next iArrayIndex
-                                strBuf = "SELECT *  FROM  (" & strVals & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
+                                strBuf = "SELECT *  FROM  (" & strSearchSQL & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
                                 strBuf = strBuf.Replace("<$BRID>", Me.BranchId)
                                 strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                 strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
                                 strBuf = strBuf.Replace("<$TELLERID>", Me.TellerId)
-                                strBuf = strBuf.Replace("<$TLTXCD>", Replace(CType(Me.mskTransCode, FlexMaskEditBox).Text.Trim(), "'", "''"))
+                                strBuf = strBuf.Replace("<$TLTXCD>", Replace(Me.mskTransCode.Text.Trim(), "'", "''"))
                                 strBuf = strBuf.Replace("<$AFACCTNO>", "")
                                 strBuf = strBuf.Replace("<$CUSTID>", "")
 
@@ -177,7 +177,7 @@ Partial Public Class frmTransact
                                 strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                 strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
-                                strBuf = strBuf.Replace("<$TLTXCD>", Replace(CType(Me.mskTransCode, FlexMaskEditBox).Text.Trim(), "'", "''"))
+                                strBuf = strBuf.Replace("<$TLTXCD>", Replace(Me.mskTransCode.Text.Trim(), "'", "''"))
                                 strBuf = strBuf.Replace("<$AFACCTNO>", "")
                                 strBuf = strBuf.Replace("<$CUSTID>", "")
                                 strBuf = strBuf.Replace("<@KEYVALUE>", "")
@@ -198,13 +198,13 @@ Partial Public Class frmTransact
                                             End With
                                         Next l
                                     Next intI
-                                    strBuf = "SELECT " & strValueField1 & " FROM  (" & strVals & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
+                                    strBuf = "SELECT " & strValueField1 & " FROM  (" & strSearchSQL & ") WHERE REPLACE(" & strKeyName & ",'.','')='" & Replace(strCODE, "'", "''") & "'"
                                     strBuf = strBuf.Replace("<$BRID>", Me.BranchId)
                                     strBuf = strBuf.Replace("<$HO_BRID>", "0001")
 
                                     strBuf = strBuf.Replace("<$BUSDATE>", Me.BusDate)
                                     strBuf = strBuf.Replace("<$TELLERID>", Me.TellerId)
-                                    strBuf = strBuf.Replace("<$TLTXCD>", Replace(CType(Me.mskTransCode, FlexMaskEditBox).Text.Trim(), "'", "''"))
+                                    strBuf = strBuf.Replace("<$TLTXCD>", Replace(Me.mskTransCode.Text.Trim(), "'", "''"))
                                     strBuf = strBuf.Replace("<$AFACCTNO>", "")
                                     strBuf = strBuf.Replace("<$CUSTID>", "")
                                     strBuf = strBuf.Replace("<@KEYVALUE>", "")
@@ -244,14 +244,14 @@ Partial Public Class frmTransact
 
                         End If
                     ElseIf mv_arrObjFields(intFieldCtlIndex).LookUp = "Y" Then
-                        If Not (Not mv_arrObjFields(intFieldCtlIndex).Mandatory And CType(Me.pnTransDetail.Controls(Me.mv_arrObjFields(intFieldCtlIndex).ControlIndex), Control).Text.Trim.Length = 0) Then
+                        If Not (Not mv_arrObjFields(intFieldCtlIndex).Mandatory And Me.pnTransDetail.Controls(Me.mv_arrObjFields(intFieldCtlIndex).ControlIndex).Text.Trim.Length = 0) Then
                             strLookUpList = mv_arrObjFields(intFieldCtlIndex).LookupList
                             strLookUpList = strLookUpList.Replace("<$BRID>", Me.BranchId)
                             strLookUpList = strLookUpList.Replace("<$HO_BRID>", "0001")
 
                             strLookUpList = strLookUpList.Replace("<$BUSDATE>", Me.BusDate)
                             strLookUpList = strLookUpList.Replace("<$TELLERID>", Me.TellerId)
-                            strLookUpList = strLookUpList.Replace("<$TLTXCD>", Replace(CType(Me.mskTransCode, FlexMaskEditBox).Text.Trim(), "'", "''"))
+                            strLookUpList = strLookUpList.Replace("<$TLTXCD>", Replace(Me.mskTransCode.Text.Trim(), "'", "''"))
                             strLookUpList = strLookUpList.Replace("<$AFACCTNO>", "")
                             strLookUpList = strLookUpList.Replace("<$CUSTID>", "")
                             strLookUpList = strLookUpList.Replace("<@KEYVALUE>", "")
@@ -264,19 +264,19 @@ Partial Public Class frmTransact
                                 For l = 0 To (xmlNodeList.Item(intI).ChildNodes.Count - 1)
                                     With xmlNodeList.Item(intI).ChildNodes.Item(l)
                                         If CType(.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value = "VALUE" Then
-                                            strValue = Trim(.InnerText.ToString)
+                                            strValue = Trim(.InnerText)
                                             If strTemp = strValue Then
                                                 For p = 0 To (xmlNodeList.Item(intI).ChildNodes.Count - 1)
                                                     With xmlNodeList.Item(intI).ChildNodes.Item(p)
                                                         Select Case CType(.Attributes.GetNamedItem("fldname"), Xml.XmlAttribute).Value
                                                             Case "DISPLAY"
-                                                                strAmt = Trim(.InnerText.ToString)
+                                                                strDisplay = Trim(.InnerText)
                                                         End Select
                                                     End With
                                                 Next p
                                                 ctlLabel = Me.pnTransDetail.Controls(mv_arrObjFields(intFieldCtlIndex).LabelIndex)
                                                 ctlLabel.Top = sender.Top
-                                                ctlLabel.Text = strAmt
+                                                ctlLabel.Text = strDisplay
                                                 ctlLabel.Visible = True
                                                 BoolLookUp = True
                                                 Exit For
@@ -304,7 +304,7 @@ Partial Public Class frmTransact
                         If TypeOf (ctl) Is FlexMaskEditBox Then
                             With CType(ctl, FlexMaskEditBox)
                                 strFieldName = Mid(.Name, Len(PREFIXED_MSKDATA) + 1)
-                                If Trim(strKeyField) = Trim(strFieldName) AndAlso Len(CType(ctl, FlexMaskEditBox).Text) = 0 Then
+                                If Trim(strKeyField) = Trim(strFieldName) AndAlso Len(.Text) = 0 Then
                                     GetInventory(strFields, strKeyField, mv_arrObjFields(intFieldCtlIndex).InvName, mv_arrObjFields(intFieldCtlIndex).InvFormat)
                                     Exit For
                                 End If
@@ -319,11 +319,11 @@ Partial Public Class frmTransact
             Dim xmlDocExecfld As New Xml.XmlDocument
             'Loc du lieu truoc khi nhap
             '-lay danh sach fld can loc du lieu
-            lng = 0
+            lngResult = 0
             iArrayIndex = 0
             iArrayIndex = intFieldCtlIndex
-            lng = ExecFldval(xmlDocExecfld, iArrayIndex)
-            If lng = -1 Then
+            lngResult = ExecFldval(xmlDocExecfld, iArrayIndex)
+            If lngResult = -1 Then
                 If Not ShowValMsg(mv_arrObjFldVals(iArrayIndex), UserLanguage) Then
                     CType(sender, Control).Focus()
                     e.Cancel = True

@@ -25,14 +25,14 @@ Partial Public Class frmTransact
             xmlMainNode = pv_xmlDocument.CreateElement(XmlNodeType.Element, "postmap", "")
             For Each grdRw As Xceed.Grid.DataRow In grdAccountEntry.DataRows
                 ' SUBTXNO is an Integer column, so the value is widened to Double here.
-                dblSUBTXNO = CType(CType(grdRw, CellRow).Cells("SUBTXNO").Value, Double)
-                varCCYCD = CType(CType(grdRw, CellRow).Cells("CCYCD").Value, String)
-                varDORC = CType(CType(grdRw, CellRow).Cells("DORC").Value, String)
-                varACCTNO = CType(CType(grdRw, CellRow).Cells("ACCTNO").Value, String)
+                dblSUBTXNO = CType(grdRw.Cells("SUBTXNO").Value, Double)
+                varCCYCD = CType(grdRw.Cells("CCYCD").Value, String)
+                varDORC = CType(grdRw.Cells("DORC").Value, String)
+                varACCTNO = CType(grdRw.Cells("ACCTNO").Value, String)
                 ' RetrievePostmap stores AMOUNT as text already formatted with "#,##0". This
                 ' converts that text back to a Double, and the conversion follows the current
                 ' culture's number settings.
-                dblAMOUNT = CType(CType(grdRw, CellRow).Cells("AMOUNT").Value, Double)
+                dblAMOUNT = CType(grdRw.Cells("AMOUNT").Value, Double)
                 'Append User Nodes
                 varXMLSubnode = pv_xmlDocument.CreateNode(XmlNodeType.Element, "entry", "")
                 Dim varSUBTXNO As XmlAttribute = pv_xmlDocument.CreateAttribute("subtxno")
@@ -126,33 +126,33 @@ Partial Public Class frmTransact
     ''' </summary>
     Private Function CreateVATVoucher(ByRef pv_xmlDocument As XmlDocument)
         If tabVATVoucher.Controls.Count > 0 Then
-            Dim grdAccountEntry As GridEx = tabVATVoucher.Controls.Item(0)
+            Dim grdVATVoucher As GridEx = tabVATVoucher.Controls.Item(0)
             Dim varXMLSubnode As XmlNode
             Dim xmlMainNode As XmlElement
             Dim varVOUCHERNO, varVOUCHERTYPE, varSERIENO, varCUSTID, varCUSTNAME, varADDRESS, varCONTENTS, varDESCRIPTION, varTAXCODE, varVOUCHERDATE As String
             Dim dblQTTY, dblPRICE, dblVATRATE As Double
             xmlMainNode = pv_xmlDocument.CreateElement(XmlNodeType.Element, "vatvoucher", "")
-            For Each grdRw As Xceed.Grid.DataRow In grdAccountEntry.DataRows
-                varVOUCHERNO = CType(CType(grdRw, CellRow).Cells("VOUCHERNO").Value, String)
-                varVOUCHERTYPE = CType(CType(grdRw, CellRow).Cells("VOUCHERTYPE").Value, String)
-                varSERIENO = CType(CType(grdRw, CellRow).Cells("SERIENO").Value, String)
+            For Each grdRw As Xceed.Grid.DataRow In grdVATVoucher.DataRows
+                varVOUCHERNO = CType(grdRw.Cells("VOUCHERNO").Value, String)
+                varVOUCHERTYPE = CType(grdRw.Cells("VOUCHERTYPE").Value, String)
+                varSERIENO = CType(grdRw.Cells("SERIENO").Value, String)
                 ' In this custom format "/" is the culture's date separator. Day and month are
                 ' padded to two digits, with the day first.
-                varVOUCHERDATE = Format(CType(grdRw, CellRow).Cells("VOUCHERDATE").Value, "dd/MM/yyyy")
-                varCUSTID = CType(CType(grdRw, CellRow).Cells("CUSTID").Value, String)
-                varTAXCODE = CType(CType(grdRw, CellRow).Cells("TAXCODE").Value, String)
-                varCUSTNAME = CType(CType(grdRw, CellRow).Cells("CUSTNAME").Value, String)
-                varADDRESS = CType(CType(grdRw, CellRow).Cells("ADDRESS").Value, String)
-                varCONTENTS = CType(CType(grdRw, CellRow).Cells("CONTENTS").Value, String)
-                varDESCRIPTION = CType(CType(grdRw, CellRow).Cells("DESCRIPTION").Value, String)
-                dblQTTY = CType(CType(grdRw, CellRow).Cells("QTTY").Value, Double)
-                dblPRICE = CType(CType(grdRw, CellRow).Cells("PRICE").Value, Double)
-                dblVATRATE = CType(CType(grdRw, CellRow).Cells("VATRATE").Value, Double)
+                varVOUCHERDATE = Format(grdRw.Cells("VOUCHERDATE").Value, "dd/MM/yyyy")
+                varCUSTID = CType(grdRw.Cells("CUSTID").Value, String)
+                varTAXCODE = CType(grdRw.Cells("TAXCODE").Value, String)
+                varCUSTNAME = CType(grdRw.Cells("CUSTNAME").Value, String)
+                varADDRESS = CType(grdRw.Cells("ADDRESS").Value, String)
+                varCONTENTS = CType(grdRw.Cells("CONTENTS").Value, String)
+                varDESCRIPTION = CType(grdRw.Cells("DESCRIPTION").Value, String)
+                dblQTTY = CType(grdRw.Cells("QTTY").Value, Double)
+                dblPRICE = CType(grdRw.Cells("PRICE").Value, Double)
+                dblVATRATE = CType(grdRw.Cells("VATRATE").Value, Double)
                 'Append User Nodes
                 varXMLSubnode = pv_xmlDocument.CreateNode(XmlNodeType.Element, "entry", "")
-                Dim varACCTNO As XmlAttribute = pv_xmlDocument.CreateAttribute("voucherno")
-                varACCTNO.Value = varVOUCHERNO
-                varXMLSubnode.Attributes.Append(varACCTNO)
+                Dim varVOUCHERNO1 As XmlAttribute = pv_xmlDocument.CreateAttribute("voucherno")
+                varVOUCHERNO1.Value = varVOUCHERNO
+                varXMLSubnode.Attributes.Append(varVOUCHERNO1)
                 Dim varVOUCHERTYPE1 As XmlAttribute = pv_xmlDocument.CreateAttribute("vouchertype")
                 varVOUCHERTYPE1.Value = varVOUCHERTYPE
                 varXMLSubnode.Attributes.Append(varVOUCHERTYPE1)
@@ -227,7 +227,7 @@ Partial Public Class frmTransact
 
                     Dim rowHDRRow As New ColumnManagerRow()
 
-                    rowHDRRow.BackColor = System.Drawing.Color.FromArgb(CType(64, Byte), CType(216, Byte), CType(84, Byte), CType(2, Byte))
+                    rowHDRRow.BackColor = System.Drawing.Color.FromArgb(64, 216, 84, 2)
                     rowHDRRow.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
 
                     grdAccountEntry.FixedHeaderRows.Add(rowHDRRow)
@@ -250,13 +250,13 @@ Partial Public Class frmTransact
                     grdAccountEntry.Columns("AMOUNT").Title = mv_ResourceManager.GetString("AMOUNT_EN")
                     grdAccountEntry.Columns("DRAMT").Title = mv_ResourceManager.GetString("DRAMT_EN")
                     grdAccountEntry.Columns("CRAMT").Title = mv_ResourceManager.GetString("CRAMT_EN")
-                    grdAccountEntry.Columns("SUBTXNO").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("CCYCD").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("DORC").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("ACCTNO").HorizontalAlignment = CType(0, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("AMOUNT").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("DRAMT").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
-                    grdAccountEntry.Columns("CRAMT").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
+                    grdAccountEntry.Columns("SUBTXNO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
+                    grdAccountEntry.Columns("CCYCD").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
+                    grdAccountEntry.Columns("DORC").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
+                    grdAccountEntry.Columns("ACCTNO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Left
+                    grdAccountEntry.Columns("AMOUNT").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+                    grdAccountEntry.Columns("DRAMT").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
+                    grdAccountEntry.Columns("CRAMT").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
 
                     ' BeginInit and EndInit bracket the row additions so that the grid applies
                     ' them as one batch.
@@ -269,27 +269,27 @@ Partial Public Class frmTransact
                         If mv_arrObjAccounts(rowIdx) IsNot Nothing Then
 
                             grdDataRow = grdAccountEntry.DataRows.AddNew
-                            CType(grdDataRow, Xceed.Grid.CellRow).Cells("SUBTXNO").Value = mv_arrObjAccounts(rowIdx).SUBTXNO
-                            CType(grdDataRow, Xceed.Grid.CellRow).Cells("CCYCD").Value = mv_arrObjAccounts(rowIdx).CCYCD
-                            CType(grdDataRow, Xceed.Grid.CellRow).Cells("DORC").Value = mv_arrObjAccounts(rowIdx).DORC
-                            CType(grdDataRow, Xceed.Grid.CellRow).Cells("ACCTNO").Value = mv_arrObjAccounts(rowIdx).ACCTNO
+                            grdDataRow.Cells("SUBTXNO").Value = mv_arrObjAccounts(rowIdx).SUBTXNO
+                            grdDataRow.Cells("CCYCD").Value = mv_arrObjAccounts(rowIdx).CCYCD
+                            grdDataRow.Cells("DORC").Value = mv_arrObjAccounts(rowIdx).DORC
+                            grdDataRow.Cells("ACCTNO").Value = mv_arrObjAccounts(rowIdx).ACCTNO
                             ' The "#,##0" format rounds to whole units and adds group separators,
                             ' so 1234567.4 is shown as "1,234,567". The separator character comes
                             ' from the current culture.
-                            CType(grdDataRow, Xceed.Grid.CellRow).Cells("AMOUNT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
+                            grdDataRow.Cells("AMOUNT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
 
                             ' Only "D", after trimming, counts as a debit. Any other value,
                             ' including blank, puts the amount in the credit column. DORC must not
                             ' be Nothing, because Trim is called on it.
                             If (mv_arrObjAccounts(rowIdx).DORC.Trim() = "D") Then
-                                CType(grdDataRow, Xceed.Grid.CellRow).Cells("DRAMT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
-                                CType(grdDataRow, Xceed.Grid.CellRow).Cells("CRAMT").Value = "0"
+                                grdDataRow.Cells("DRAMT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
+                                grdDataRow.Cells("CRAMT").Value = "0"
                             Else
-                                CType(grdDataRow, Xceed.Grid.CellRow).Cells("DRAMT").Value = "0"
-                                CType(grdDataRow, Xceed.Grid.CellRow).Cells("CRAMT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
+                                grdDataRow.Cells("DRAMT").Value = "0"
+                                grdDataRow.Cells("CRAMT").Value = Format(mv_arrObjAccounts(rowIdx).AMOUNT, "#,##0")
                             End If
                             ' EndEdit commits the new row's cell values to the grid.
-                            CType(grdDataRow, Xceed.Grid.CellRow).EndEdit()
+                            grdDataRow.EndEdit()
                         End If
                     Next
 
@@ -373,7 +373,7 @@ Partial Public Class frmTransact
 
                     Dim rowHdrScr1 As New ColumnManagerRow()
                     Dim I As Integer
-                    rowHdrScr1.BackColor = System.Drawing.Color.FromArgb(CType(64, Byte), CType(216, Byte), CType(84, Byte), CType(2, Byte))
+                    rowHdrScr1.BackColor = System.Drawing.Color.FromArgb(64, 216, 84, 2)
 
                     rowHdrScr1.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold)
 
@@ -426,48 +426,48 @@ Partial Public Class frmTransact
                         .Columns(I).Title = mv_ResourceManager.GetString("frmPostmap." & .Columns(I).FieldName)
                     Next
 
-                    grdData.Columns("VOUCHERNO").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("VOUCHERNO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("VOUCHERNO").Width = 70
 
-                    grdData.Columns("VOUCHERTYPE").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("VOUCHERTYPE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("VOUCHERTYPE").Width = 60
 
-                    grdData.Columns("SERIENO").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("SERIENO").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("SERIENO").Width = 100
 
-                    grdData.Columns("VOUCHERDATE").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("VOUCHERDATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("VOUCHERDATE").Width = 100
 
-                    grdData.Columns("CUSTID").HorizontalAlignment = CType(0, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("CUSTID").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Left
                     grdData.Columns("CUSTID").Width = 70
                     grdData.Columns("CUSTID").FormatSpecifier = "####.######"
 
 
-                    grdData.Columns("TAXCODE").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("TAXCODE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("TAXCODE").Width = 100
 
-                    grdData.Columns("CUSTNAME").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("CUSTNAME").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("CUSTNAME").Width = 100
 
-                    grdData.Columns("ADDRESS").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("ADDRESS").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("ADDRESS").Width = 100
 
-                    grdData.Columns("CONTENTS").HorizontalAlignment = CType(1, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("CONTENTS").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Center
                     grdData.Columns("CONTENTS").Width = 100
 
-                    grdData.Columns("QTTY").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("QTTY").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
                     grdData.Columns("QTTY").Width = 100
                     grdData.Columns("QTTY").FormatSpecifier = "#,##0"
 
-                    grdData.Columns("PRICE").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("PRICE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
                     grdData.Columns("PRICE").Width = 100
                     grdData.Columns("PRICE").FormatSpecifier = "#,##0.00"
 
-                    grdData.Columns("VATRATE").HorizontalAlignment = CType(2, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("VATRATE").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Right
                     grdData.Columns("VATRATE").Width = 100
                     grdData.Columns("VATRATE").FormatSpecifier = "#,##0.00"
 
-                    grdData.Columns("DESCRIPTION").HorizontalAlignment = CType(0, Xceed.Grid.HorizontalAlignment)
+                    grdData.Columns("DESCRIPTION").HorizontalAlignment = Xceed.Grid.HorizontalAlignment.Left
                     grdData.Columns("DESCRIPTION").Width = LBLCAPTION_WIDTH
 
                     ' Unlike the account grid, this grid is added to the tab before any rows are
@@ -483,20 +483,20 @@ Partial Public Class frmTransact
                             For cntRows = 0 To cntTotalRows - 1
                                 If mv_arrObjVAT(cntRows) IsNot Nothing Then
                                     grdDataRow = grdData.DataRows.AddNew
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("VOUCHERNO").Value = mv_arrObjVAT(cntRows).VOUCHERNO
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("VOUCHERTYPE").Value = mv_arrObjVAT(cntRows).VOUCHERTYPE
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("SERIENO").Value = mv_arrObjVAT(cntRows).SERIENO
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("VOUCHERDATE").Value = CommonLibrary.modCommond.DDMMYYYY_SystemDate(mv_arrObjVAT(cntRows).VOUCHERDATE)
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("CUSTID").Value = mv_arrObjVAT(cntRows).CUSTID
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("TAXCODE").Value = mv_arrObjVAT(cntRows).TAXCODE
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("CUSTNAME").Value = mv_arrObjVAT(cntRows).CUSTNAME
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("ADDRESS").Value = mv_arrObjVAT(cntRows).ADDRESS
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("CONTENTS").Value = mv_arrObjVAT(cntRows).CONTENTS
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("QTTY").Value = mv_arrObjVAT(cntRows).QTTY
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("PRICE").Value = mv_arrObjVAT(cntRows).PRICE
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("VATRATE").Value = mv_arrObjVAT(cntRows).VATRATE
-                                    CType(grdDataRow, Xceed.Grid.CellRow).Cells("DESCRIPTION").Value = mv_arrObjVAT(cntRows).DESCRIPTION
-                                    CType(grdDataRow, Xceed.Grid.CellRow).EndEdit()
+                                    grdDataRow.Cells("VOUCHERNO").Value = mv_arrObjVAT(cntRows).VOUCHERNO
+                                    grdDataRow.Cells("VOUCHERTYPE").Value = mv_arrObjVAT(cntRows).VOUCHERTYPE
+                                    grdDataRow.Cells("SERIENO").Value = mv_arrObjVAT(cntRows).SERIENO
+                                    grdDataRow.Cells("VOUCHERDATE").Value = CommonLibrary.modCommond.DDMMYYYY_SystemDate(mv_arrObjVAT(cntRows).VOUCHERDATE)
+                                    grdDataRow.Cells("CUSTID").Value = mv_arrObjVAT(cntRows).CUSTID
+                                    grdDataRow.Cells("TAXCODE").Value = mv_arrObjVAT(cntRows).TAXCODE
+                                    grdDataRow.Cells("CUSTNAME").Value = mv_arrObjVAT(cntRows).CUSTNAME
+                                    grdDataRow.Cells("ADDRESS").Value = mv_arrObjVAT(cntRows).ADDRESS
+                                    grdDataRow.Cells("CONTENTS").Value = mv_arrObjVAT(cntRows).CONTENTS
+                                    grdDataRow.Cells("QTTY").Value = mv_arrObjVAT(cntRows).QTTY
+                                    grdDataRow.Cells("PRICE").Value = mv_arrObjVAT(cntRows).PRICE
+                                    grdDataRow.Cells("VATRATE").Value = mv_arrObjVAT(cntRows).VATRATE
+                                    grdDataRow.Cells("DESCRIPTION").Value = mv_arrObjVAT(cntRows).DESCRIPTION
+                                    grdDataRow.EndEdit()
                                 End If
                             Next
 

@@ -45,7 +45,7 @@ Partial Public Class frmTransact
             For i = 0 To xmlDocNodList.Count - 1
                 For j = 0 To xmlDocNodList.Item(i).ChildNodes.Count - 1
                     xmlNode = xmlDocNodList.Item(i).ChildNodes.Item(j)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     ' Every child node must carry a fldname attribute; otherwise reading Value
                     ' throws.
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
@@ -70,7 +70,7 @@ Partial Public Class frmTransact
             ' It is modal, so this call returns only after the next transaction form is closed.
             frmNextTran.ShowDialog()
         Else
-            MessageBox.Show(mv_ResourceManager.GetString((CStr("frmTransact.CanNotShowNext"))), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(mv_ResourceManager.GetString("frmTransact.CanNotShowNext"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
 
@@ -101,7 +101,7 @@ Partial Public Class frmTransact
 
                 For i = 0 To xmlDocNodList.Item(0).ChildNodes.Count - 1
                     xmlNode = xmlDocNodList.Item(0).ChildNodes.Item(i)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                     Select Case Trim(strFldname)
                         Case "TXDATE" : strTxDate = Trim(strFldvalue)
@@ -155,7 +155,7 @@ Partial Public Class frmTransact
             Dim strFormulaDef As String
             Dim strTOWORD As String
             ' for accounting
-            Dim intDRlimit As Integer
+            Dim intAccountCount As Integer
             Dim strCurrentCulture As String
 
             'Drawing one voucher using Crystal Report
@@ -204,7 +204,7 @@ Partial Public Class frmTransact
             For i = 0 To xmlDocNodList.Count - 1
                 For j = 0 To xmlDocNodList.Item(i).ChildNodes.Count - 1
                     xmlNode = xmlDocNodList.Item(i).ChildNodes.Item(j)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                     Select Case Trim(strFldname)
                         Case "TLNAME" : strTLNAME = strFldvalue.Trim
@@ -225,7 +225,7 @@ Partial Public Class frmTransact
             For i = 0 To xmlDocNodList.Count - 1
                 For j = 0 To xmlDocNodList.Item(i).ChildNodes.Count - 1
                     xmlNode = xmlDocNodList.Item(i).ChildNodes.Item(j)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                     Select Case Trim(strFldname)
                         Case "OFFNAME" : strOFFNAME = strFldvalue.Trim
@@ -245,7 +245,7 @@ Partial Public Class frmTransact
             For i = 0 To xmlDocNodList.Count - 1
                 For j = 0 To xmlDocNodList.Item(i).ChildNodes.Count - 1
                     xmlNode = xmlDocNodList.Item(i).ChildNodes.Item(j)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                     Select Case Trim(strFldname)
                         Case "BRNAME" : strBRNAME = strFldvalue.Trim
@@ -310,9 +310,9 @@ Partial Public Class frmTransact
 
                 ' Set account for transaction
                 If Not mv_arrObjAccounts Is Nothing Then
-                    ' When there is no accounts array, intDRlimit stays 0 and both account loops
+                    ' When there is no accounts array, intAccountCount stays 0 and both account loops
                     ' below do nothing.
-                    intDRlimit = mv_arrObjAccounts.GetLength(0)
+                    intAccountCount = mv_arrObjAccounts.GetLength(0)
                 End If
                 Select Case tmpFormulaField.Name.ToUpper()
                     Case "P_TOWORD"
@@ -323,7 +323,7 @@ Partial Public Class frmTransact
                     Case "P_DRGLACCOUNT"
                         ' The first non-Nothing debit entry wins. If none exists, the formula
                         ' keeps the text from the template.
-                        For i = 0 To intDRlimit - 1
+                        For i = 0 To intAccountCount - 1
                             If Not Object.ReferenceEquals(mv_arrObjAccounts(i), Nothing) Then
                                 If mv_arrObjAccounts(i).DORC.Trim = "D" Then
                                     tmpFormulaField.Text = "'" & mv_arrObjAccounts(i).ACCTNO & "'"
@@ -333,7 +333,7 @@ Partial Public Class frmTransact
                         Next
                     Case "P_CRGLACCOUNT"
                         ' The first non-Nothing credit entry wins, as with the debit side.
-                        For i = 0 To intDRlimit - 1
+                        For i = 0 To intAccountCount - 1
                             If Not Object.ReferenceEquals(mv_arrObjAccounts(i), Nothing) Then
                                 If mv_arrObjAccounts(i).DORC.Trim = "C" Then
                                     tmpFormulaField.Text = "'" & mv_arrObjAccounts(i).ACCTNO & "'"
@@ -396,11 +396,11 @@ Partial Public Class frmTransact
             frmReportView = New frmReportView()
 
             ' keep the current directory and restore it after viewing
-            Dim currentEXEPath As String = Environment.CurrentDirectory
+            Dim strCurrentDirectory As String = Environment.CurrentDirectory
             frmReportView.RptFileName = strTempReportFolder & pv_VoucherID & ".rpt"
             frmReportView.RptName = pv_VoucherID
             frmReportView.ShowDialog()
-            Environment.CurrentDirectory = currentEXEPath
+            Environment.CurrentDirectory = strCurrentDirectory
             strCurrentCulture = SetCultureInfo(strCurrentCulture)
         Catch exp As Exception
             ' Any failure while building or showing the voucher is logged only; the user sees no
@@ -506,7 +506,7 @@ Partial Public Class frmTransact
             For i = 0 To xmlDocNodeList.Count - 1
                 For j = 0 To xmlDocNodeList.Item(i).ChildNodes.Count - 1
                     xmlNode = xmlDocNodeList.Item(i).ChildNodes.Item(j)
-                    strFldvalue = xmlNode.InnerText.ToString
+                    strFldvalue = xmlNode.InnerText
                     strFldname = CType(xmlNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
                     Select Case Trim(strFldname)
                         Case "VARVALUE" : strDirPath = strFldvalue.Trim

@@ -7,13 +7,6 @@ Imports System.Text
 Partial Public Class frmTransact
     Inherits System.Windows.Forms.Form
 
-#Region " Member variables "
-
-#End Region
-
-#Region " Const "
-#End Region
-
 #Region " Public GetInventory "
     ''' <summary>
     ''' Builds an inventory number into field v_strFldDesc. The first two characters of
@@ -57,7 +50,7 @@ Partial Public Class frmTransact
                     ' v_strInvName.
                     v_strClause = v_strTLTX & BranchId & v_strInvName
                     Dim v_xmlDocument As New XmlDocument
-                    Dim BuildClause As New BDSDeliveryManagement
+                    Dim v_execMsg As New BDSDeliveryManagement
                     Dim v_xmlAttributeCollection As XmlAttributeCollection
                     v_strXmlInventoryMsg = BuildXMLObjMsg("", _
                                                             BranchId, _
@@ -78,7 +71,7 @@ Partial Public Class frmTransact
                                                             "VN")
                     ' CLAUSE is read from v_strXmlInventoryMsg after this call, so the server
                     ' reply is expected back in that same string.
-                    BuildClause.Message(v_strXmlInventoryMsg)
+                    v_execMsg.Message(v_strXmlInventoryMsg)
                     v_xmlDocument.LoadXml(v_strXmlInventoryMsg)
                     v_xmlAttributeCollection = v_xmlDocument.DocumentElement.Attributes
                     v_strClause = v_xmlAttributeCollection.GetNamedItem("CLAUSE").Value
@@ -101,7 +94,7 @@ Partial Public Class frmTransact
                                 v_objEditBox = CType(v_obj, FlexMaskEditBox)
                                 v_strFldSource = Mid(v_objEditBox.Name, Len(PREFIXED_MSKDATA) + 1)
                                 If Trim(v_strObjectName) = Trim(v_strFldSource) Then
-                                    v_strFldTrim = v_strFldTrim & CType(v_obj, FlexMaskEditBox).Text
+                                    v_strFldTrim = v_strFldTrim & v_objEditBox.Text
                                     Exit For
                                 End If
                             End If
@@ -119,8 +112,8 @@ Partial Public Class frmTransact
                                 ' number "42" give Right("00000042", 6) = "000042", so the text
                                 ' becomes "0101000042". The prefix must not be longer than
                                 ' MaxLength, because a negative length makes Strings.Right throw.
-                                v_strValueCombo = Strings.Right("000000" & v_strClause, CType(v_obj, FlexMaskEditBox).MaxLength - Len(v_strFldTrim))
-                                CType(v_obj, FlexMaskEditBox).Text = v_strFldTrim & v_strValueCombo
+                                v_strValueCombo = Strings.Right("000000" & v_strClause, v_objEditBox.MaxLength - Len(v_strFldTrim))
+                                v_objEditBox.Text = v_strFldTrim & v_strValueCombo
                                 Exit For
                             End If
                         End If
@@ -142,8 +135,8 @@ Partial Public Class frmTransact
             Dim v_lngErrorCode As Long
             Dim v_strMessageData As String
             Dim v_strTLTXCD As String = String.Empty
-            Dim v_blnForce As Integer
-            Dim v_strNOSUBMIT As String
+            Dim v_intNOSUBMIT As Integer
+            Dim v_strLATE As String
             Dim objError As New BDSDeliveryManagement
             Dim v_nodes As XmlNodeList
             Dim v_xmlChildNode As XmlNode
@@ -282,7 +275,7 @@ Partial Public Class frmTransact
                             For m = 0 To v_nodes.Item(n_node).ChildNodes.Count - 1
                                 v_xmlChildNode = v_nodes.Item(n_node).ChildNodes(m)
                                 v_strFldName = CType(v_xmlChildNode.Attributes.GetNamedItem("fldname"), XmlAttribute).Value
-                                v_strFldValue = v_xmlChildNode.InnerText.ToString
+                                v_strFldValue = v_xmlChildNode.InnerText
                                 Select Case Trim(v_strFldName)
                                     Case Is = "TLTXCD"
                                         v_strCHAIN = Trim(v_strFldValue)
@@ -328,12 +321,12 @@ Partial Public Class frmTransact
                     ShowHistory(Trim(mskTransCode.Text), v_strMessageData)
                     ResetScreen(True)
                 Else
-                    ' v_blnForce holds NOSUBMIT and v_strNOSUBMIT holds LATE. Only NOSUBMIT = 2
+                    ' v_intNOSUBMIT holds NOSUBMIT and v_strLATE holds LATE. Only NOSUBMIT = 2
                     ' with LATE = "0" keeps the screen open for confirmation. The reply is stored
                     ' in MessageData, which is what the final Else branch sends as it stands.
-                    v_blnForce = CInt(v_xmlAttributeCollection.GetNamedItem("NOSUBMIT").Value)
-                    v_strNOSUBMIT = CType(v_xmlAttributeCollection.GetNamedItem("LATE").Value, String)
-                    If v_blnForce = 2 And String.Compare(v_strNOSUBMIT, "0") = 0 Then
+                    v_intNOSUBMIT = CInt(v_xmlAttributeCollection.GetNamedItem("NOSUBMIT").Value)
+                    v_strLATE = v_xmlAttributeCollection.GetNamedItem("LATE").Value
+                    If v_intNOSUBMIT = 2 And String.Compare(v_strLATE, "0") = 0 Then
                         DisplayConfirm(v_xmlDocument)
                         MessageData = (v_xmlDocument.InnerXml)
                         DisplayButton()
@@ -347,8 +340,8 @@ Partial Public Class frmTransact
                 End If
                 ' This runs for every code in this branch, even after OnClose or ResetScreen. A
                 ' reply without TXNUM or TXDATE throws into the handler below.
-                TxNum = CType(v_xmlAttributeCollection.GetNamedItem("TXNUM").Value, String)
-                TxDate = CType(v_xmlAttributeCollection.GetNamedItem("TXDATE").Value, String)
+                TxNum = v_xmlAttributeCollection.GetNamedItem("TXNUM").Value
+                TxDate = v_xmlAttributeCollection.GetNamedItem("TXDATE").Value
             Else
                 ' This path skips VerifyRules and the BankHoldDirect pre-check and sends
                 ' MessageData unchanged, such as the reply stored when confirmation is shown.

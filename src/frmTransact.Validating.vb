@@ -7,31 +7,23 @@ Imports System.Resources
 Partial Public Class frmTransact
     Inherits System.Windows.Forms.Form
 
-#Region "Declare Inventory Property"
-
-
-
-
-#End Region
-
-#Region "Object Inventory Event"
+#Region "Field validation"
     Public Overridable Sub v_cboData_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
         If CancelClick Then Exit Sub
         Dim strFldname As String
         Dim iIndex As Integer
-        Dim xmlDOMSeqeval As New Xml.XmlDocument
+        Dim xmlDocSearch As New Xml.XmlDocument
         Dim xmlNLObj As XmlNodeList = Nothing
 
 
         Dim strKeyField As String
         Dim strKeyValue As String
         Dim strQuerySearchFldList As String
-        Dim objCommon3 As New BDSDeliveryManagement
+        Dim objBDS As New BDSDeliveryManagement
         Dim strOutMapRecSrcFldList As String
         Dim strInSearchFldValueList As String
         Dim strOutMapRecSrcValueList As String
         Dim strOutMapRecSrcValue As String
-        Dim strMsgFill As String
         Dim strMessage As String
         Dim xmlDocFldval As New XmlDocument
         Dim iCount As Integer
@@ -65,10 +57,9 @@ Partial Public Class frmTransact
                     End If
                     If mv_arrObjFields(iIndex).LookUp = "Y" Then
                         strQuerySearchFldList = mv_arrObjFields(iIndex).LookupList
-                        strMessage = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
-                        objCommon3.Message(strMessage)
-                        strMsgFill = strMessage
-                        Me.FillLookupData(strFldname, strValue, strMsgFill, "VALUE")
+                        strMessage = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, "", "", "", "", "", "", "", "T", "", "", "VN")
+                        objBDS.Message(strMessage)
+                        Me.FillLookupData(strFldname, strValue, strMessage, "VALUE")
                     End If
 
 
@@ -83,13 +74,13 @@ Partial Public Class frmTransact
                                                      " AND SEARCHFLD.KEY ='Y' AND SEARCHFLD.SEARCHCODE ='" & strCode & "'"
 
 
-                            strInSearchFldValueList = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
+                            strInSearchFldValueList = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                            objCommon3.Message(strInSearchFldValueList)
+                            objBDS.Message(strInSearchFldValueList)
 
-                            xmlDOMSeqeval.LoadXml(strInSearchFldValueList)
+                            xmlDocSearch.LoadXml(strInSearchFldValueList)
 
-                            xmlNLObj = xmlDOMSeqeval.SelectNodes("/ObjectMessage/ObjData")
+                            xmlNLObj = xmlDocSearch.SelectNodes("/ObjectMessage/ObjData")
                             If xmlNLObj.Count > 0 Then
                                 For iCount = 0 To xmlNLObj.Count - 1
                                     For iChild = 0 To xmlNLObj.Item(iCount).ChildNodes.Count - 1
@@ -114,9 +105,9 @@ Partial Public Class frmTransact
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$CUSTID>", "")
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<@KEYVALUE>", "")
 
-                                strInSearchFldValueList = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "N", "O", "CF.CFMAST", "INQUIRY", strQuerySearchFldList, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
+                                strInSearchFldValueList = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "CF.CFMAST", "INQUIRY", strQuerySearchFldList, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                objCommon3.Message(strInSearchFldValueList)
+                                objBDS.Message(strInSearchFldValueList)
                                 FillLookupData(strFldname, strValue, strInSearchFldValueList, strKeyField)
 
                                 strQuerySearchFldList = "SELECT SEARCHCMDSQL,SE.SEARCHCODE,SEFLD.FIELDCODE, SEARCHFLD.FIELDCODE KEYNAME FROM SEARCH SE,SEARCHFLD SEFLD,SEARCHFLD WHERE SE.SEARCHCODE=SEFLD.SEARCHCODE" & vbCrLf &
@@ -130,13 +121,13 @@ Partial Public Class frmTransact
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<$CUSTID>", "")
                                 strQuerySearchFldList = strQuerySearchFldList.Replace("<@KEYVALUE>", "")
 
-                                strInSearchFldValueList = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
+                                strInSearchFldValueList = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.LOOKUP", "INQUIRY", strQuerySearchFldList, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                objCommon3.Message(strInSearchFldValueList)
+                                objBDS.Message(strInSearchFldValueList)
 
-                                xmlDOMSeqeval.LoadXml(strInSearchFldValueList)
+                                xmlDocSearch.LoadXml(strInSearchFldValueList)
 
-                                xmlNLObj = xmlDOMSeqeval.SelectNodes("/ObjectMessage/ObjData")
+                                xmlNLObj = xmlDocSearch.SelectNodes("/ObjectMessage/ObjData")
 
                                 If xmlNLObj.Count > 0 Then
 
@@ -169,13 +160,13 @@ Partial Public Class frmTransact
                                     strQuerySearchFldList = strQuerySearchFldList.Replace("<$CUSTID>", "")
                                     strQuerySearchFldList = strQuerySearchFldList.Replace("<@KEYVALUE>", "")
 
-                                    strInSearchFldValueList = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "N", "O", "CA.CAMAST", "INQUIRY", strQuerySearchFldList, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
+                                    strInSearchFldValueList = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "CA.CAMAST", "INQUIRY", strQuerySearchFldList, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-                                    objCommon3.Message(strInSearchFldValueList)
+                                    objBDS.Message(strInSearchFldValueList)
 
-                                    xmlDOMSeqeval.LoadXml(strInSearchFldValueList)
+                                    xmlDocSearch.LoadXml(strInSearchFldValueList)
 
-                                    xmlNLObj = xmlDOMSeqeval.SelectNodes("/ObjectMessage/ObjData")
+                                    xmlNLObj = xmlDocSearch.SelectNodes("/ObjectMessage/ObjData")
 
                                     If xmlNLObj.Count > 0 Then
 
@@ -227,10 +218,10 @@ Partial Public Class frmTransact
                 End If
             End If
 
-            Dim lngResult As Integer = CInt(0)
+            Dim lngResult As Integer = 0
 
             lngResult = ExecFldval(xmlDocFldval, iIndex)
-            If lngResult = CInt(-1) Then
+            If lngResult = -1 Then
                 If Not ShowValMsg(mv_arrObjFldVals(iIndex), UserLanguage) Then
                     CType(sender, Control).Focus()  'validate fail then keep the focus on the field
                     e.Cancel = True
@@ -245,8 +236,8 @@ Partial Public Class frmTransact
             LogError.Write(oExp.Message & ControlChars.NewLine & oExp.StackTrace, EventLogEntryType.Error)
             MsgBox(oExp.Message, MsgBoxStyle.Critical, "FlexCustodian")
         Finally
-            xmlDOMSeqeval = Nothing
-            objCommon3 = Nothing
+            xmlDocSearch = Nothing
+            objBDS = Nothing
             xmlDocFldval = Nothing
         End Try
     End Sub
@@ -263,12 +254,12 @@ Partial Public Class frmTransact
         Try
             strDate = CStr(sender.Text)
             strSQL = "SELECT * FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & Replace(strDate, "'", "''") & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
-            strOutXML = modCommond.BuildXMLObjMsg(("".ToString), BranchId, ("".ToString), TellerId, "N", "O", "SA.FLDVAL", "INQUIRY", strSQL, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, ("").ToString, "T", "", "", "VN")
+            strOutXML = modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "SA.FLDVAL", "INQUIRY", strSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
             objwsBDSCommon.Message(strOutXML)
             xmlDoc.LoadXml(strOutXML)
             xmlNLData = xmlDoc.SelectNodes("/ObjectMessage/ObjData")
 
-            If xmlNLData.Count >= CInt(1) Then
+            If xmlNLData.Count >= 1 Then
                 MessageBox.Show(mv_ResourceManager.GetString("ERR_POSTING_DATE_MUST_BE_WORK_DATE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 pnTransDetail.Controls(1).Focus()
                 e.Cancel = True

@@ -17,19 +17,19 @@ Partial Public Class frmTransact
         Dim blnFlag As Boolean
         Dim objControl As Control
         Dim objElement As XmlElement
-        Dim datDataBusDate As Date
+        Dim datValExp As Date
         Dim datTemp As Date
-        Dim datLoopDate As Date
+        Dim datFieldDate As Date
         Dim objentry As XmlNode
         Dim intFldCnt As Integer
         Dim objEvaluate As CommonLibrary.Evaluator
-        Dim strFieldName As String
+        Dim strDefName As String
         Dim strDataType As String
         Dim strFieldValue As String
         Dim strCompareOperator As String
         Dim strValExp As String
         Dim strValExp2 As String
-        Dim strColumnName As String
+        Dim strFldName As String
         Dim strRound As String
         Dim xTXMSG As XmlDocument
         Dim IntResult As Integer
@@ -48,7 +48,7 @@ Partial Public Class frmTransact
         Dim strSBCLDRSSOBJMSG As String
         Dim objSBCLDR As BDSDeliveryManagement
         Dim xmlSBCLDR As XmlDocument
-        Dim GetData As String
+        Dim strGroupId As String
         Dim objDataEx As ComboBoxEx
         Dim objDataBusDate As Control
         Dim strDataBusDate As String
@@ -68,7 +68,7 @@ Partial Public Class frmTransact
                             strFieldValue = objControl.Text
                         End If
 
-                        strFieldName = Mid(objControl.Name, Len(PREFIXED_MSKDATA) + 1)
+                        strDefName = Mid(objControl.Name, Len(PREFIXED_MSKDATA) + 1)
                         If mv_arrObjFields(k).Mandatory And mv_arrObjFields(k).Visible And mv_arrObjFields(k).Enabled And Len(strFieldValue) = 0 Then
                             MessageBox.Show(mv_ResourceManager.GetString("ERR_NULL_VALUE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
                             objControl.Focus()
@@ -257,20 +257,20 @@ Partial Public Class frmTransact
                                 ElseIf mv_arrObjFields(j).DataType = "D" Then
                                     Select Case mv_arrObjFldVals(i).OPERATOR
                                         Case "MA"
-                                            datDataBusDate = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
+                                            datValExp = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
                                             datTemp = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP2))
-                                            If datDataBusDate > datTemp Then
-                                                Me.pnTransDetail.Controls.Item(k).Text = datDataBusDate
+                                            If datValExp > datTemp Then
+                                                Me.pnTransDetail.Controls.Item(k).Text = datValExp
                                             Else
                                                 Me.pnTransDetail.Controls.Item(k).Text = datTemp
                                             End If
                                         Case "MI"
-                                            datDataBusDate = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
+                                            datValExp = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
                                             datTemp = DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP2))
-                                            If datDataBusDate > datTemp Then
+                                            If datValExp > datTemp Then
                                                 Me.pnTransDetail.Controls.Item(k).Text = datTemp
                                             Else
-                                                Me.pnTransDetail.Controls.Item(k).Text = datDataBusDate
+                                                Me.pnTransDetail.Controls.Item(k).Text = datValExp
                                             End If
                                         Case "FX"
                                             strValExp = mv_arrObjFldVals(i).VALEXP
@@ -432,16 +432,16 @@ Partial Public Class frmTransact
                                         Case "CB"
                                             objTLGRPUSERS = New BDSDeliveryManagement()
                                             xmlDoc = New XmlDocument()
-                                            GetData = Me.pnTransDetail.Controls.Item(k).Text
-                                            If GetData.Trim.Length > 0 Then
+                                            strGroupId = Me.pnTransDetail.Controls.Item(k).Text
+                                            If strGroupId.Trim.Length > 0 Then
                                                 If Not (String.Compare(xTXMSG.DocumentElement.Attributes("BRID").Value, "0001") = 0 And String.Compare(xTXMSG.DocumentElement.Attributes("TLID").Value, "0001") = 0) Then
-                                                    strSelectFieldSQL = "SELECT COUNT(*) CAREBY FROM TLGRPUSERS WHERE GRPID = '" & Replace(GetData, "'", "''") & "' AND BRID = '" & xTXMSG.DocumentElement.Attributes("BRID").Value & "' AND TLID = '" & xTXMSG.DocumentElement.Attributes("TLID").Value & "' "
+                                                    strSelectFieldSQL = "SELECT COUNT(*) CAREBY FROM TLGRPUSERS WHERE GRPID = '" & Replace(strGroupId, "'", "''") & "' AND BRID = '" & xTXMSG.DocumentElement.Attributes("BRID").Value & "' AND TLID = '" & xTXMSG.DocumentElement.Attributes("TLID").Value & "' "
                                                     strOBJMSG = CommonLibrary.modCommond.BuildXMLObjMsg("", Me.BranchId, "", Me.TellerId, "Y", "O", "SA.FLDVAL", "INQUIRY", strSelectFieldSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
                                                     objTLGRPUSERS.Message(strOBJMSG)
                                                     xmlDoc.LoadXml(strOBJMSG)
                                                     xmlnodList = xmlDoc.SelectNodes("/ObjectMessage/ObjData")
                                                     If xmlnodList.Count > 0 Then
-                                                        If CInt(xmlnodList.Item(0).ChildNodes(0).InnerText.ToString()) <= 0 Then
+                                                        If CInt(xmlnodList.Item(0).ChildNodes(0).InnerText) <= 0 Then
                                                             If Not ShowValMsg(mv_arrObjFldVals(i), UserLanguage) Then
                                                                 Me.pnTransDetail.Controls.Item(k).Focus()
                                                                 Return False
@@ -477,11 +477,11 @@ Partial Public Class frmTransact
                                         MessageBox.Show(mv_ResourceManager.GetString("ERR_DATE_VALUE"), "FlexCustodian", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                         Return False
                                     Else
-                                        datLoopDate = CommonLibrary.modCommond.DDMMYYYY_SystemDate(strFieldValue)
+                                        datFieldDate = CommonLibrary.modCommond.DDMMYYYY_SystemDate(strFieldValue)
                                         Select Case mv_arrObjFldVals(i).OPERATOR
                                             Case ">>"
                                                 datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                If Not (datLoopDate > datTemp) Then
+                                                If Not (datFieldDate > datTemp) Then
                                                     If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                         Me.pnTransDetail.Controls.Item(k).Focus()
                                                         Return False
@@ -489,7 +489,7 @@ Partial Public Class frmTransact
                                                 End If
                                             Case ">="
                                                 datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                If Not (datLoopDate >= datTemp) Then
+                                                If Not (datFieldDate >= datTemp) Then
                                                     If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                         Me.pnTransDetail.Controls.Item(k).Focus()
                                                         Return False
@@ -497,7 +497,7 @@ Partial Public Class frmTransact
                                                 End If
                                             Case "<<"
                                                 datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                If Not (datLoopDate < datTemp) Then
+                                                If Not (datFieldDate < datTemp) Then
                                                     If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                         Me.pnTransDetail.Controls.Item(k).Focus()
                                                         Return False
@@ -505,7 +505,7 @@ Partial Public Class frmTransact
                                                 End If
                                             Case "<="
                                                 datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                If Not (datLoopDate <= datTemp) Then
+                                                If Not (datFieldDate <= datTemp) Then
                                                     If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                         Me.pnTransDetail.Controls.Item(k).Focus()
                                                         Return False
@@ -516,13 +516,13 @@ Partial Public Class frmTransact
                                                     objSBCLDR = New BDSDeliveryManagement()
                                                     xmlSBCLDR = New XmlDocument
 
-                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & datLoopDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
+                                                    strSBCLDRSSQL = "SELECT COUNT(HOLIDAY) FROM SBCLDR WHERE CLDRTYPE ='000' and SBDATE = TO_DATE('" & datFieldDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "','dd/MM/yyyy') AND HOLIDAY ='Y' "
                                                     strSBCLDRSSOBJMSG = CommonLibrary.modCommond.BuildXMLObjMsg("", Me.BranchId, "", Me.TellerId, "N", "O", "SA.FLDVAL", "INQUIRY", strSBCLDRSSQL, "", "", "", "", "", "", "", "T", "", "", "VN")
                                                     objSBCLDR.Message(strSBCLDRSSOBJMSG)
                                                     xmlSBCLDR.LoadXml(strSBCLDRSSOBJMSG)
                                                     xmlnodList2 = xmlSBCLDR.SelectNodes("/ObjectMessage/ObjData")
                                                     If xmlnodList2.Count >= 1 Then
-                                                        If CInt(xmlnodList2.Item(0).ChildNodes(0).InnerText.ToString()) > 0 Then
+                                                        If CInt(xmlnodList2.Item(0).ChildNodes(0).InnerText) > 0 Then
                                                             If Not ShowValMsg(mv_arrObjFldVals(i), UserLanguage) Then
                                                                 Me.pnTransDetail.Controls.Item(k).Focus()
                                                                 Return False
@@ -531,7 +531,7 @@ Partial Public Class frmTransact
                                                     End If
                                                 Else
                                                     datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                    If Not (datLoopDate = datTemp) Then
+                                                    If Not (datFieldDate = datTemp) Then
                                                         If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                             Me.pnTransDetail.Controls.Item(k).Focus()
                                                             Return False
@@ -540,7 +540,7 @@ Partial Public Class frmTransact
                                                 End If
                                             Case "<>"
                                                 datTemp = CommonLibrary.modCommond.DDMMYYYY_SystemDate(BuildAMTEXP(xTXMSG, mv_arrObjFldVals(i).VALEXP))
-                                                If Not (datLoopDate <> datTemp) Then
+                                                If Not (datFieldDate <> datTemp) Then
                                                     If Not (ShowValMsg(mv_arrObjFldVals(i), UserLanguage)) Then
                                                         Me.pnTransDetail.Controls.Item(k).Focus()
                                                         Return False
@@ -609,17 +609,17 @@ Partial Public Class frmTransact
                 Else
                     If InStr(objControl.Name, PREFIXED_MSKDATA) > 0 Then
                         k = CInt(objControl.Tag)
-                        strColumnName = mv_arrObjFields(k).FieldName
+                        strFldName = mv_arrObjFields(k).FieldName
                         strDataType = mv_arrObjFields(k).DataType
-                        strFieldName = mv_arrObjFields(k).ColumnName
+                        strDefName = mv_arrObjFields(k).ColumnName
                         strRound = mv_arrObjFields(k).FldRound
                         If TypeOf objControl Is ComboBoxEx Then
                             objDataEx = CType(objControl, ComboBoxEx)
-                            Dim strCommond As String = objDataEx.Text
+                            Dim strDisplayText As String = objDataEx.Text
                             If objDataEx.SelectedValue = "" Then
-                                objDataEx.SelectedIndex = objDataEx.FindStringExact(strCommond, -1)
+                                objDataEx.SelectedIndex = objDataEx.FindStringExact(strDisplayText, -1)
                             End If
-                            strFieldValue = CType(objControl, ComboBoxEx).SelectedValue
+                            strFieldValue = objDataEx.SelectedValue
 
                         Else
                             If mv_arrObjFields(k).DataType = "N" Then
@@ -651,7 +651,7 @@ Partial Public Class frmTransact
                         mv_arrObjFields(k).DefaultValue = strFieldValue
                         objentry = xTXMSG.CreateNode(XmlNodeType.Element, "entry", "")
                         objTxFld = xTXMSG.CreateAttribute("fldname")
-                        objTxFld.Value = strColumnName
+                        objTxFld.Value = strFldName
                         objentry.Attributes.Append(objTxFld)
 
                         objTxAttribute = xTXMSG.CreateAttribute("fldtype")
@@ -659,22 +659,22 @@ Partial Public Class frmTransact
                         objentry.Attributes.Append(objTxAttribute)
 
                         objTxDefName = xTXMSG.CreateAttribute("defname")
-                        objTxDefName.Value = strFieldName
+                        objTxDefName.Value = strDefName
                         objentry.Attributes.Append(objTxDefName)
                         objentry.InnerText = strFieldValue
 
                         objElement.AppendChild(objentry)
                         If Mid(Trim(mskTransCode.Text), 3, 2) = "71" Then
-                            If UCase(strColumnName) = "04" Then
+                            If UCase(strFldName) = "04" Then
                                 v_strTLTXCD = strFieldValue
                             End If
                         End If
                         If mv_strMsgAccount Is Nothing OrElse mv_strMsgAccount.Length = 0 Then
-                            If UCase(strColumnName) = "03" Then
+                            If UCase(strFldName) = "03" Then
                                 Clipboard.SetDataObject(strFieldValue)
                             End If
                         Else
-                            If UCase(strColumnName) = mv_strMsgAccount Then
+                            If UCase(strFldName) = mv_strMsgAccount Then
                                 Clipboard.SetDataObject(strFieldValue)
                             End If
                         End If

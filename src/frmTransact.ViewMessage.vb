@@ -4,10 +4,10 @@ Partial Public Class frmTransact
     Public Sub ViewMessage(ByVal v_strTXDATE As String, ByVal v_strTXNUM As String)
         Dim l_strMsgOut As String
         Dim l_oXML As New System.Xml.XmlDocument
-        Dim l_txMsg As New BDSDeliveryManagement
+        Dim l_objDeliveryManagement As New BDSDeliveryManagement
         Dim l_nodeList As System.Xml.XmlNodeList
         Dim l_node As System.Xml.XmlNode
-        Dim l_CheckDisable As Boolean
+        Dim l_CheckEnable As Boolean
         Dim l_CheckVisible As Boolean
         Dim l_CheckMandatory As Boolean
         Dim l_i, l_k As Integer
@@ -15,11 +15,11 @@ Partial Public Class frmTransact
         Dim l_VATVoucherObj As CommonLibrary.CVATVoucher
         Dim l_IEFMISObj As CommonLibrary.CIEFMISEntry
         Dim l_AcctEntryObj As CommonLibrary.CAccountEntry
-        Dim l_NValueBox, l_CValueBox As String
+        Dim l_strNValue, l_strCValue As String
         Dim strFldName, strAcctNo, strDorc, strColumnName, strCaption, l_CcyCd As String
         Dim strSubTxno As String
         Dim strDefval As String
-        Dim lngFldLen, intOrder As Integer
+        Dim intFldLen, intOrder As Integer
         Dim dblAmount, dblQttyVAT, dblPriceVAT, dblVatRate As Double
         Dim dblSubTxno As Double
         Dim strVatCusID, strVatCusName As String
@@ -29,7 +29,7 @@ Partial Public Class frmTransact
         Dim strVoucherNo, strVoucherType, strSerieNo As String
         Dim strCustID, strCustName, strFldMask, strFldFormat As String
         Dim strFldType, strLChk, strLList As String
-        Dim strAmtExp, strDefname, strVoperator, strValidTag, strLookUp, strDataType As String
+        Dim strAmtExp, strDefname, strChainName, strValidTag, strLookUp, strDataType As String
         Dim strCtlType, strInvName, strFldDesc, strFldSource As String
         Dim strSql As String
         Dim strPrintInfo As String
@@ -64,7 +64,7 @@ Partial Public Class frmTransact
 
             ' LoadXml parses l_strMsgOut after this call, so the ObjData rows are read from
             ' whatever the call leaves in that string.
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
 
             ' Each ObjData node is one row, and each child carries its column name in a fldname
@@ -74,7 +74,7 @@ Partial Public Class frmTransact
             For l_i = 0 To l_nodeList.Count - 1
                 For l_k = 0 To l_nodeList.Item(l_i).ChildNodes.Count - 1
                     l_node = l_nodeList.Item(l_i).ChildNodes(l_k)
-                    strNewValue = l_node.InnerText.ToString
+                    strNewValue = l_node.InnerText
                     strColumnName = CType(l_node.Attributes.GetNamedItem("fldname"), System.Xml.XmlAttribute).Value
                     Select Case Trim(strColumnName)
                         Case "TLTXCD"
@@ -145,7 +145,7 @@ Partial Public Class frmTransact
 
             End If
 
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
             ' The raw field reply is kept in mv_strXMLMessage, not only the parsed objects.
             mv_strXMLMessage = l_strMsgOut
@@ -156,11 +156,11 @@ Partial Public Class frmTransact
             For l_i = 0 To l_nodeList.Count - 1
                 ' Only these two are reset per row. Every other column variable keeps the previous
                 ' row's value when a row lacks that column.
-                l_NValueBox = Nothing
-                l_CValueBox = Nothing
+                l_strNValue = Nothing
+                l_strCValue = Nothing
                 For l_k = 0 To l_nodeList.Item(l_i).ChildNodes.Count - 1
                     l_node = l_nodeList.Item(l_i).ChildNodes(l_k)
-                    strNewValue = l_node.InnerText.ToString
+                    strNewValue = l_node.InnerText
                     strColumnName = CType(l_node.Attributes.GetNamedItem("fldname"), System.Xml.XmlAttribute).Value
                     Select Case Trim(strColumnName)
                         Case "FLDNAME"
@@ -186,7 +186,7 @@ Partial Public Class frmTransact
                         Case "FLDFORMAT"
                             strFldFormat = Trim(strNewValue)
                         Case "FLDLEN"
-                            lngFldLen = Trim(strNewValue)
+                            intFldLen = Trim(strNewValue)
                         Case "LLIST"
                             strLList = Trim(strNewValue)
                         Case "LCHK"
@@ -196,7 +196,7 @@ Partial Public Class frmTransact
                         Case "VISIBLE"
                             l_CheckVisible = Trim(strNewValue) = "Y"
                         Case "DISABLE"
-                            l_CheckDisable = Trim(strNewValue) = "N"
+                            l_CheckEnable = Trim(strNewValue) = "N"
                         Case "MANDATORY"
                             l_CheckMandatory = Trim(strNewValue) = "Y"
                         Case "AMTEXP"
@@ -216,13 +216,13 @@ Partial Public Class frmTransact
                         Case "FLDDESC"
                             strFldDesc = Trim(strNewValue)
                         Case "CHAINNAME"
-                            strVoperator = Trim(strNewValue)
+                            strChainName = Trim(strNewValue)
                         Case "PRINTINFO"
                             strPrintInfo = strNewValue
                         Case "NVALUE"
-                            l_NValueBox = strNewValue
+                            l_strNValue = strNewValue
                         Case "CVALUE"
-                            l_CValueBox = strNewValue
+                            l_strCValue = strNewValue
                         Case "PDEFNAME" ' New jira 71   08/05/2013
                             strPDefName = strNewValue
                         Case "TAGLIST" 'single or multi
@@ -242,7 +242,7 @@ Partial Public Class frmTransact
                     .FieldType = strFldType
                     .InputMask = strFldMask
                     .FieldFormat = strFldFormat
-                    .FieldLength = lngFldLen
+                    .FieldLength = intFldLen
                     .LookupList = strLList
                     .LookupCheck = strLChk
                     .TagList = strTagList
@@ -251,12 +251,12 @@ Partial Public Class frmTransact
                     ' A nonzero NVALUE always wins. Type "N" fields take NVALUE even when it is
                     ' zero, and all other fields take CVALUE. For example, NVALUE "0" and CVALUE
                     ' "ABC" on a "C" field give "ABC", while NVALUE "5" gives "5" for any type.
-                    If l_NValueBox <> 0 Then
-                        strDefval = l_NValueBox
+                    If l_strNValue <> 0 Then
+                        strDefval = l_strNValue
                     ElseIf strFldType = "N" Then
-                        strDefval = l_NValueBox
+                        strDefval = l_strNValue
                     Else
-                        strDefval = l_CValueBox
+                        strDefval = l_strCValue
                     End If
 
 
@@ -308,7 +308,7 @@ Partial Public Class frmTransact
                                                                         "ORDER BY GL.SUBTXNO, GL.DORC DESC", "", "", "", "", "", "", "", "T", "", "", "VN")
 
             End If
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
 
             l_nodeList = l_oXML.SelectNodes("/ObjectMessage/ObjData")
@@ -322,7 +322,7 @@ Partial Public Class frmTransact
 
                     For l_k = 0 To l_nodeList.Item(l_i).ChildNodes.Count - 1
                         l_node = l_nodeList.Item(l_i).ChildNodes(l_k)
-                        strNewValue = l_node.InnerText.ToString
+                        strNewValue = l_node.InnerText
                         strColumnName = CType(l_node.Attributes.GetNamedItem("fldname"), System.Xml.XmlAttribute).Value
                         Select Case Trim(strColumnName)
                             Case "SUBTXNO"
@@ -359,7 +359,7 @@ Partial Public Class frmTransact
                 l_strMsgOut = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "N", "O", "SA.BRGRP", "INQUIRY", "SELECT * FROM VATTRAN VAT WHERE VAT.TXNUM='" & strTxNumSql & "' AND VAT.TXDATE=TO_DATE('" & strTxDateSql & "', 'dd/MM/yyyy') ORDER BY VAT.VOUCHERNO", "", "", "", "", "", "", "", "T", "", "", "VN")
 
             End If
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
 
             l_nodeList = l_oXML.SelectNodes("/ObjectMessage/ObjData")
@@ -374,7 +374,7 @@ Partial Public Class frmTransact
                 For l_i = 0 To l_nodeList.Count - 1
                     For l_k = 0 To l_nodeList.Item(l_i).ChildNodes.Count - 1
                         l_node = l_nodeList.Item(l_i).ChildNodes(l_k)
-                        strNewValue = l_node.InnerText.ToString
+                        strNewValue = l_node.InnerText
                         strColumnName = CType(l_node.Attributes.GetNamedItem("fldname"), System.Xml.XmlAttribute).Value
                         Select Case Trim(strColumnName)
                             Case "VOUCHERNO"
@@ -428,7 +428,7 @@ Partial Public Class frmTransact
             ' Budget entries are always read from MITRAN through SY.TLLOG, whatever the date or
             ' number prefix.
             l_strMsgOut = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SY.TLLOG", "INQUIRY", "SELECT * FROM MITRAN MST WHERE MST.TXNUM='" & strTxNumSql & "' AND MST.TXDATE=TO_DATE('" & strTxDateSql & "', 'dd/MM/yyyy') ORDER BY MST.SUBTXNO,MST.DORC DESC", "", "", "", "", "", "", "", "T", "", "", "VN")
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
 
             l_nodeList = l_oXML.SelectNodes("/ObjectMessage/ObjData")
@@ -439,7 +439,7 @@ Partial Public Class frmTransact
                 For l_i = 0 To l_nodeList.Count - 1
                     For l_k = 0 To l_nodeList.Item(l_i).ChildNodes.Count - 1
                         l_node = l_nodeList.Item(l_i).ChildNodes(l_k)
-                        strNewValue = l_node.InnerText.ToString
+                        strNewValue = l_node.InnerText
                         strColumnName = CType(l_node.Attributes.GetNamedItem("fldname"), System.Xml.XmlAttribute).Value
                         Select Case Trim(strColumnName)
                             Case "SUBTXNO"
@@ -507,7 +507,7 @@ Partial Public Class frmTransact
             ' VoucherID is read again from TLTX by the code now shown in mskTransCode.
             l_strMsgOut = CommonLibrary.modCommond.BuildXMLObjMsg("", BranchId, "", TellerId, "Y", "O", "SA.TLTX", "INQUIRY", strSql, "", "", "", "", "", "", "", "T", "", "", "VN")
 
-            l_txMsg.Message(l_strMsgOut)
+            l_objDeliveryManagement.Message(l_strMsgOut)
             l_oXML.LoadXml(l_strMsgOut)
 
             l_nodeList = l_oXML.SelectNodes("/ObjectMessage/ObjData")
@@ -516,7 +516,7 @@ Partial Public Class frmTransact
             If l_nodeList.Count = 0 Then
                 VoucherID = ""
             Else
-                VoucherID = l_nodeList.Item(0).ChildNodes(0).InnerText.ToString
+                VoucherID = l_nodeList.Item(0).ChildNodes(0).InnerText
             End If
 
             If VoucherID.Trim.Length > 0 Then
@@ -546,7 +546,7 @@ Partial Public Class frmTransact
         Finally
             ' Both references are dropped whether or not the load succeeded.
             l_oXML = Nothing
-            l_txMsg = Nothing
+            l_objDeliveryManagement = Nothing
         End Try
     End Sub
 

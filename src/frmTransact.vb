@@ -45,7 +45,7 @@ Partial Public Class frmTransact
 
     Private mv_xmlDocumentInquiryData As XmlDocument            'Outward Document, odd message (from Server Application)
     Private mv_strPOSTINGDATE As String = String.Empty    'Posting date using for update
-    Private mv_isAutoSubmitWhenExecue As Boolean = False
+    Private mv_isAutoSubmitWhenExecute As Boolean = False
 
     Private mv_strXmlMessageData As String              'Inward Document, contains message data
     Private mv_strDefaultValue As String = String.Empty      'Contains list of value placed in the query/entry screen
@@ -222,7 +222,7 @@ Partial Public Class frmTransact
     ''' </summary>
     Dim mv_dblWindowSizeXRatio As Double = 1
     Dim mv_dblWindowSizeRatio_X As Double = 1
-#Region "WindowState Controlling"
+#Region "Status bar"
     Friend WithEvents stbMain As System.Windows.Forms.StatusBar
 #End Region
     Dim mv_dblWindowSizeRatio_Y As Double = 1
@@ -267,10 +267,10 @@ Partial Public Class frmTransact
 
     Public Property AutoSubmitWhenExecute() As Boolean
         Get
-            Return mv_isAutoSubmitWhenExecue
+            Return mv_isAutoSubmitWhenExecute
         End Get
-        Set(ByVal pv_isAutoSubmitWhenExecue As Boolean)
-            mv_isAutoSubmitWhenExecue = pv_isAutoSubmitWhenExecue
+        Set(ByVal pv_isAutoSubmitWhenExecute As Boolean)
+            mv_isAutoSubmitWhenExecute = pv_isAutoSubmitWhenExecute
         End Set
     End Property
 
@@ -296,8 +296,8 @@ Partial Public Class frmTransact
         Get
             Return mv_strTellerType
         End Get
-        Set(ByVal trantype As String)
-            mv_strTellerType = trantype
+        Set(ByVal pv_strTellerType As String)
+            mv_strTellerType = pv_strTellerType
         End Set
     End Property
 
@@ -372,8 +372,8 @@ Partial Public Class frmTransact
         Get
             Return mv_strIpAddress
         End Get
-        Set(ByVal ip_data As String)
-            mv_strIpAddress = ip_data
+        Set(ByVal pv_strIpAddress As String)
+            mv_strIpAddress = pv_strIpAddress
         End Set
     End Property
 
